@@ -1,0 +1,83 @@
+Namespace Proxy
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolbarSpacerButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MainMenu As System.Windows.Forms.MenuStrip
+    Friend WithEvents MainToolbar As System.Windows.Forms.ToolStrip
+    Friend WithEvents StatusBar As System.Windows.Forms.StatusStrip
+    Friend WithEvents ToolbarOpenButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarSaveButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarNewButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarDeleteButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarRefreshButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarSearchButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarExportButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents FileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileOpenMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileSaveMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileMenuDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents FileExitMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditMenuDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents EditCopyMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditPasteDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents EditPasteMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewRefreshMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewMenuDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ViewZoomMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsOptionsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsMenuDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents HelpMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpAboutMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpMenuDivider As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpUpdateMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpSupportDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents HelpDocsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StatusLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents MainPanel As System.Windows.Forms.Panel
+    Friend WithEvents OuterSplitter As System.Windows.Forms.SplitContainer
+    Friend WithEvents InnerSplitter As System.Windows.Forms.SplitContainer
+    Friend WithEvents DetailSplitter As System.Windows.Forms.SplitContainer
+    Friend WithEvents SecondaryToolbar As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolbarTitleLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolbarPrintButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolbarHelpButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents NavigationToolbar As System.Windows.Forms.ToolStrip
+    Friend WithEvents NavigationLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents FileListView As System.Windows.Forms.ListView
+    Friend WithEvents ListToolbar As System.Windows.Forms.ToolStrip
+    Friend WithEvents PathToolbar As System.Windows.Forms.ToolStrip
+    Friend WithEvents PathLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents NotesTextBox As System.Windows.Forms.RichTextBox
+    Friend WithEvents SmallImageList As System.Windows.Forms.ImageList
+    Friend WithEvents FooterLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents FooterButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RecordsGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents LeftPanel As System.Windows.Forms.Panel
+    Friend WithEvents RightPanel As System.Windows.Forms.Panel
+    Friend WithEvents PreviewBrowser As System.Windows.Forms.WebBrowser
+    Friend WithEvents PreviewRefreshButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LargeImageList As System.Windows.Forms.ImageList
+    Friend WithEvents ContextMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ContextCopyMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ContextDeleteMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextRenameMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextFooterDivider As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents TrayMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TrayButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TrayIconButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents NameColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SizeColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DateColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents TypeColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SelectedColumn As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents PathColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents TagColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+End Class
+End Namespace
