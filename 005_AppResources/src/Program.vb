@@ -160,7 +160,7 @@ Module ExportRunner
                             If Support.AppSettings.TrySplitUserName(UserAlias, sUserName, sDomain) = True Then
                                 Credentials = New System.Net.NetworkCredential(sUserName, Password, sDomain)
                             Else
-                                Logging.LoggerFactory.Current().WriteToLog(StringResources.CredentialLogSource(), StringResources.RunnerLogCategory(), StringResources.UserNameInvalidText(), UserIdentity)
+                                Logging.LoggerFactory.Current().WriteToLog(StringResources.CredentialLogSource(), StringResources.RunnerLogCategory(), StringResources.UserNameInvalidText(), UserAlias)
                                 bStartExecution = False
                             End If
                         ElseIf ServiceKey <> String.Empty Then
@@ -182,7 +182,7 @@ Module ExportRunner
                             If Support.AppSettings.TrySplitUserName(UserAlias, sUserName, sDomain) = True Then
                                 SecondaryCredentials = New System.Net.NetworkCredential(sUserName, SecondaryPassword, sDomain)
                             Else
-                                Logging.LoggerFactory.Current().WriteToLog(StringResources.CredentialLogSource(), StringResources.RunnerLogCategory(), StringResources.UserNameInvalidText(), SecondaryIdentity)
+                                Logging.LoggerFactory.Current().WriteToLog(StringResources.CredentialLogSource(), StringResources.RunnerLogCategory(), StringResources.UserNameInvalidText(), UserAlias)
                                 bStartExecution = False
                             End If
                         ElseIf ProxyKey <> String.Empty Then
@@ -350,7 +350,7 @@ Module ExportRunner
         Dim bGotTaskName As Boolean = False
         Dim bValid As Boolean
 
-        If Environment.GetCommandLineArgs.Length >= 2 Or Environment.GetCommandLineArgs.Length <= 9 Then
+        If Environment.GetCommandLineArgs.Length >= 2 AndAlso Environment.GetCommandLineArgs.Length <= 9 Then
             ' bValid only marks the first argument for skipping here: it starts True, the
             ' first pass through the loop clears it, and it is not read after the loop.
             bValid = True

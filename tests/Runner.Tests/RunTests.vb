@@ -1,0 +1,76 @@
+Imports System.IO
+Imports System.Net
+Imports System.Windows.Forms
+Imports App.Resources
+Imports Pelvera.Office.Application.WindowsManagement
+Imports Xunit
+
+''' <summary>What a run does behind the licence check: credentials, history and the cancelled run.</summary>
+Public Class RunTests
+
+    Private Shared Sub StartRun(ByVal taskName As String)
+        ExportRunner.TaskName = taskName
+        ExportRunner.TaskId = Guid.NewGuid().ToString()
+        ExportRunner.StartTime = DateTime.Now
+        ExportRunner.OutputFolder = String.Format(StringResources.TaskRunFolderFormat(), Support.AppSettings.TaskLogRoot(), taskName, ExportRunner.StartTime)
+        ExportRunner.ReportSummary = String.Format(StringResources.TaskSummaryFormat(), taskName, ExportRunner.StartTime)
+    End Sub
+
+    <Fact>
+    Public Sub StoredKeyAndUserSidesGiveTheirCredentials()
+        StoredCredential.StoreFile = Path.Combine(NewDataFolder(), "Credentials.txt")
+        File.WriteAllText(StoredCredential.StoreFile, "Generic" & vbTab & "XPlica.ScheduleTask.Docs" & vbTab & "DOM\reader" & vbTab & "secret" & vbLf)
+        Using dialog As New CredentialDialog()
+            dialog.SetKey("XPlica.ScheduleTask.Docs")
+            dialog.SetSecondaryUser("PROXY\agent")
+            Dim primary As NetworkCredential = CType(dialog.PrimaryCredential(), NetworkCredential)
+            Dim secondary As NetworkCredential = CType(dialog.SecondaryCredential(), NetworkCredential)
+            Assert.Equal({"DOM", "reader", "secret"}, {primary.Domain, primary.UserName, primary.Password})
+            Assert.Equal({"PROXY", "agent"}, {secondary.Domain, secondary.UserName})
+        End Using
+        Assert.Null(Support.CredentialFactory.FromKey("XPlica.ScheduleTask.Other"))
+    End Sub
+
+    <Fact>
+    Public Sub UserNamesWithoutDomainOrUserCannotBeSplit()
+        Dim user As String = Nothing, domain As String = Nothing
+        Assert.False(Support.AppSettings.TrySplitUserName("reader", user, domain))
+        Assert.False(Support.AppSettings.TrySplitUserName("DOM\", user, domain))
+        Assert.True(Support.AppSettings.TrySplitUserName("DOM\SUB\reader", user, domain))
+        Assert.Equal({"DOM\SUB", "reader"}, {domain, user})
+    End Sub
+
+    <Fact>
+    Public Sub RecordingAgainUpdatesTheRunRowWhichTheMainWindowReads()
+        NewDataFolder()
+        StartRun("Docs")
+        ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
+        ExportRunner.RecordTaskHistory("failed", True)
+        Dim rows As DataRow() = New TaskDatabase().GetHistory().Select("TaskName = 'Docs'")
+        Assert.Single(rows)
+        Assert.Equal("failed", rows(0)("Result"))
+        Assert.False(CBool(rows(0)("Succeeded")))
+        Assert.Equal(ExportRunner.ReportSummary, rows(0)("File"))
+    End Sub
+
+    <Fact>
+    Public Sub CancelledCredentialPromptRemovesOnlyItsRun()
+        NewDataFolder()
+        StartRun("Docs")
+        ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
+        Threading.Thread.Sleep(1100)
+        StartRun("Docs")
+        Directory.CreateDirectory(ExportRunner.OutputFolder)
+        File.WriteAllText(Path.Combine(ExportRunner.OutputFolder, StringResources.TaskLogFileName()), "log")
+        ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
+        Using dialog As New CredentialDialog()
+            AddHandler dialog.Shown, Sub() dialog.CancelDialogButton.PerformClick()
+            If dialog.ShowDialog() <> DialogResult.OK Then ExportRunner.SyncTaskData()
+        End Using
+        Assert.False(Directory.Exists(ExportRunner.OutputFolder))
+        Dim rows As DataRow() = New TaskDatabase().GetHistory().Select("TaskName = 'Docs'")
+        Assert.Single(rows)
+        Assert.NotEqual(ExportRunner.StartTime, CDate(rows(0)("StartTime")))
+    End Sub
+
+End Class
