@@ -37,9 +37,9 @@ Namespace SharePointSync
                 ' applied before every request.
                 Me._context.ApplyFormsCookie(listsWebService)
 
-                update = XmlConverter(Of ListUpdateDescriptor).Serialize(listDescriptor, StringTable.UpdateListElementName())
+                update = XmlConverter(Of ListUpdateDescriptor).ToXmlElement(listDescriptor, StringTable.UpdateListElementName())
                 ret = listsWebService.UpdateList(webServiceUrl, update, Nothing, Nothing, Nothing, relativeUrl)
-                objrow = XmlConverter(Of ListResultSchema).Deserialize(ret)
+                objrow = XmlConverter(Of ListResultSchema).ToObject(ret)
 
             Catch webex As SoapException
                 LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryError(), StringTable.DecodedText014(), webex.Message, webex.Detail.InnerText, listUrl, webServiceUrl, relativeUrl)
@@ -212,15 +212,15 @@ Namespace SharePointSync
                             ' Errors in the view query only log a warning. The filter keeps the
                             ' fragments appended before the failure, and the settings keep their
                             ' empty default.
-                            If sink.ViewQuery.ViewXML Is Nothing OrElse sink.ViewQuery.ViewXML.Trim() = String.Empty Then
+                            If sink.ViewQuery.Query Is Nothing OrElse sink.ViewQuery.Query.Trim() = String.Empty Then
                                 Me._settingsElement.InnerXml = StringTable.EmptyTagXml()
                             Else
-                                Me._settingsElement.InnerXml = sink.ViewQuery.ViewXML
+                                Me._settingsElement.InnerXml = sink.ViewQuery.Query
                             End If
 
-                            If Not sink.ViewQuery.ListItemsQuery Is Nothing AndAlso Not sink.ViewQuery.ListItemsQuery.Trim() = String.Empty Then
+                            If Not sink.ViewQuery.ViewFields Is Nothing AndAlso Not sink.ViewQuery.ViewFields.Trim() = String.Empty Then
                                 Me._fieldsElement = Me._document.CreateElement(StringTable.ViewFieldsElementName())
-                                Me._fieldsElement.InnerXml = sink.ViewQuery.ListItemsQuery
+                                Me._fieldsElement.InnerXml = sink.ViewQuery.ViewFields
                             End If
 
                             ' Fragments are appended in a fixed order: the optional one first,

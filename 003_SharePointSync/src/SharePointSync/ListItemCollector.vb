@@ -229,7 +229,7 @@ Namespace SharePointSync
         userGroupManagement.Credentials = Credentials
         _context.ApplyFormsCookie(userGroupManagement)
         ' Serialization errors are not SoapException, so they propagate unwrapped.
-        userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).Serialize(users, StringTable.cbk()), XmlElement)
+        userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).ToXmlElement(users, StringTable.cbk()), XmlElement)
         ' The user collection is serialized before this branch. For any other strObjType nothing
         ' is sent and no error is raised.
         If strObjType = DefinitionType.SharePointGroup Then
@@ -473,7 +473,7 @@ Namespace SharePointSync
 
     ''' <summary>
     ''' No site resolution happens here; the search runs against the given context. A Web match
-    ''' returns webOrType.ParentWeb rather than a new connection. Errors are logged and Nothing is
+    ''' returns webOrType.Connection rather than a new connection. Errors are logged and Nothing is
     ''' returned.
     ''' </summary>
     Public Function ResolveObjectByReference(ByVal webOrType As ListContext, ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
@@ -492,7 +492,7 @@ Namespace SharePointSync
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
             Return Nothing
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Web
-            Return webOrType.ParentWeb
+            Return webOrType.Connection
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.File
             Return objectType.File
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Folder

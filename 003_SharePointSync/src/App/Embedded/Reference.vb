@@ -63,7 +63,7 @@ Namespace App.Embedded
             End If
         End Sub
         
-        Public Property ServiceHeader() As Pelvera.Office.SharePoint.Remoting.ROMDefinitionManagement.SPServiceHeader
+        Public Property SPServiceHeaderValue() As Pelvera.Office.SharePoint.Remoting.ROMDefinitionManagement.SPServiceHeader
             Get
                 Return Me.serviceHeaderField
             End Get
@@ -72,7 +72,7 @@ Namespace App.Embedded
             End Set
         End Property
         
-        Public Property DefinitionHeader() As Pelvera.Office.SharePoint.Remoting.ROMDefinitionManagement.SPDefinitionHeader
+        Public Property SPDefinitionHeaderValue() As Pelvera.Office.SharePoint.Remoting.ROMDefinitionManagement.SPDefinitionHeader
             Get
                 Return Me.definitionHeaderField
             End Get

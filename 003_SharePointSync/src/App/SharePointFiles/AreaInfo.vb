@@ -5,13 +5,13 @@ Namespace App.SharePointFiles
         Private _url As String
 
         Private _webServiceHelper As SharePointSync.SharePointRequestClient
-        Private _web As SiteContext
+        Private _web As ServerConnection
         Private _collectSubWebsCollection As AreaInfoCollection
 
         ''' <summary>
         ''' Values are stored unchecked, so a Nothing helper only fails when SubAreas is first read.
         ''' </summary>
-        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As SiteContext, ByVal areaId As Guid, ByVal areaName As String, ByVal areaUrl As String)
+        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal areaId As Guid, ByVal areaName As String, ByVal areaUrl As String)
             Me._webServiceHelper = helper
             Me._web = web
             Me._areaGuid = areaId
@@ -21,7 +21,7 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Id, Title and Url are copied from the reference, and a Nothing area throws here.
         ''' </summary>
-        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As SiteContext, ByVal area As SharePointSync.ItemReference)
+        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal area As SharePointSync.ItemReference)
             Me._webServiceHelper = helper
             Me._web = web
             Me._areaGuid = area.Id
@@ -49,7 +49,7 @@ Namespace App.SharePointFiles
                 Return _webServiceHelper
             End Get
         End Property
-        Public ReadOnly Property SiteContext() As SiteContext
+        Public ReadOnly Property SiteContext() As ServerConnection
             Get
                 Return _web
             End Get

@@ -44,7 +44,7 @@ Namespace App.SharePointFiles
         ''' </summary>
         Public Sub OnCollect(ByVal result As SharePointSync.ResultBase) Implements SharePointSync.ICollect.OnCollect
             Dim areaResult As SharePointSync.ItemReference = DirectCast(result, SharePointSync.ItemReference)
-            Dim web As SiteContext = Me.ParentArea.Owner.RequestCollector.GetSiteContext(areaResult.Url, Nothing)
+            Dim web As ServerConnection = Me.ParentArea.Owner.RequestCollector.GetWeb(areaResult.Url, Nothing)
             ' Area object.
             Dim _area As New AreaInfo(Me.ParentArea.Owner, web, areaResult)
 

@@ -29,14 +29,14 @@ Namespace App.SharePointFiles
             Me.m_objWeb = objWeb
             Me.m_objSite = objWeb.Connection
             ' The collection name is the site URL, even for a list collection.
-            Me.m_strName = objWeb.Connection.SiteUrl
+            Me.m_strName = objWeb.Connection.WebUrl
             Me.m_blnIsRootWeb = False
         End Sub
 
 
         Friend Sub New(ByVal objSite As ServerConnection)
             Me.m_objSite = objSite
-            Me.m_strName = objSite.SiteUrl
+            Me.m_strName = objSite.WebUrl
             Me.m_objWeb = Nothing
             ' Root-web mode. m_objWeb stays Nothing, so nothing that needs a list may run.
             Me.m_blnIsRootWeb = True
@@ -200,10 +200,10 @@ Namespace App.SharePointFiles
                             ' A root-web collection produces site content type scripts. A list
                             ' collection produces scripts aimed at its own list ID.
                             If (m_blnIsRootWeb) Then
-                                strCreateContentTypeCaml = Me.Context.RequestClient.RequestCollector.BuildSiteContentTypeCaml(Me.Context.SiteUrl, objContentType.Name, objContentTypeDescriptor)
+                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateWebContentType(Me.Context.WebUrl, objContentType.Name, objContentTypeDescriptor)
 
                             Else
-                                strCreateContentTypeCaml = Me.Context.RequestClient.RequestCollector.BuildListContentTypeCaml(Me.Context.SiteUrl, m_objWeb.Id.ToString(), objContentType.Name, True, objContentTypeDescriptor)
+                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateListContentType(Me.Context.WebUrl, m_objWeb.Id.ToString(), objContentType.Name, True, objContentTypeDescriptor)
                             End If
 
                             ' Empty scripts are dropped. Each remaining script goes on its own
@@ -241,13 +241,13 @@ Namespace App.SharePointFiles
             Try
                 ' Only the 2010 family or later is loaded here. Older versions leave the
                 ' collection empty without an error.
-                If Me.Context.Version.Family >= SPVersionFamily.SharePoint2010 Then
+                If Me.Context.VersionInfo.VersionFamily >= SPVersionFamily.SharePoint2010 Then
                     objLists = New ListManagement.Lists()
-                    objLists.Url = SharePointSync.SharePointRequestClient.BuildManagementUrl(Me.Context.SiteUrl, SharePointSync.SharePointRequestClient.ManagementType.List)
-                    objLists.Credentials = Me.Context.RequestClient.Credentials
+                    objLists.Url = SharePointSync.SharePointRequestClient.BuildManagementUrl(Me.Context.WebUrl, SharePointSync.SharePointRequestClient.ManagementType.List)
+                    objLists.Credentials = Me.Context.RequestManager.Credentials
                     ' Credentials and the forms cookie are copied from the connection's request
                     ' client, so the proxy authenticates the same way the connection does.
-                    Me.Context.RequestClient.ApplyFormsCookie(objLists)
+                    Me.Context.RequestManager.ApplyFormsCookie(objLists)
                     objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objWeb.Id.ToString(), StringTable.DecodeText15106x6())
                     Dim iRetrySendingRequest As Integer = 0
                     For Each objContentTypeElem As Xml.XmlElement In objContentTypeFromListServices
@@ -289,11 +289,11 @@ Namespace App.SharePointFiles
             Try
                 ' Only the 2007 family is loaded here. For any other version the collection stays
                 ' empty and nothing is logged.
-                If Me.m_blnIsRootWeb And Me.Context.Version.Family = SPVersionFamily.SharePoint2007 Then
+                If Me.m_blnIsRootWeb And Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 Then
                     objWebService = New WebManagement.Webs()
-                    objWebService.Url = SharePointSync.SharePointRequestClient.BuildManagementUrl(Me.Context.SiteUrl, SharePointSync.SharePointRequestClient.ManagementType.Web)
-                    objWebService.Credentials = Me.Context.RequestClient.Credentials
-                    Me.Context.RequestClient.ApplyFormsCookie(objWebService)
+                    objWebService.Url = SharePointSync.SharePointRequestClient.BuildManagementUrl(Me.Context.WebUrl, SharePointSync.SharePointRequestClient.ManagementType.Web)
+                    objWebService.Credentials = Me.Context.RequestManager.Credentials
+                    Me.Context.RequestManager.ApplyFormsCookie(objWebService)
                     objContentTypeCollectionFromWebService = objWebService.GetContentTypes()
                     For Each objContentTypeItemElem As Xml.XmlElement In objContentTypeCollectionFromWebService
                         Dim strContentTypeId As String = objContentTypeItemElem.Attributes.Item(StringTable.DecodeTextIdAttribute()).Value

@@ -121,7 +121,7 @@ Public Class DocumentInfo
         ' HttpWeb fetches by the item's URL through the session's web service. Every other
         ' protocol writes by version through the owner.
         If AppCommProtoLayer = RequestManagement.ApplicationProtocolLayerType.HttpWeb Then
-            Return (m_ownerDoc.Site.Session.WebService.DownloadFile(m_path, writer))
+            Return (m_ownerDoc.Site.RequestManager.Authenticator.DownloadToWriter(m_path, writer))
         Else
             Return (m_ownerDoc.WriteTo(m_version.ToString(), writer))
         End If
@@ -236,7 +236,7 @@ Public Class DocumentInfo
             ' A missing or unparseable time falls back to the current UTC time.
             If created IsNot Nothing AndAlso created <> String.Empty Then
                 Dim culInfo As New System.Globalization.CultureInfo _
-                    (Me.m_ownerDoc.List.LocaleName, False)
+                    (Me.m_ownerDoc.List.LanguageId, False)
                 ' The parsed time is shifted by the bias in minutes; a bias of -60 turns 10:00
                 ' into 09:00.
                 If System.DateTime.TryParse(created, culInfo, Globalization.DateTimeStyles.None, m_created) = True Then

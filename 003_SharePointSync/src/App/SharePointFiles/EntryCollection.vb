@@ -9,7 +9,7 @@ Namespace App.SharePointFiles
 		Private _parent As ServerConnection
 
 		' Methods
-		Friend Sub New(ByVal parent As ServerConnection)
+		Public Sub New(ByVal parent As ServerConnection)
 			Me._parent = parent
 		End Sub
 
@@ -48,9 +48,9 @@ Namespace App.SharePointFiles
 		''' <summary>
 		''' URL of the parent connection
 		''' </summary>
-		Public ReadOnly Property Url() As String
+		Public ReadOnly Property Url() As String Implements ICrawlSink.Url
 			Get
-				Return Me._parent.ServerIP
+				Return Me._parent.WebUrl
 			End Get
 		End Property
 

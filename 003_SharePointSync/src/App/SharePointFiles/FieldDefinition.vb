@@ -5,7 +5,6 @@ Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
 Imports Pelvera.Office.SharePoint.Remoting.Schema
 Imports SharePointSync
 Imports App.Embedded
-Imports __n5115890d8f19ba919e69eddd
 
 Namespace App.SharePointFiles
 Partial Public Class FieldDefinition
@@ -52,8 +51,8 @@ Partial Public Class FieldDefinition
     Private m_FallbackValue As String = String.Empty
     Private m_DefinitionXml As XmlElement = Nothing
     Private m_OverrideXml As XmlElement = Nothing
-    Private m_Context As SiteContext = Nothing
-    Private m_Site As ListDefinition = Nothing
+    Private m_Context As ServerConnection = Nothing
+    Private m_Site As ListContext = Nothing
     Private m_CreateSchemaXml As String = String.Empty
     Private m_UpdateSchemaXml As String = String.Empty
     Private m_LookupList As String = String.Empty
@@ -64,7 +63,7 @@ Partial Public Class FieldDefinition
     Private m_OutputFormat As String = String.Empty
     Private m_RawValue As String = String.Empty
     Private m_HasChoices As Boolean = False
-    Private m_ParentSite As ListDefinition = Nothing
+    Private m_ParentSite As ListContext = Nothing
     Private m_ChangeQuery As String = String.Empty
     Private m_ChangeCollector As ChangeCollector
     Private m_SecondaryQuery As String = String.Empty
@@ -78,7 +77,7 @@ Partial Public Class FieldDefinition
     ''' Site, ParentSite or RequestManager need the list constructor. ResetFields runs first, so
     ''' JCBgP starts from empty strings and False flags.
     ''' </summary>
-    Friend Sub New(ByVal siteContext As SiteContext, ByVal definition As XmlElement)
+    Friend Sub New(ByVal siteContext As ServerConnection, ByVal definition As XmlElement)
         Me.ResetFields()
         Me.m_Context = siteContext
         Me.m_DefinitionXml = definition
@@ -86,13 +85,13 @@ Partial Public Class FieldDefinition
         Me.JCBgP(definition)
     End Sub
 
-    Friend Sub New(ByVal list As ListDefinition, ByVal definition As XmlElement, ByVal overrideDefinition As XmlElement)
+    Friend Sub New(ByVal list As ListContext, ByVal definition As XmlElement, ByVal overrideDefinition As XmlElement)
         Me.ResetFields()
         Me.m_Site = list
         Me.m_ParentSite = list
         ' Both list references point to the owning list, and the context is taken from it rather
         ' than passed in.
-        Me.m_Context = Me.m_Site.T6gC8Z
+        Me.m_Context = Me.m_Site.Connection
         Me.m_DefinitionXml = definition
         Me.m_OverrideXml = overrideDefinition
         Me.JCBgP(definition)
@@ -104,7 +103,7 @@ Partial Public Class FieldDefinition
 
     Public ReadOnly Property RequestManager() As SharePointRequestClient Implements IRemoteItem.RequestManager
         Get
-            Return Me.m_Site.oaEI1
+            Return Me.m_Site.RequestManager
         End Get
     End Property
 
@@ -312,13 +311,13 @@ Partial Public Class FieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property Site() As ListDefinition
+    Public ReadOnly Property Site() As ListContext
         Get
             Return m_Site
         End Get
     End Property
 
-    Public ReadOnly Property Context() As SiteContext
+    Public ReadOnly Property Context() As ServerConnection
         Get
             Return m_Context
         End Get
@@ -369,7 +368,7 @@ Partial Public Class FieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property ParentSite() As ListDefinition
+    Public ReadOnly Property ParentSite() As ListContext
         Get
             Return m_ParentSite
         End Get
@@ -430,24 +429,24 @@ Partial Public Class FieldDefinition
 
             Try
                 If (Not (Me.m_ParentSite Is Nothing) AndAlso _
-                        Me.m_ParentSite.T6gC8Z.cxj.cwn = SPVersionFamily.SharePoint2010) Then
+                        Me.m_ParentSite.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2010) Then
 
                     If (Me.Type = StringTable.DecodedText345() Or _
                         Me.Type = StringTable.DecodedText346()) Then
 
                         If (Not (String.IsNullOrEmpty(Me.ListId)) AndAlso Not (String.IsNullOrEmpty(Me.WebId))) Then
 
-                            Dim registry As ListRegistry = Me.m_ParentSite.T6gC8Z.cxq
+                            Dim registry As ListRegistry = Me.m_ParentSite.Connection.Lists
                             ' A ListId that is not a Guid throws here and ends in the catch as not
                             ' allowed.
                             Dim lookuplistid As New Guid(Me.ListId)
-                            Dim lookuplist As ListDefinition = registry(lookuplistid)
+                            Dim lookuplist As ListContext = registry(lookuplistid)
 
                             If (lookuplist IsNot Nothing) Then
 
                                 Dim gid As Integer = lookuplist.cuq
                                 Dim sidx As Integer = lookuplist.k2YpFZ
-                                Dim lookupfield As FieldDefinition = lookuplist.ctw(Me.WebId)
+                                Dim lookupfield As FieldDefinition = lookuplist.Fields(Me.WebId)
 
                                 If (lookupfield IsNot Nothing) Then
 
@@ -610,7 +609,7 @@ Partial Public Class FieldDefinition
             fieldname = StringTable.DecodeText39454x22()
         End If
 
-        fieldname = KeyHasher.__nf642d4821b67aa20eb580cb8(fieldname)
+        fieldname = KeyHasher.HashKey(fieldname)
 
         Dim markertype As Char = IIf(Me.IsWriteOnly, "R"c, "W"c)
         Dim markerval As Char
@@ -688,10 +687,10 @@ Partial Public Class FieldDefinition
                             dateval = dateval.ToUniversalTime()
                         End If
 
-                        ' Site.ctz = 1 uses SharePointRequestClient.FormatDateValue. Every other
+                        ' Site.BaseType = 1 uses SharePointRequestClient.FormatDateValue. Every other
                         ' value formats with DecodeText10x2 and appends DecodeText6948x2. The same
                         ' ctz test picks File over ListItem in the query methods.
-                        If (Me.Site.ctz = 1) Then
+                        If (Me.Site.BaseType = 1) Then
                             value = SharePointRequestClient.FormatDateValue(dateval)
                         Else
                             value = dateval.ToString(StringTable.DecodeText10x2()) & StringTable.DecodeText6948x2()
@@ -702,7 +701,7 @@ Partial Public Class FieldDefinition
                         ' On a parse failure the value is cleared, so the fallback value applies
                         ' after the Select. The message carries the exception text and the value
                         ' passed through Hashing.__n96f397fa6b31703baea07a75.
-                        message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText49360x36(), ex.Message, StringTable.DecodeText14x2(), Hashing.__n96f397fa6b31703baea07a75(value))
+                        message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText49360x36(), ex.Message, StringTable.DecodeText14x2(), Hashing.Encode(value))
 
                         value = String.Empty
 
@@ -740,7 +739,7 @@ Partial Public Class FieldDefinition
                         'check for encoded multichoice
                         If (fieldorval.StartsWith(StringTable.Й()) And fieldorval.EndsWith(StringTable.Й())) Then
 
-                            Dim fieldarray() As String = KeyHasher.disuv(fieldorval)
+                            Dim fieldarray() As String = KeyHasher.SplitValues(fieldorval)
 
                             If (Not (fieldarray Is Nothing) And fieldarray.Length > 0) Then
 
@@ -815,7 +814,7 @@ Partial Public Class FieldDefinition
                     ' A multi choice value is either an encoded list wrapped in StringTable.Й() or
                     ' a plain list split on ';'.
                     If (value.StartsWith(StringTable.Й()) And value.EndsWith(StringTable.Й())) Then
-                        choicearr = KeyHasher.disuv(value)
+                        choicearr = KeyHasher.SplitValues(value)
                     Else
                         choicearr = value.Split(";"c)
                     End If
@@ -902,7 +901,7 @@ Partial Public Class FieldDefinition
                         ' a message. A DecodedText341 as the very first character is not treated
                         ' as a split point.
                         If (lookupval.StartsWith(StringTable.Й()) AndAlso lookupval.EndsWith(StringTable.Й())) Then
-                            sarrval = KeyHasher.disuv(lookupval)
+                            sarrval = KeyHasher.SplitValues(lookupval)
                         ElseIf (value.IndexOf(StringTable.DecodedText341()) > 0) Then
                             sarrval = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
                         Else
@@ -949,7 +948,7 @@ Partial Public Class FieldDefinition
                             message = message & StringTable.DecodedText407()
                         End If
 
-                        message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.__n96f397fa6b31703baea07a75(value), StringTable.DecodedText407())
+                        message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.Encode(value), StringTable.DecodedText407())
 
                     End If
 
@@ -963,7 +962,7 @@ Partial Public Class FieldDefinition
                 ElseIf (Not Me.Site.cuj) Then
 
                     ' An empty lookup value is reported only when Site.cuj is False.
-                    message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.__n96f397fa6b31703baea07a75(value), StringTable.DecodedText407())
+                    message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.Encode(value), StringTable.DecodedText407())
 
                 End If
 
@@ -978,7 +977,7 @@ Partial Public Class FieldDefinition
                 ' Whitespace-only parts survive the split and take the Site.cuj branch.
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
 
-                    multichoice_vals = KeyHasher.disuv(value)
+                    multichoice_vals = KeyHasher.SplitValues(value)
 
                 Else
 
@@ -1008,12 +1007,12 @@ Partial Public Class FieldDefinition
                             If (userstatus <> StringTable.Ш()) Then
                                 multivaluedoutvalue = String.Concat(multivaluedoutvalue, StringTable.Й(), userstatus, StringTable.Й())
                             Else
-                                message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.__n96f397fa6b31703baea07a75(singlell), StringTable.DecodedText407())
+                                message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
                             End If
 
                         ElseIf Not (Me.Site.cuj) Then
 
-                            message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.__n96f397fa6b31703baea07a75(singlell), StringTable.DecodedText407())
+                            message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
 
                         End If
 
@@ -1046,7 +1045,7 @@ Partial Public Class FieldDefinition
                     Try
 
                         If (fieldvalue.StartsWith(StringTable.Й()) AndAlso fieldvalue.EndsWith(StringTable.Й())) Then
-                            expandscalarray = KeyHasher.disuv(fieldvalue)
+                            expandscalarray = KeyHasher.SplitValues(fieldvalue)
                         ElseIf (value.IndexOf(StringTable.DecodedText341()) > 0) Then
                             expandscalarray = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
                         Else
@@ -1090,7 +1089,7 @@ Partial Public Class FieldDefinition
 
                 ElseIf Not (Me.Site.cuj) Then
 
-                    message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.__n96f397fa6b31703baea07a75(value), StringTable.DecodedText407())
+                    message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value), StringTable.DecodedText407())
 
                 End If
 
@@ -1108,7 +1107,7 @@ Partial Public Class FieldDefinition
 
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
 
-                    multiuser_vals = KeyHasher.disuv(value)
+                    multiuser_vals = KeyHasher.SplitValues(value)
 
                 Else
 
@@ -1137,7 +1136,7 @@ Partial Public Class FieldDefinition
 
                         ElseIf Not (Me.Site.cuj) Then
 
-                            message = String.Concat(message, StringTable.DecodeText3368x54(), Hashing.__n96f397fa6b31703baea07a75(singleuser), StringTable.DecodedText407())
+                            message = String.Concat(message, StringTable.DecodeText3368x54(), Hashing.Encode(singleuser), StringTable.DecodedText407())
 
                         End If
 
@@ -1286,7 +1285,7 @@ Partial Public Class FieldDefinition
                 If (Not (markdatevalue.StartsWith(StringTable.DecodeText45340x10(), StringComparison.InvariantCultureIgnoreCase))) Then
 
                     markdatevalue = String.Concat(StringTable.DecodeText45340x18(), _
-                                                  Hashing.__n96f397fa6b31703baea07a75(value.Trim()), _
+                                                  Hashing.Encode(value.Trim()), _
                                                   StringTable.ο())
 
                 End If
@@ -1330,7 +1329,7 @@ Partial Public Class FieldDefinition
 
                     End If
 
-                    markboolvalue = String.Concat(StringTable.DecodeText43786x16(), Hashing.__n96f397fa6b31703baea07a75(value.Trim()), _
+                    markboolvalue = String.Concat(StringTable.DecodeText43786x16(), Hashing.Encode(value.Trim()), _
                                                   StringTable.DecodeText714x2(), boolvalue, StringTable.DecodeText43920x8())
 
                 End If
@@ -1488,7 +1487,7 @@ Partial Public Class FieldDefinition
             If Not (Me.m_ChangeCollector Is Nothing) Then
                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText2926x74())
 
-                Me.RequestManager.RequestCollector.w4GEl(Me.m_ChangeCollector.CollectionId)
+                Me.RequestManager.RequestCollector.ReleaseEntry(Me.m_ChangeCollector.CollectionId)
 
                 Me.m_ChangeCollector.CloseWriters()
                 Me.m_ChangeCollector = Nothing
@@ -1498,7 +1497,7 @@ Partial Public Class FieldDefinition
             If Not (Me.m_SecondaryCollector Is Nothing) Then
                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText1268x80())
 
-                Me.RequestManager.RequestCollector.w4GEl(Me.m_SecondaryCollector.CollectionId)
+                Me.RequestManager.RequestCollector.ReleaseEntry(Me.m_SecondaryCollector.CollectionId)
 
                 Me.m_SecondaryCollector.CloseWriters()
                 Me.m_SecondaryCollector = Nothing
@@ -1905,10 +1904,10 @@ Partial Public Class FieldDefinition
                 lists = New ListManagement.Lists()
                 ' A new proxy is built for each call with the request client's credentials and
                 ' forms cookie, and it is disposed in Finally.
-                lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
+                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
 
                 resultnode = lists.GetListItems(Me.ListId, _
                                                 Nothing, _
@@ -1992,7 +1991,7 @@ Partial Public Class FieldDefinition
 
             If Not (Me.Site Is Nothing) Then
 
-                If (Me.Context.cxj.cwn = SPVersionFamily.SharePoint2003) Then
+                If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
                 End If
 
@@ -2069,11 +2068,11 @@ Partial Public Class FieldDefinition
                     End If
 
                     lists = New ListManagement.Lists()
-                    lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                    lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                    lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                    lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                    Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
-                    resultnode = lists.GetListItems(Me.Site.xRXJGZ.ToString(), _
+                    Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                    resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
                                                     Nothing, _
                                                     querynode, _
                                                     fieldsnode, _
@@ -2101,7 +2100,7 @@ Partial Public Class FieldDefinition
 
                             ' The object type is the ό attribute when present, StringTable.ώ()
                             ' when only ύ is present, and StringTable.Ё() otherwise. A type ending
-                            ' in StringTable.Ђ() is a folder; otherwise Site.ctz = 1 means a file
+                            ' in StringTable.Ђ() is a folder; otherwise Site.BaseType = 1 means a file
                             ' and any other value a list item.
                             If (sitem.HasAttribute(StringTable.ό())) Then
 
@@ -2124,7 +2123,7 @@ Partial Public Class FieldDefinition
                             If (objtype.EndsWith(StringTable.Ђ())) Then
                                 resultitem.ObjectType = RemoteObjectType.Folder
 
-                            ElseIf (Me.Site.ctz = 1) Then
+                            ElseIf (Me.Site.BaseType = 1) Then
                                 resultitem.ObjectType = RemoteObjectType.File
 
                             Else
@@ -2210,7 +2209,7 @@ Partial Public Class FieldDefinition
 
             If Not (Me.Site Is Nothing) Then
 
-                If (Me.Context.cxj.cwn = SPVersionFamily.SharePoint2003) Then
+                If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
                 End If
 
@@ -2250,12 +2249,12 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
+                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
 
-                resultnode = lists.GetListItems(Me.Site.xRXJGZ.ToString(), _
+                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2290,7 +2289,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.ctz = 1) Then
+                        ElseIf (Me.Site.BaseType = 1) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -2340,12 +2339,12 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Runs keyvalue.TT5nA verbatim as the query InnerXml, so it must be a well-formed XML
+    ''' Runs keyvalue.Query verbatim as the query InnerXml, so it must be a well-formed XML
     ''' fragment. An invalid one throws on assignment and ends in the general catch with a message.
     ''' Options and result handling match QueryListItemByScope, but messages quote the query instead
     ''' of the display name.
     ''' </summary>
-    Friend Function QueryListItemsByView(ByVal keyvalue As ViewQuery, ByVal fileextension As String, ByVal scope As SPViewScope, ByRef message As String) As ResultItem
+    Friend Function QueryListItemsByView(ByVal keyvalue As CamlQuery, ByVal fileextension As String, ByVal scope As SPViewScope, ByRef message As String) As ResultItem
 
         Dim resultitem As ResultItem = New ResultItem()
         Dim objtype As String
@@ -2367,7 +2366,7 @@ Partial Public Class FieldDefinition
 
             If Not (Me.Site Is Nothing) Then
 
-                If (Me.Context.cxj.cwn = SPVersionFamily.SharePoint2003) Then
+                If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
                 End If
 
@@ -2375,7 +2374,7 @@ Partial Public Class FieldDefinition
                 resultxmldoc = New XmlDocument()
 
                 querynode = xmldoc.CreateElement(StringTable.ΐ())
-                querynode.InnerXml = keyvalue.TT5nA
+                querynode.InnerXml = keyvalue.Query
 
                 fieldsnode = xmldoc.CreateElement(StringTable.ў())
                 fieldsnode.InnerXml = StringTable.DecodeText36936x210()
@@ -2400,11 +2399,11 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
-                resultnode = lists.GetListItems(Me.Site.xRXJGZ.ToString(), _
+                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2441,7 +2440,7 @@ Partial Public Class FieldDefinition
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
 
-                        ElseIf (Me.Site.ctz = 1) Then
+                        ElseIf (Me.Site.BaseType = 1) Then
 
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
@@ -2461,16 +2460,16 @@ Partial Public Class FieldDefinition
                 Next
 
             Else
-                message = String.Concat(StringTable.DecodeText28564x172(), keyvalue.TT5nA, StringTable.Е())
+                message = String.Concat(StringTable.DecodeText28564x172(), keyvalue.Query, StringTable.Е())
             End If
 
         Catch ex2 As Web.Services.Protocols.SoapException
             'check for error messages
-            message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), keyvalue.TT5nA, StringTable.Е())
+            message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Catch ex As Exception
-            message = String.Concat(ex.Message, StringTable.DecodeText52x4(), keyvalue.TT5nA, StringTable.Е())
+            message = String.Concat(ex.Message, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Finally
@@ -2517,7 +2516,7 @@ Partial Public Class FieldDefinition
 
             If Not (Me.Site Is Nothing) Then
 
-                If (Me.Context.cxj.cwn = SPVersionFamily.SharePoint2003) Then
+                If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
                 End If
 
@@ -2549,12 +2548,12 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
+                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
 
-                resultnode = lists.GetListItems(Me.Site.xRXJGZ.ToString(), _
+                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2589,7 +2588,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.ctz = 1) Then
+                        ElseIf (Me.Site.BaseType = 1) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -2636,7 +2635,7 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Resolves value through Site.T6gC8Z.any with Site.cvg. StringTable.Ш() means not found.
+    ''' Resolves value through Site.Connection.any with Site.cvg. StringTable.Ш() means not found.
     ''' StringTable.к() gets its own message and is turned into the sentinel, so callers treat both
     ''' as unresolved. The return is the message, which is empty on success.
     ''' </summary>
@@ -2649,29 +2648,29 @@ Partial Public Class FieldDefinition
         Try
 
             'check for site users
-            leftstr = Me.Site.T6gC8Z.any(value, Me.Site.cvg)
+            leftstr = Me.Site.Connection.ResolveUserId(value, Me.Site.cvg)
 
             If (leftstr = StringTable.Ш()) Then
 
-                messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.__n96f397fa6b31703baea07a75(value))
+                messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value))
 
             ElseIf (leftstr = StringTable.к()) Then
 
                 leftstr = StringTable.Ш()
-                messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText15432x64(), Hashing.__n96f397fa6b31703baea07a75(value))
+                messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText15432x64(), Hashing.Encode(value))
 
             End If
 
         Catch ex2 As Web.Services.Protocols.SoapException
 
             'check for error messages
-            messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText878x8(), ex2.Detail.InnerText, StringTable.DecodeText14x2(), Hashing.__n96f397fa6b31703baea07a75(value))
+            messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText878x8(), ex2.Detail.InnerText, StringTable.DecodeText14x2(), Hashing.Encode(value))
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), messageout)
 
         Catch ex As Exception
             ' Other failures reuse the not-found text, and the exception text goes only to the
             ' log.
-            messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.__n96f397fa6b31703baea07a75(value))
+            messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value))
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), StringTable.DecodeText13688x22(), messageout, ex.Message)
 
         End Try
@@ -2735,10 +2734,10 @@ Partial Public Class FieldDefinition
                         optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
                         lists = New ListManagement.Lists()
-                        lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                        lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                        lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                        lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                        Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
+                        Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
                         resultnode = lists.GetListItems(Me.ListId, Nothing, _
                                           querynode, fieldsnode, _
                                             StringTable.DecodedText421(), optionsnode, Nothing)
@@ -2854,10 +2853,10 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-                Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
+                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
                 resultnode = lists.GetListItems(Me.ListId, Nothing, _
                                   querynode, fieldsnode, _
                                     StringTable.DecodedText421(), optionsnode, Nothing)
@@ -2960,11 +2959,11 @@ Partial Public Class FieldDefinition
             optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
             lists = New ListManagement.Lists()
-            lists.Url = String.Concat(Me.Site.T6gC8Z.cxg, StringTable.DecodeText12008x40())
-            lists.Credentials = Me.Site.T6gC8Z.oaEI1.Credentials
+            lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
+            lists.Credentials = Me.Site.Connection.RequestManager.Credentials
 
-            Me.Site.T6gC8Z.oaEI1.ApplyFormsCookie(lists)
-            resultnode = lists.GetListItems(Me.Site.xRXJGZ.ToString(), Nothing, _
+            Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+            resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), Nothing, _
                               querynode, fieldsnode, _
                                 StringTable.DecodedText421(), optionsnode, Nothing)
 
@@ -3039,7 +3038,7 @@ Partial Public Class FieldDefinition
 
 #Region " Private Variables "
         Private m_Field As FieldDefinition
-        Private m_List As ListDefinition
+        Private m_List As ListContext
         Private m_RequestClient As SharePointRequestClient
 
         Private m_RootFolder As String
@@ -3064,7 +3063,7 @@ Partial Public Class FieldDefinition
 
         Private m_FilterValue As String
         Private m_FoundUrl As String
-        Private m_Query As ViewQuery
+        Private m_Query As CamlQuery
 
         ''' <summary>
         ''' Starts True. OnCollect sets it True on a match, and OnEndCollect sets it False when a
@@ -3102,11 +3101,11 @@ Partial Public Class FieldDefinition
         ''' </summary>
         Private Sub Initialize()
             Me.m_List = Me.m_Field.ParentSite
-            Me.m_RequestClient = Me.m_List.oaEI1
+            Me.m_RequestClient = Me.m_List.RequestManager
             Me.m_FileNumber = 1
             Me.m_ItemCount = 1
 
-            If (Not (Me.m_List Is Nothing) AndAlso Me.m_List.T6gC8Z.cxj.cwn = SPVersionFamily.SharePoint2010) Then
+            If (Not (Me.m_List Is Nothing) AndAlso Me.m_List.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2010) Then
 
                 Try
 
@@ -3119,10 +3118,10 @@ Partial Public Class FieldDefinition
 
                     If (hidden = False AndAlso gid > sidx) Then
 
-                        Me.m_Query = New ViewQuery()
-                        Me.m_Query.syDKSZ = String.Concat(StringTable.DecodeText3522x72(), Hashing.__n96f397fa6b31703baea07a75(Me.m_FieldName), StringTable.ο())
-                        Me.m_Query.TT5nA = StringTable.DecodeText1730x150()
-                        Me.m_Query.cwk = True
+                        Me.m_Query = New CamlQuery()
+                        Me.m_Query.ViewFields = String.Concat(StringTable.DecodeText3522x72(), Hashing.Encode(Me.m_FieldName), StringTable.ο())
+                        Me.m_Query.Query = StringTable.DecodeText1730x150()
+                        Me.m_Query.IncludeContentTypeID = True
 
                     Else
                         LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText7674x20(), StringTable.DecodeText27352x94())
@@ -3138,7 +3137,7 @@ Partial Public Class FieldDefinition
 
                 Try
 
-                    listfolder = Me.m_List.xRXJGZ.ToString()
+                    listfolder = Me.m_List.ListGuid.ToString()
                     fieldfolder = Me.m_Field.ListGuid.ToString()
 
                     'set folders
@@ -3483,7 +3482,7 @@ Partial Public Class FieldDefinition
 
                 cachefile = IO.Path.Combine(Me.m_CacheFolder, StringTable.DecodeText37430x26())
 
-                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.__n96f397fa6b31703baea07a75(value), StringTable.Е())
+                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
 
                 Try
 
@@ -3531,7 +3530,7 @@ Partial Public Class FieldDefinition
         ''' Same lookup as ReadCachedTitle, but it builds a ResultItem. The name comes from the
         ''' DecodeText1032x6 child, filled from Description, and the type from the
         ''' DecodeText36014x16 child, filled from IsSystem. True means a folder; otherwise
-        ''' m_List.ctz = 1 means a file and any other value a list item. A miss or an error returns
+        ''' m_List.BaseType = 1 means a file and any other value a list item. A miss or an error returns
         ''' the default ResultItem with Name Nothing.
         ''' </summary>
         Friend Function ReadCachedResult(ByVal value As String) As ResultItem
@@ -3555,7 +3554,7 @@ Partial Public Class FieldDefinition
 
                 cachefile = IO.Path.Combine(Me.m_CacheFolder, StringTable.DecodeText37430x26())
 
-                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.__n96f397fa6b31703baea07a75(value), StringTable.Е())
+                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
 
                 Try
 
@@ -3579,7 +3578,7 @@ Partial Public Class FieldDefinition
 
                                 If (attrNavigator.ValueAsBoolean) Then
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.Folder)
-                                ElseIf (Me.m_List.ctz = 1) Then
+                                ElseIf (Me.m_List.BaseType = 1) Then
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.File)
                                 Else
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.ListItem)
@@ -3651,8 +3650,8 @@ Partial Public Class FieldDefinition
         Friend Sub RequestCollection()
 
             Try
-                ' The folder to collect comes from m_List.Ms1sD.ctk.
-                Me.EnsureCollector(Me.m_List.Ms1sD.ctk)
+                ' The folder to collect comes from m_List.RootFolder.FullPath.
+                Me.EnsureCollector(Me.m_List.RootFolder.FullPath)
 
             Catch ex As Exception
 
@@ -3720,7 +3719,7 @@ Partial Public Class FieldDefinition
 
             Private m_Collector As ChangeCollector
             Private m_RelativeUrl As String
-            Private m_Query As ViewQuery
+            Private m_Query As CamlQuery
             Private m_ListGuid As System.Guid
             Private m_Url As String
 
@@ -3734,9 +3733,9 @@ Partial Public Class FieldDefinition
                 Me.m_RelativeUrl = folderurl
 
                 Me.m_Query = Me.m_Collector.m_Query
-                Me.m_ListGuid = Me.m_Collector.m_List.xRXJGZ
+                Me.m_ListGuid = Me.m_Collector.m_List.ListGuid
 
-                Me.m_Url = Me.m_Collector.m_List.T6gC8Z.cxg
+                Me.m_Url = Me.m_Collector.m_List.Connection.WebUrl
 
             End Sub
 
@@ -3871,7 +3870,7 @@ Partial Public Class FieldDefinition
                 End Get
             End Property
 
-            Public ReadOnly Property ViewQuery() As ViewQuery Implements ICollectionLifecycle.ViewQuery
+            Public ReadOnly Property ViewQuery() As CamlQuery Implements ICollectionLifecycle.ViewQuery
                 Get
                     Return Me.m_Query
                 End Get

@@ -154,13 +154,13 @@ Namespace App.SharePointFiles
                         p_FileVersions = New FileVersionCollector(Me)
                         ' Families up to 2007 use the older request. Only 2007 also collects size,
                         ' modified date and check-in type. Later families use the 2010 request.
-                        If Site.VersionInfo.Family <= SPVersionFamily.SharePoint2007 Then
+                        If Site.VersionInfo.VersionFamily <= SPVersionFamily.SharePoint2007 Then
                             Site.RequestManager.ExecuteRequest(RequestType.CollectFileVersions, p_FileVersions, False)
                             If p_FileVersions.Count > 0 Then
                                 p_FileVersions.CollectVersionRelativeUrl()
                                 p_FileVersions.CollectVersionLabel()
                                 p_FileVersions.CollectVersionCheckinComment()
-                                If Site.VersionInfo.Family = SPVersionFamily.SharePoint2007 Then
+                                If Site.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 Then
                                     p_FileVersions.CollectVersionSize()
                                     p_FileVersions.CollectVersionModified()
                                     p_FileVersions.CollectCheckinType()
@@ -261,7 +261,7 @@ Namespace App.SharePointFiles
                         If listItemProperty IsNot Nothing Then
                             ' Family 2003 keeps its own field, parsed as invariant UTC. Every
                             ' other family reads the list-formatted value.
-                            If Site.VersionInfo.Family = SPVersionFamily.SharePoint2003 AndAlso listItemProperty.ContainsKey(StringTable.DecodeText10662x36()) Then
+                            If Site.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 AndAlso listItemProperty.ContainsKey(StringTable.DecodeText10662x36()) Then
                                 DateTime.TryParse(CStr(listItemProperty(StringTable.DecodeText10662x36())), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal Or DateTimeStyles.AssumeUniversal, p_Created)
                             ElseIf listItemProperty.ContainsKey(StringTable.DecodeText9568x14()) Then
                                 ' This uses the same list-language culture that LoadFromXml uses
@@ -291,7 +291,7 @@ Namespace App.SharePointFiles
                         If listItemProperty IsNot Nothing Then
                             ' This follows the same two paths as Created: an invariant UTC field
                             ' for 2003 and the list-culture field for everything else.
-                            If Site.VersionInfo.Family = SPVersionFamily.SharePoint2003 AndAlso listItemProperty.ContainsKey(StringTable.DecodedText413()) Then
+                            If Site.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 AndAlso listItemProperty.ContainsKey(StringTable.DecodedText413()) Then
                                 DateTime.TryParse(CStr(listItemProperty(StringTable.DecodedText413())), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal Or DateTimeStyles.AssumeUniversal, p_Modified)
                             ElseIf listItemProperty.ContainsKey(StringTable.DecodedText338()) Then
                                 Dim myDateTimeFormat As CultureInfo = New CultureInfo(List.LanguageId, False)
@@ -438,7 +438,7 @@ Namespace App.SharePointFiles
             Get
                 VerifyStatus()
                 ' One token is removed before parsing.
-                Return VersionParser.ParseVersion(p_Version.Replace(StringTable.DecodeText674x2(), ""))
+                Return VersionParser.Parse(p_Version.Replace(StringTable.DecodeText674x2(), ""))
             End Get
         End Property
 
@@ -675,13 +675,13 @@ Namespace App.SharePointFiles
                 If p_Values IsNot Nothing AndAlso p_Values.Contains(StringTable.DecodedTextUpsilon()) Then
                     rowId = CInt(p_Values(StringTable.DecodedTextUpsilon()))
                 End If
-                If Site.VersionInfo.Family = SPVersionFamily.SharePoint2003 Then
+                If Site.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 Then
                     If Site.RequestManager.Authenticator.GetRecordTable(Site.WebUrl, relativeUrl, p_ServerValues) Then
                         p_Status = RemoteObjectStatus.Verified
                     Else
                         p_Status = RemoteObjectStatus.Error
                     End If
-                ElseIf Site.VersionInfo.Family >= SPVersionFamily.SharePoint2003 Then
+                ElseIf Site.VersionInfo.VersionFamily >= SPVersionFamily.SharePoint2003 Then
                     If Site.RequestManager.Authenticator.GetRecordTablePaged(Site.WebUrl, relativeUrl, p_ServerValues, List.Id.ToString(), rowId) Then
                         p_Status = RemoteObjectStatus.Verified
                     Else
@@ -814,7 +814,7 @@ Namespace App.SharePointFiles
                     If collectNode.HasAttribute(attributeKey) Then
                         If attributeKey = StringTable.DecodedText404() Then
                             rowOrdinalValue = collectNode.Attributes(attributeKey).Value
-                            p_Values(field.Name) = List.GetLookupText(CInt(rowOrdinalValue))
+                            p_Values(field.Name) = List.GetModerationStatusText(CInt(rowOrdinalValue))
                         Else
                             fieldType = field.Type
                             columnValue = collectNode.Attributes(attributeKey).Value
@@ -853,7 +853,7 @@ Namespace App.SharePointFiles
                                         ' For 2007 only, the modified date is also copied to a
                                         ' second key. The 2003 lookup branch below writes to that
                                         ' same key, so it holds the value for either family.
-                                        If p_List.Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText338(), StringComparison.InvariantCultureIgnoreCase) Then
+                                        If p_List.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText338(), StringComparison.InvariantCultureIgnoreCase) Then
                                             ServerValues(StringTable.DecodedText356()) = dateValue.ToString(myDateTimeFormat.DateTimeFormat)
                                         End If
                                     End If
@@ -875,10 +875,10 @@ Namespace App.SharePointFiles
                                     p_Values(field.Name) = columnValue
                                     If ServerValues IsNot Nothing Then
                                         ServerValues(KeyHasher.HashKey(field.Name)) = columnValue
-                                        If p_List.Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText386(), StringComparison.InvariantCultureIgnoreCase) Then
+                                        If p_List.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText386(), StringComparison.InvariantCultureIgnoreCase) Then
                                             ServerValues(StringTable.DecodedText385()) = columnValue
                                         End If
-                                        If p_List.Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText411(), StringComparison.InvariantCultureIgnoreCase) Then
+                                        If p_List.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And field.Name.Equals(StringTable.DecodedText411(), StringComparison.InvariantCultureIgnoreCase) Then
                                             ServerValues(StringTable.DecodedText412()) = columnValue
                                         End If
                                     End If
@@ -895,7 +895,7 @@ Namespace App.SharePointFiles
                                         ServerValues(KeyHasher.HashKey(field.Name)) = columnValue
                                         ' This writes the key also filled by the 2007 date branch
                                         ' above.
-                                        If p_List.Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 And field.Name.Equals(StringTable.DecodedText413(), StringComparison.InvariantCultureIgnoreCase) Then
+                                        If p_List.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 And field.Name.Equals(StringTable.DecodedText413(), StringComparison.InvariantCultureIgnoreCase) Then
                                             ServerValues(StringTable.DecodedText356()) = columnValue
                                         End If
                                     End If

@@ -151,8 +151,8 @@ Namespace App.SharePointFiles
     Public ReadOnly Property FullUrl() As String
       Get
         Dim sUrl, li As String
-        sUrl = Me.Connection.SiteUrl
-        li = Me.ListContext.ListUrl
+        sUrl = Me.Connection.WebUrl
+        li = Me.ListContext.ServerRelativeUrl
         ' When the site URL ends with the list URL (case-insensitive), that tail is cut off at its
         ' last occurrence before the item path is appended. Otherwise the item path is appended as
         ' is.
@@ -255,7 +255,7 @@ Namespace App.SharePointFiles
           strReturn = StringTable.FolderTypeText()
         Else
           strReturn = StringTable.ItemTypeText()
-          If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 Then
+          If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 Then
             strReturn = StringTable.FolderTypeText()
           End If
         End If
@@ -303,11 +303,11 @@ Namespace App.SharePointFiles
 
               ' SharePoint2003 values are parsed as invariant UTC; other versions use the list's
               ' locale with no style flags.
-              If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 AndAlso attrib.ContainsKey(StringTable.DecodeText10662x36()) Then
+              If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 AndAlso attrib.ContainsKey(StringTable.DecodeText10662x36()) Then
                 DateTime.TryParse(CStr(attrib(StringTable.DecodeText10662x36())), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal Or DateTimeStyles.AssumeUniversal, Me.mTimeCreated)
               ElseIf attrib.ContainsKey(StringTable.DecodeText9568x14()) Then
                 ' Convert timeCreated with the culture of the list
-                Dim ci As New CultureInfo(ListContext.LocaleId, False)
+                Dim ci As New CultureInfo(ListContext.LanguageId, False)
                 DateTime.TryParse(CStr(attrib(StringTable.DecodeText9568x14())), ci, System.Globalization.DateTimeStyles.None, Me.mTimeCreated)
               End If
 
@@ -340,10 +340,10 @@ Namespace App.SharePointFiles
 
             If (Not attrib Is Nothing) Then
 
-              If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 AndAlso attrib.ContainsKey(StringTable.DecodedText413()) Then
+              If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 AndAlso attrib.ContainsKey(StringTable.DecodedText413()) Then
                 DateTime.TryParse(CStr(attrib(StringTable.DecodedText413())), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal Or DateTimeStyles.AssumeUniversal, Me.mTimeLastModified)
               ElseIf attrib.ContainsKey(StringTable.DecodedText338()) Then
-                Dim ci As New CultureInfo(ListContext.LocaleId, False)
+                Dim ci As New CultureInfo(ListContext.LanguageId, False)
                 DateTime.TryParse(CStr(attrib(StringTable.DecodedText338())), ci, DateTimeStyles.None, Me.mTimeLastModified)
               End If
 
@@ -378,7 +378,7 @@ Namespace App.SharePointFiles
 
               Me.mCreatedBy = attrib(StringTable.DecodedText411()).ToString()
               If Not Me.mCreatedBy.Contains(StringTable.DecodedText378()) Then
-                Me.mCreatedBy = Me.Connection.LookupUser(Me.mCreatedBy, UserNameQueryType.DisplayName)
+                Me.mCreatedBy = Me.Connection.ResolveUserName(Me.mCreatedBy, UserNameQueryType.DisplayName)
               End If
             End If
 
@@ -412,7 +412,7 @@ Namespace App.SharePointFiles
               Me.mLastModifiedBy = attrib(StringTable.DecodedText386()).ToString()
 
               If Not Me.mLastModifiedBy.Contains(StringTable.DecodedText378()) Then
-                Me.mLastModifiedBy = Me.Connection.LookupUser(Me.mLastModifiedBy, UserNameQueryType.DisplayName)
+                Me.mLastModifiedBy = Me.Connection.ResolveUserName(Me.mLastModifiedBy, UserNameQueryType.DisplayName)
               End If
 
             End If
@@ -523,7 +523,7 @@ Namespace App.SharePointFiles
     End Property
 
     Public Function Exists(ByVal propertyName As String) As Boolean
-      Return Me.Connection.RequestManager.Authenticator.PostEncodedForm(Me.Connection.SiteUrl, Me.ToListRelative(RelativePath), Me.ToListRelative(propertyName))
+      Return Me.Connection.RequestManager.Authenticator.PostEncodedForm(Me.Connection.WebUrl, Me.ToListRelative(RelativePath), Me.ToListRelative(propertyName))
     End Function
 
     ''' <summary>
@@ -545,7 +545,7 @@ Namespace App.SharePointFiles
 
       ' A successful checkout invalidates the verified state, so the next IsVerified or
       ' InternalValues asks the server again.
-      If Me.Connection.RequestManager.Authenticator.CheckOut(Me.Connection.SiteUrl, Me.ToListRelative(RelativePath)) Then
+      If Me.Connection.RequestManager.Authenticator.CheckOut(Me.Connection.WebUrl, Me.ToListRelative(RelativePath)) Then
         ' CheckoutOut Or CheckIn succeed 
         Me.mStatus = RemoteObjectStatus.NotVerified
         Me.mFieldsAreVerified = False
@@ -625,7 +625,7 @@ Namespace App.SharePointFiles
 
         Try
           ' This response XmlElement is the ListData from the Web Service
-          returnXmlElement = Me.RequestManager.RequestCollector.UpdateItems(Me.Connection.SiteUrl, Me.Parent.FullPath, ListContext.ListGuid.ToString, ListContext.ListVersion, xmlUpdateItem)
+          returnXmlElement = Me.RequestManager.RequestCollector.ExecuteListBatch(Me.Connection.WebUrl, Me.Parent.FullPath, ListContext.ListGuid.ToString, ListContext.ListVersion, xmlUpdateItem)
           ' If nothing is returned in the response xml,do not process correctly
           If (Not returnXmlElement Is Nothing) Then
             Dim mNode As XmlElement = Nothing
@@ -754,7 +754,7 @@ Namespace App.SharePointFiles
           batchXml = New XBatchListItem()
           batchXml.ListVersion = ListContext.ListVersion
           batchXml.Method() = updateItemMethod
-          returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXml(batchXml, batchMethod), XmlElement)
+          returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod), XmlElement)
 
         End If
 
@@ -795,7 +795,7 @@ Namespace App.SharePointFiles
         batchXml = New XBatchListItem()
         batchXml.ListVersion = ListContext.ListVersion
         batchXml.Method() = updateItemMethod
-        returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXml(batchXml, batchMethod), XmlElement)
+        returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod), XmlElement)
 
       Catch ex As Exception
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodeText29006x30(), ex.Message)
@@ -817,7 +817,7 @@ Namespace App.SharePointFiles
         Dim strUrl As String = Me.ToListRelative(RelativePath)
 
         ' Collect Verified Data
-        If (Me.Connection.RequestManager.Authenticator.GetRecordTable(Me.Connection.SiteUrl, strUrl, mVerifiedData)) Then
+        If (Me.Connection.RequestManager.Authenticator.GetRecordTable(Me.Connection.WebUrl, strUrl, mVerifiedData)) Then
           Me.mStatus = RemoteObjectStatus.Verified
         Else
           Me.mStatus = RemoteObjectStatus.Error
@@ -940,7 +940,7 @@ Namespace App.SharePointFiles
       Call IIf(Me.InternalValues Is Nothing, True, False)
 
       ' This rebuilds the URL from the id, so it must run after the id has been read above.
-      If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 Then
+      If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 Then
         mUrl = ListContext.RootFolder.FullPath + StringTable.PathSeparator() + CStr(Me.mId) + StringTable.ItemUrlSuffix()
       End If
 
@@ -951,7 +951,7 @@ Namespace App.SharePointFiles
         Try
           ' compute property based on mapped Internal name
           Dim mappingName As String = System.Web.HttpUtility.HtmlDecode(StringTable.DecodedText403() + _mappingItem.Name)
-          Dim mappingNameHash As String = Hashing.KeyHasher.GetKey(_mappingItem.Name)
+          Dim mappingNameHash As String = Hashing.KeyHasher.HashKey(_mappingItem.Name)
           Dim rawName As String = System.Web.HttpUtility.HtmlDecode(StringTable.DecodedText403() + _mappingItem.RelationshipDeleteBehavior)
 
           ' Every list field gets a key, even when the element lacks it, so FieldValue returns
@@ -988,7 +988,7 @@ Namespace App.SharePointFiles
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
 
                 If Not (Me.InternalValues Is Nothing) Then
-                  Dim upperInternalName As String = Hashing.KeyHasher.GetKey(_mappingItem.Name)
+                  Dim upperInternalName As String = Hashing.KeyHasher.HashKey(_mappingItem.Name)
                   If Me.InternalValues.ContainsKey(upperInternalName) = True Then
                     Dim tmpStr As String = CType(Me.InternalValues(upperInternalName), String)
                     If tmpStr Is Nothing = False AndAlso tmpStr <> String.Empty Then
@@ -1007,14 +1007,14 @@ Namespace App.SharePointFiles
                 ' Trim the unwanted date time from column
                 strInternalValue = RemoteListItem.GetSuffix(strInternalValue)
                 Dim createdDate As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
-                Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LocaleId, False)
+                Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LanguageId, False)
 
                 Me.mAttributes(_mappingItem.Name) = createdDate.ToString(cInfo.DateTimeFormat)
 
                 If (Not Me.InternalValues Is Nothing) Then
-                  Me.InternalValues.Item(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = createdDate.ToString(cInfo.DateTimeFormat)
+                  Me.InternalValues.Item(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = createdDate.ToString(cInfo.DateTimeFormat)
 
-                  If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText338(), StringComparison.InvariantCultureIgnoreCase) Then
+                  If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText338(), StringComparison.InvariantCultureIgnoreCase) Then
                     Me.InternalValues.Item(StringTable.DecodedText356()) = createdDate.ToString(cInfo.DateTimeFormat)
                   End If
 
@@ -1037,11 +1037,11 @@ Namespace App.SharePointFiles
                 ' written.
                 If _mappingItem.SchemaTitle = StringTable.DecodedText344() Then
                   Dim _lastModifiedDate As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
-                  Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LocaleId, False)
+                  Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LanguageId, False)
 
                   Me.mAttributes(_mappingItem.Name) = _lastModifiedDate.ToString(cInfo.DateTimeFormat)
                   If Not Me.InternalValues Is Nothing Then
-                    Me.InternalValues(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = _lastModifiedDate.ToString(cInfo.DateTimeFormat)
+                    Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = _lastModifiedDate.ToString(cInfo.DateTimeFormat)
                   End If
 
                 End If
@@ -1052,13 +1052,13 @@ Namespace App.SharePointFiles
 
                 If Not Me.InternalValues Is Nothing Then
 
-                  Me.InternalValues(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = strInternalValue
+                  Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = strInternalValue
 
-                  If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText386(), StringComparison.InvariantCultureIgnoreCase) Then
+                  If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText386(), StringComparison.InvariantCultureIgnoreCase) Then
                     Me.InternalValues(StringTable.DecodedText385()) = strInternalValue
                   End If
 
-                  If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText411(), StringComparison.InvariantCultureIgnoreCase) Then
+                  If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText411(), StringComparison.InvariantCultureIgnoreCase) Then
                     Me.InternalValues(StringTable.DecodedText412()) = strInternalValue
                   End If
 
@@ -1069,7 +1069,7 @@ Namespace App.SharePointFiles
                 strInternalValue = Me.ConvertNumericToNames(strInternalValue)
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
                 If Not Me.InternalValues Is Nothing Then
-                  Me.InternalValues(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = strInternalValue
+                  Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = strInternalValue
                 End If
 
               Case StringTable.DecodedText345()
@@ -1078,9 +1078,9 @@ Namespace App.SharePointFiles
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
 
                 If Not Me.InternalValues Is Nothing Then
-                  Me.InternalValues(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = strInternalValue
+                  Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = strInternalValue
 
-                  If Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 And _mappingItem.Name.Equals(StringTable.DecodedText413(), StringComparison.InvariantCultureIgnoreCase) Then
+                  If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 And _mappingItem.Name.Equals(StringTable.DecodedText413(), StringComparison.InvariantCultureIgnoreCase) Then
                     Me.InternalValues(StringTable.DecodedText356()) = strInternalValue
                   End If
                 End If
@@ -1089,7 +1089,7 @@ Namespace App.SharePointFiles
                 strInternalValue = ListItemInfo.NormalizeChoices(strInternalValue)
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
                 If Not Me.InternalValues Is Nothing Then
-                  Me.InternalValues(Hashing.KeyHasher.GetKey(_mappingItem.Name)) = strInternalValue
+                  Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = strInternalValue
                 End If
 
               ' The displayed value goes into mAttributes. The raw value from the second attribute
@@ -1099,7 +1099,7 @@ Namespace App.SharePointFiles
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
                 If element.HasAttribute(rawName) Then
                   strInternalValue = element.Attributes(rawName).Value
-                  Me.mVerifiedData(Hashing.KeyHasher.GetKey(_mappingItem.RelationshipDeleteBehavior)) = strInternalValue
+                  Me.mVerifiedData(Hashing.KeyHasher.HashKey(_mappingItem.RelationshipDeleteBehavior)) = strInternalValue
                 End If
               ' The Title field is also copied to a second key in the verified table.
               Case Else
@@ -1190,7 +1190,7 @@ Namespace App.SharePointFiles
       ' suffix.
       If Not (_toLookup.Trim = String.Empty) Then
         ' Resolve By ID
-        Dim userName As String = Me.ListContext.Connection.LookupUser(_toLookup)
+        Dim userName As String = Me.ListContext.Connection.ResolveUserName(_toLookup)
         If Not userName Is Nothing _
           AndAlso userName <> String.Empty Then
           _individual = userName
@@ -1218,7 +1218,7 @@ Namespace App.SharePointFiles
         ' Resolve try to parse as ID, if it is not a number that means it is a string
         If Integer.TryParse(strItem, iParse) Then
           ' is an integer
-          userName = Me.ListContext.Connection.LookupUser(CStr(iParse))
+          userName = Me.ListContext.Connection.ResolveUserName(CStr(iParse))
           If Not userName Is Nothing _
             AndAlso userName <> String.Empty Then
             returnString += userName + StringTable.DecodedText341()
@@ -1354,7 +1354,7 @@ Namespace App.SharePointFiles
     End Property
 
     Public Sub VerifyStatus() Implements SharePointSync.IStatusResettable.VerifyStatus
-      If Me.Connection.VersionInfo.Family = SPVersionFamily.SharePoint2003 Then
+      If Me.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003 Then
         ' For SharePoint2003 there is no server verification: the item counts as verified once
         ' fields were collected and the id is not 0. If this condition fails, the flag keeps its
         ' previous value.
@@ -1407,8 +1407,8 @@ Namespace App.SharePointFiles
     Private Function ToListRelative(ByVal s As String) As String
       Dim result As String = s
       ' The list URL is stripped case-insensitively, then one leading separator.
-      If s.StartsWith(ListContext.ListUrl, StringComparison.InvariantCultureIgnoreCase) Then
-        result = s.Substring(Me.mParentLibrary.ListUrl.Length)
+      If s.StartsWith(ListContext.ServerRelativeUrl, StringComparison.InvariantCultureIgnoreCase) Then
+        result = s.Substring(Me.mParentLibrary.ServerRelativeUrl.Length)
       End If
       If result.StartsWith(StringTable.PathSeparator()) Then
         result = result.Substring(1)
@@ -1478,7 +1478,7 @@ Namespace App.SharePointFiles
 
       Public ReadOnly Property Url() As String Implements SharePointSync.ICollectTarget.Url
         Get
-          Return Me.mParentItem.ListContext.Connection.SiteUrl
+          Return Me.mParentItem.ListContext.Connection.WebUrl
         End Get
       End Property
 

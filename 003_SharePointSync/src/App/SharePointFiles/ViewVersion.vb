@@ -301,7 +301,7 @@ Partial Public Class ViewInfo
 				' Loads from the server only while _query is Nothing, and needs Owner and its
 				' Context to be set. If the loaded details still leave it Nothing, every read
 				' calls the server again.
-				Dim element As XmlElement = CType(Me.Owner.Context.Server.ViewObject.GetView(Me.Owner.Context.SiteUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
+				Dim element As XmlElement = CType(Me.Owner.Connection.RequestManager.RequestCollector.GetView(Me.Owner.Connection.WebUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
 				Me.PopulateViewDetails(element)
 			End If
 			Return Me._query
@@ -314,7 +314,7 @@ Partial Public Class ViewInfo
 	Public ReadOnly Property Fields() As ViewFieldCollection
 		Get
 			If Me._ViewFields Is Nothing Then
-				Dim element As XmlElement = CType(Me.Owner.Context.Server.ViewObject.GetView(Me.Owner.Context.SiteUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
+				Dim element As XmlElement = CType(Me.Owner.Connection.RequestManager.RequestCollector.GetView(Me.Owner.Connection.WebUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
 				Me.PopulateViewDetails(element)
 			End If
 			Return Me._ViewFields
@@ -327,7 +327,7 @@ Partial Public Class ViewInfo
 	Public ReadOnly Property ViewXml() As String
 		Get
 			If Me._ViewXml Is Nothing Then
-				Dim element As XmlElement = CType(Me.Owner.Context.Server.ViewObject.GetView(Me.Owner.Context.SiteUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
+				Dim element As XmlElement = CType(Me.Owner.Connection.RequestManager.RequestCollector.GetView(Me.Owner.Connection.WebUrl, Me.Owner.ListGuid, Me.Id), XmlElement)
 				Me.PopulateViewDetails(element)
 			End If
 			Return Me._ViewXml
@@ -408,7 +408,7 @@ Partial Public Class ViewInfo
 			' is logged and the server is left untouched. Errors thrown by SetView itself are not
 			' caught here and reach the caller.
 			If viewsuccess Then
-				Me._listinfo.Server.ViewObject.SetView(Me._listinfo.Context.SiteUrl, Me._listinfo.ListGuid.ToString(), Me.Id.ToString(), viewdescriptor)
+				Me._listinfo.Connection.RequestManager.RequestCollector.UpdateView(Me._listinfo.Connection.WebUrl, Me._listinfo.ListGuid.ToString(), Me.Id.ToString(), viewdescriptor)
 			End If
 		End Try
 	End Sub
@@ -419,7 +419,7 @@ End Class
 ''' </summary>
 Public Class ViewInfoCollection
 	Inherits CollectionBase
-	Implements ICollectTarget
+	Implements ICrawlSink
 
 	Private _Url As String
 	Private _ListGuid As System.Guid
@@ -452,7 +452,7 @@ Public Class ViewInfoCollection
 	''' Adds a view for each collected result.
 	''' </summary>
 	''' <param name="result">The collected result.</param>
-	Public Sub OnCollect(ByVal result As ResultBase) Implements ICollectTarget.OnCollect
+	Public Sub OnCollect(ByVal result As ResultBase) Implements ICrawlSink.OnCollect
 		Dim newView As ViewInfo = Nothing
 		Dim web As WebInfo
 		Dim listData As ListXml
@@ -485,7 +485,7 @@ Public Class ViewInfoCollection
 	''' <summary>
 	''' Gets the url of the list.
 	''' </summary>
-	Public ReadOnly Property Url() As String
+	Public ReadOnly Property Url() As String Implements ICrawlSink.Url
 		Get
 			Return _Url
 		End Get
@@ -653,7 +653,7 @@ Public Class ViewInfoCollection
 							' Requires the collection to be built with a ListContext. The query of
 							' each view is not sent. Only the element of the last created view is
 							' returned; with a Nothing or empty list the result is Nothing.
-							retresult = Me._listobject.Server.ViewObject.CreateView(Me._listobject.Context.SiteUrl, Me._listobject.ListGuid.ToString(), view.Name, viewdescriptor)
+							retresult = Me._listobject.Connection.RequestManager.RequestCollector.AddView(Me._listobject.Connection.WebUrl, Me._listobject.ListGuid.ToString(), view.Name, viewdescriptor)
 						End If
 					End Try
 				Next view
@@ -688,13 +688,13 @@ Public Class ViewInfoCollection
 			_tempdescriptor.Type = view.Type
 			' Unlike CreateViews and UpdateRemote, the query of the source view is also sent.
 			' Reading Query may call the server to load the view details.
-			_tempdescriptor.Query = view.Query.QueryExpression
+			_tempdescriptor.Query = view.Query.Query
 		Catch ex As Exception
 			_viewsuccess = False
 			LogHost.LoggerProvider.GetInstance().WriteToLog(StringTable.ViewCollectionSource(), StringTable.CreateViewFailed(), ex.Message)
 		Finally
 			If _viewsuccess Then
-				_viewresult = Me._listobject.Server.ViewObject.CreateView(_listobject.Context.SiteUrl, _listobject.ListGuid.ToString(), view.Name, _tempdescriptor)
+				_viewresult = Me._listobject.Connection.RequestManager.RequestCollector.AddView(_listobject.Connection.WebUrl, _listobject.ListGuid.ToString(), view.Name, _tempdescriptor)
 			End If
 		End Try
 		Return _viewresult

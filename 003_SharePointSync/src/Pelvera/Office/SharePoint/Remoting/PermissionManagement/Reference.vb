@@ -381,3 +381,14 @@ Namespace Pelvera.Office.SharePoint.Remoting.PermissionManagement
     End Class
 
 End Namespace
+
+Namespace Pelvera.Office.SharePoint.Remoting.PermissionManagement
+
+    Public Delegate Sub GetPermissionCollectionCompletedEventHandler(ByVal sender As Object, ByVal e As GetPermissionCollectionCompletedEventArgs)
+    Public Delegate Sub AddPermissionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    Public Delegate Sub AddPermissionCollectionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    Public Delegate Sub UpdatePermissionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    Public Delegate Sub RemovePermissionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    Public Delegate Sub RemovePermissionCollectionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+
+End Namespace

@@ -61,7 +61,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
 
     <Serializable(), _
     XmlType("Results")> _
-    Public Class ListResultSchema1
+    Public Class ListResultSchema
         ''' <summary>
         ''' The three lists start empty rather than Nothing, so callers can Add without a check.
         ''' Each is written as NewFields, UpdateFields or DeleteFields, with one Method child per
@@ -94,7 +94,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
         ''' serialized.
         ''' </summary>
         <XmlElement("Results")> _
-        Public Results As New ListResultSchema1
+        Public Results As New ListResultSchema
     End Class
 
     Public Class ListPropertiesSchema1

@@ -1,0 +1,200 @@
+Imports SharePointSync
+
+Namespace App.SharePointFiles
+
+    ''' <summary>
+    ''' The versions of one document, each as a DocumentInfo, and the values read from them by the
+    ''' Collect... calls (under the name of what each call reads).
+    ''' </summary>
+    Public Class FileVersionCollector
+        Inherits CollectRequest
+        Implements IDisposable
+
+        Private ReadOnly _owner As ListItemInfo
+        Private ReadOnly _versions As New List(Of DocumentInfo)()
+        Private ReadOnly _values As New Dictionary(Of String, List(Of Object))()
+
+        Public Sub New(ByVal owner As ListItemInfo)
+            _owner = owner
+        End Sub
+
+#Region " Request "
+        Public Overrides ReadOnly Property Url() As String
+            Get
+                Return _owner.Site.WebUrl
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property RelativeUrl() As String
+            Get
+                Return _owner.ItemPath
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ServerRelativeUrl() As String
+            Get
+                Return _owner.List.ServerRelativeUrl
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ListGuid() As Guid
+            Get
+                Return _owner.List.ListGuid
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ItemID() As Integer
+            Get
+                Return _owner.Id
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property FolderUrl() As String
+            Get
+                Return _owner.Folder.FullPath
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ListTemplate() As Integer
+            Get
+                Return _owner.List.ServerTemplate
+            End Get
+        End Property
+
+        Public Overrides Sub OnCollect(ByVal result As ResultBase)
+            Dim version As PropertyMapXml = CType(result, PropertyMapXml)
+            _versions.Add(New DocumentInfo(version.Element, version.Properties, _owner))
+        End Sub
+#End Region
+
+#Region " Versions "
+        Public ReadOnly Property Count() As Integer
+            Get
+                Return _versions.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As DocumentInfo
+            Get
+                Return _versions(index)
+            End Get
+        End Property
+
+        ''' <summary>The values one Collect... call read, one per version, in version order.</summary>
+        Public ReadOnly Property Values(ByVal name As String) As List(Of Object)
+            Get
+                Dim result As List(Of Object) = Nothing
+                _values.TryGetValue(name, result)
+                Return result
+            End Get
+        End Property
+
+        Private Sub CollectValues(ByVal name As String, ByVal reader As Func(Of DocumentInfo, Object))
+            Dim result As New List(Of Object)()
+            For Each version As DocumentInfo In _versions
+                result.Add(reader(version))
+            Next
+            _values(name) = result
+        End Sub
+
+        Public Sub CollectVersionRelativeUrl()
+            CollectValues("RelativeUrl", Function(v) v.Path)
+        End Sub
+
+        Public Sub CollectVersionLabel()
+            CollectValues("Label", Function(v) v.Label)
+        End Sub
+
+        Public Sub CollectVersionCheckinComment()
+            CollectValues("CheckinComment", Function(v) v.Title)
+        End Sub
+
+        Public Sub CollectVersionSize()
+            CollectValues("Size", Function(v) v.Size)
+        End Sub
+
+        Public Sub CollectVersionModified()
+            CollectValues("Modified", Function(v) v.Modified)
+        End Sub
+
+        Public Sub CollectCheckinType()
+            CollectValues("CheckinType", Function(v) v.FileVersion)
+        End Sub
+
+        ''' <summary>A list item's versions have no file of their own: the item URL stands for each.</summary>
+        Public Sub CollectVersionRelativeUrl_2010ListItem()
+            CollectValues("RelativeUrl", Function(v) v.Url)
+        End Sub
+
+        Public Sub CollectVersionLabel_2010ListItem()
+            CollectValues("Label", Function(v) v.Name)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            For Each version As DocumentInfo In _versions
+                version.Dispose()
+            Next
+            _versions.Clear()
+            _values.Clear()
+        End Sub
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' The attachment URLs of one list item.
+    ''' </summary>
+    Public Class AttachmentCollector
+        Inherits ListAttachmentRequest
+
+        Private ReadOnly _owner As RemoteListItem
+        Private ReadOnly _urls As New List(Of String)()
+
+        Public Sub New(ByVal owner As RemoteListItem)
+            _owner = owner
+        End Sub
+
+        Public Overrides ReadOnly Property Url() As String
+            Get
+                Return _owner.Connection.WebUrl
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ListGuid() As String
+            Get
+                Return _owner.ListContext.ListGuid.ToString()
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ListItemID() As Integer
+            Get
+                Return _owner.ListId
+            End Get
+        End Property
+
+        Public Overrides Sub OnCollect(ByVal result As ResultBase)
+            _urls.Add(CType(result, TextResult).Text)
+        End Sub
+
+        Public ReadOnly Property Count() As Integer
+            Get
+                Return _urls.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As String
+            Get
+                Return _urls(index)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>The files kept for a folder item. Nothing fills it yet; RemoteListItem only releases it.</summary>
+    Public Class ItemCache
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+End Namespace

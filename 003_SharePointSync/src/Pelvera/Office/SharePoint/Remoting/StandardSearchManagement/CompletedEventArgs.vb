@@ -1,0 +1,11 @@
+Imports System.Xml
+
+Namespace Pelvera.Office.SharePoint.Remoting.StandardSearchManagement
+
+    Public Class QueryCompletedEventArgs : Inherits ResultCompletedEventArgs(Of String)
+        Friend Sub New(ByVal results() As Object, ByVal exception As Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(results, exception, cancelled, userState)
+        End Sub
+    End Class
+
+End Namespace

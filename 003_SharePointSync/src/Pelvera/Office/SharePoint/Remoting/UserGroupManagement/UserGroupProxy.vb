@@ -1,0 +1,24 @@
+Imports System.ComponentModel
+Imports System.Web.Services
+Imports System.Web.Services.Protocols
+Imports System.Xml
+Imports System.Xml.Serialization
+
+Namespace Pelvera.Office.SharePoint.Remoting.UserGroupManagement
+
+    ''' <summary>
+    ''' SOAP proxy of the UserGroup web service, with the operations this library calls. The URL starts
+    ''' from its setting; callers point it at a web with SharePointRequestClient.BuildManagementUrl.
+    ''' </summary>
+    <WebServiceBinding(Name:="UserGroupSoap", [Namespace]:="http://schemas.microsoft.com/sharepoint/soap/directory/")> _
+    Partial Public Class UserGroup
+        Inherits SoapHttpClientProtocol
+
+        Public Sub New()
+            MyBase.New()
+            Me.Url = Global.My.MySettings.Default.Pelvera_Office_SharePoint_Remoting_UserGroupManagement_UserGroup
+        End Sub
+
+    End Class
+
+End Namespace
