@@ -2,758 +2,758 @@
 ' their callers need; every other member returns its own name (see CONVENTIONS.md, Hidden strings).
 Namespace App.Embedded
     Partial Friend NotInheritable Class StringTable
-        Friend Shared Function ActionMethod() As String : Return "ActionMethod" : End Function
-        Friend Shared Function ActionTemplate() As String : Return "ActionTemplate" : End Function
-        Friend Shared Function ActivateEntryContext() As String : Return "ActivateEntryContext" : End Function
-        Friend Shared Function AlternateRetryMarker() As String : Return "AlternateRetryMarker" : End Function
-        Friend Shared Function AlternateStopMarker() As String : Return "AlternateStopMarker" : End Function
-        Friend Shared Function AttributeMarker() As String : Return "AttributeMarker" : End Function
-        Friend Shared Function BasePermissionsAttributeName() As String : Return "BasePermissionsAttributeName" : End Function
-        Friend Shared Function BaseViewIdAttribute() As String : Return "BaseViewIdAttribute" : End Function
-        Friend Shared Function BatchCountText() As String : Return "BatchCountText" : End Function
-        Friend Shared Function BooleanFieldsLogSource() As String : Return "BooleanFieldsLogSource" : End Function
-        Friend Shared Function BooleanTypeText() As String : Return "BooleanTypeText" : End Function
-        Friend Shared Function CancelMethodText() As String : Return "CancelMethodText" : End Function
-        Friend Shared Function CancelledMessage() As String : Return "CancelledMessage" : End Function
-        Friend Shared Function CheckInCommentFormat() As String : Return "CheckInCommentFormat" : End Function
-        Friend Shared Function CollectCancelledText() As String : Return "CollectCancelledText" : End Function
-        Friend Shared Function CollectErrorText() As String : Return "CollectErrorText" : End Function
-        Friend Shared Function CollectItemsErrorText() As String : Return "CollectItemsErrorText" : End Function
-        Friend Shared Function CollectListItemsFaultText() As String : Return "CollectListItemsFaultText" : End Function
-        Friend Shared Function CollectListItemsTitle() As String : Return "CollectListItemsTitle" : End Function
-        Friend Shared Function CollectSiteListItemsTitle() As String : Return "CollectSiteListItemsTitle" : End Function
-        Friend Shared Function CollectVersionXmlTitle() As String : Return "CollectVersionXmlTitle" : End Function
-        Friend Shared Function CollectVersionsTitle() As String : Return "CollectVersionsTitle" : End Function
-        Friend Shared Function CollectVersionsWithMetadataTitle() As String : Return "CollectVersionsWithMetadataTitle" : End Function
-        Friend Shared Function CollectWithoutMetadataTitle() As String : Return "CollectWithoutMetadataTitle" : End Function
-        Friend Shared Function CollectionCancelled() As String : Return "CollectionCancelled" : End Function
-        Friend Shared Function CollectorCategoryText() As String : Return "CollectorCategoryText" : End Function
-        Friend Shared Function CommandDocumentXml() As String : Return "CommandDocumentXml" : End Function
-        Friend Shared Function CommandMethod() As String : Return "CommandMethod" : End Function
-        Friend Shared Function CommandParamName() As String : Return "CommandParamName" : End Function
-        Friend Shared Function CommandParamValue() As String : Return "CommandParamValue" : End Function
-        Friend Shared Function CommandTemplate() As String : Return "CommandTemplate" : End Function
-        Friend Shared Function ContentClassMarker() As String : Return "ContentClassMarker" : End Function
-        Friend Shared Function ContextParamPrefix() As String : Return "ContextParamPrefix" : End Function
-        Friend Shared Function CountSuffixText() As String : Return "CountSuffixText" : End Function
-        Friend Shared Function CreateRequestLogSource() As String : Return "CreateRequestLogSource" : End Function
-        Friend Shared Function CreateViewFailed() As String : Return "CreateViewFailed" : End Function
-        Friend Shared Function CreateViewsFailed() As String : Return "CreateViewsFailed" : End Function
-        Friend Shared Function CreatedAttribute() As String : Return "CreatedAttribute" : End Function
-        Friend Shared Function CreatedDateError() As String : Return "CreatedDateError" : End Function
-        Friend Shared Function CreatedKey() As String : Return "CreatedKey" : End Function
-        Friend Shared Function CreatedSplitError() As String : Return "CreatedSplitError" : End Function
-        Friend Shared Function CustomNodeText() As String : Return "CustomNodeText" : End Function
-        Friend Shared Function DataSetName() As String : Return "DataSetName" : End Function
-        Friend Shared Function DecodeText10064x36() As String : Return "DecodeText10064x36" : End Function
-        Friend Shared Function DecodeText10298x46() As String : Return "DecodeText10298x46" : End Function
-        Friend Shared Function DecodeText1032x6() As String : Return "DecodeText1032x6" : End Function
-        Friend Shared Function DecodeText1032x78() As String : Return "DecodeText1032x78" : End Function
-        Friend Shared Function DecodeText10508x2() As String : Return "DecodeText10508x2" : End Function
-        Friend Shared Function DecodeText10536x58() As String : Return "DecodeText10536x58" : End Function
-        Friend Shared Function DecodeText10662x36() As String : Return "DecodeText10662x36" : End Function
-        Friend Shared Function DecodeText10698x14() As String : Return "DecodeText10698x14" : End Function
-        Friend Shared Function DecodeText10822x48() As String : Return "DecodeText10822x48" : End Function
-        Friend Shared Function DecodeText10x2() As String : Return "DecodeText10x2" : End Function
-        Friend Shared Function DecodeText11000x54() As String : Return "DecodeText11000x54" : End Function
-        Friend Shared Function DecodeText11176x24() As String : Return "DecodeText11176x24" : End Function
-        Friend Shared Function DecodeText11396x42() As String : Return "DecodeText11396x42" : End Function
-        Friend Shared Function DecodeText1144x68() As String : Return "DecodeText1144x68" : End Function
-        Friend Shared Function DecodeText11518x12() As String : Return "DecodeText11518x12" : End Function
-        Friend Shared Function DecodeText11798x104() As String : Return "DecodeText11798x104" : End Function
-        Friend Shared Function DecodeText11798x16() As String : Return "DecodeText11798x16" : End Function
-        Friend Shared Function DecodeText11798x54() As String : Return "DecodeText11798x54" : End Function
-        Friend Shared Function DecodeText11818x34() As String : Return "DecodeText11818x34" : End Function
-        Friend Shared Function DecodeText12008x40() As String : Return "DecodeText12008x40" : End Function
-        Friend Shared Function DecodeText12238x16() As String : Return "DecodeText12238x16" : End Function
-        Friend Shared Function DecodeText12310x36() As String : Return "DecodeText12310x36" : End Function
-        Friend Shared Function DecodeText1268x80() As String : Return "DecodeText1268x80" : End Function
-        Friend Shared Function DecodeText13166x66() As String : Return "DecodeText13166x66" : End Function
-        Friend Shared Function DecodeText13528x4() As String : Return "DecodeText13528x4" : End Function
-        Friend Shared Function DecodeText13632x56() As String : Return "DecodeText13632x56" : End Function
-        Friend Shared Function DecodeText13688x22() As String : Return "DecodeText13688x22" : End Function
-        Friend Shared Function DecodeText14082x34() As String : Return "DecodeText14082x34" : End Function
-        Friend Shared Function DecodeText14280x8() As String : Return "DecodeText14280x8" : End Function
-        Friend Shared Function DecodeText14358x34() As String : Return "DecodeText14358x34" : End Function
-        Friend Shared Function DecodeText14520x28() As String : Return "DecodeText14520x28" : End Function
-        Friend Shared Function DecodeText14966x38() As String : Return "DecodeText14966x38" : End Function
-        Friend Shared Function DecodeText14966x58() As String : Return "DecodeText14966x58" : End Function
-        Friend Shared Function DecodeText14x2() As String : Return "DecodeText14x2" : End Function
-        Friend Shared Function DecodeText15106x6() As String : Return "DecodeText15106x6" : End Function
-        Friend Shared Function DecodeText1510x44() As String : Return "DecodeText1510x44" : End Function
-        Friend Shared Function DecodeText15174x2() As String : Return "DecodeText15174x2" : End Function
-        Friend Shared Function DecodeText15432x64() As String : Return "DecodeText15432x64" : End Function
-        Friend Shared Function DecodeText1554x10() As String : Return "DecodeText1554x10" : End Function
-        Friend Shared Function DecodeText15856x34() As String : Return "DecodeText15856x34" : End Function
-        Friend Shared Function DecodeText1622x8() As String : Return "DecodeText1622x8" : End Function
-        Friend Shared Function DecodeText16378x44() As String : Return "DecodeText16378x44" : End Function
-        Friend Shared Function DecodeText16684x52() As String : Return "DecodeText16684x52" : End Function
-        Friend Shared Function DecodeText16934x112() As String : Return "DecodeText16934x112" : End Function
-        Friend Shared Function DecodeText16934x190() As String : Return "DecodeText16934x190" : End Function
-        Friend Shared Function DecodeText17046x78() As String : Return "DecodeText17046x78" : End Function
-        Friend Shared Function DecodeText1730x150() As String : Return "DecodeText1730x150" : End Function
-        Friend Shared Function DecodeText17566x156() As String : Return "DecodeText17566x156" : End Function
-        Friend Shared Function DecodeText17866x36() As String : Return "DecodeText17866x36" : End Function
-        Friend Shared Function DecodeText18534x72() As String : Return "DecodeText18534x72" : End Function
-        Friend Shared Function DecodeText190x2() As String : Return "DecodeText190x2" : End Function
-        Friend Shared Function DecodeText19172x148() As String : Return "DecodeText19172x148" : End Function
-        Friend Shared Function DecodeText19372x46() As String : Return "DecodeText19372x46" : End Function
-        Friend Shared Function DecodeText20514x26() As String : Return "DecodeText20514x26" : End Function
-        Friend Shared Function DecodeText20986x130() As String : Return "DecodeText20986x130" : End Function
-        Friend Shared Function DecodeText21258x6() As String : Return "DecodeText21258x6" : End Function
-        Friend Shared Function DecodeText21320x20() As String : Return "DecodeText21320x20" : End Function
-        Friend Shared Function DecodeText21440x28() As String : Return "DecodeText21440x28" : End Function
-        Friend Shared Function DecodeText22308x8() As String : Return "DecodeText22308x8" : End Function
-        Friend Shared Function DecodeText22534x24() As String : Return "DecodeText22534x24" : End Function
-        Friend Shared Function DecodeText22534x46() As String : Return "DecodeText22534x46" : End Function
-        Friend Shared Function DecodeText22958x26() As String : Return "DecodeText22958x26" : End Function
-        Friend Shared Function DecodeText22958x28() As String : Return "DecodeText22958x28" : End Function
-        Friend Shared Function DecodeText23764x62() As String : Return "DecodeText23764x62" : End Function
-        Friend Shared Function DecodeText23826x30() As String : Return "DecodeText23826x30" : End Function
-        Friend Shared Function DecodeText23856x30() As String : Return "DecodeText23856x30" : End Function
-        Friend Shared Function DecodeText2392x20() As String : Return "DecodeText2392x20" : End Function
-        Friend Shared Function DecodeText2396x10() As String : Return "DecodeText2396x10" : End Function
-        Friend Shared Function DecodeText2412x4() As String : Return "DecodeText2412x4" : End Function
-        Friend Shared Function DecodeText2416x18() As String : Return "DecodeText2416x18" : End Function
-        Friend Shared Function DecodeText24696x28() As String : Return "DecodeText24696x28" : End Function
-        Friend Shared Function DecodeText24778x56() As String : Return "DecodeText24778x56" : End Function
-        Friend Shared Function DecodeText24934x246() As String : Return "DecodeText24934x246" : End Function
-        Friend Shared Function DecodeText25358x6() As String : Return "DecodeText25358x6" : End Function
-        Friend Shared Function DecodeText2584x72() As String : Return "DecodeText2584x72" : End Function
-        Friend Shared Function DecodeText26002x12() As String : Return "DecodeText26002x12" : End Function
-        Friend Shared Function DecodeText26286x52() As String : Return "DecodeText26286x52" : End Function
-        Friend Shared Function DecodeText26724x70() As String : Return "DecodeText26724x70" : End Function
-        Friend Shared Function DecodeText26726x42() As String : Return "DecodeText26726x42" : End Function
-        Friend Shared Function DecodeText26964x296() As String : Return "DecodeText26964x296" : End Function
-        Friend Shared Function DecodeText27352x94() As String : Return "DecodeText27352x94" : End Function
-        Friend Shared Function DecodeText27736x22() As String : Return "DecodeText27736x22" : End Function
-        Friend Shared Function DecodeText27754x4() As String : Return "DecodeText27754x4" : End Function
-        Friend Shared Function DecodeText27884x22() As String : Return "DecodeText27884x22" : End Function
-        Friend Shared Function DecodeText28216x20() As String : Return "DecodeText28216x20" : End Function
-        Friend Shared Function DecodeText28280x284() As String : Return "DecodeText28280x284" : End Function
-        Friend Shared Function DecodeText28564x172() As String : Return "DecodeText28564x172" : End Function
-        Friend Shared Function DecodeText28950x20() As String : Return "DecodeText28950x20" : End Function
-        Friend Shared Function DecodeText29006x30() As String : Return "DecodeText29006x30" : End Function
-        Friend Shared Function DecodeText29036x6() As String : Return "DecodeText29036x6" : End Function
-        Friend Shared Function DecodeText29238x44() As String : Return "DecodeText29238x44" : End Function
-        Friend Shared Function DecodeText2926x74() As String : Return "DecodeText2926x74" : End Function
-        Friend Shared Function DecodeText29380x62() As String : Return "DecodeText29380x62" : End Function
-        Friend Shared Function DecodeText29572x16() As String : Return "DecodeText29572x16" : End Function
-        Friend Shared Function DecodeText29812x32() As String : Return "DecodeText29812x32" : End Function
-        Friend Shared Function DecodeText30378x28() As String : Return "DecodeText30378x28" : End Function
-        Friend Shared Function DecodeText30488x16() As String : Return "DecodeText30488x16" : End Function
-        Friend Shared Function DecodeText30796x72() As String : Return "DecodeText30796x72" : End Function
-        Friend Shared Function DecodeText30940x40() As String : Return "DecodeText30940x40" : End Function
-        Friend Shared Function DecodeText30980x16() As String : Return "DecodeText30980x16" : End Function
-        Friend Shared Function DecodeText31788x38() As String : Return "DecodeText31788x38" : End Function
-        Friend Shared Function DecodeText32122x186() As String : Return "DecodeText32122x186" : End Function
-        Friend Shared Function DecodeText32440x26() As String : Return "DecodeText32440x26" : End Function
-        Friend Shared Function DecodeText32512x92() As String : Return "DecodeText32512x92" : End Function
-        Friend Shared Function DecodeText32604x38() As String : Return "DecodeText32604x38" : End Function
-        Friend Shared Function DecodeText32682x206() As String : Return "DecodeText32682x206" : End Function
-        Friend Shared Function DecodeText33118x10() As String : Return "DecodeText33118x10" : End Function
-        Friend Shared Function DecodeText3312x4() As String : Return "DecodeText3312x4" : End Function
-        Friend Shared Function DecodeText33206x58() As String : Return "DecodeText33206x58" : End Function
-        Friend Shared Function DecodeText33386x26() As String : Return "DecodeText33386x26" : End Function
-        Friend Shared Function DecodeText3368x54() As String : Return "DecodeText3368x54" : End Function
-        Friend Shared Function DecodeText33840x16() As String : Return "DecodeText33840x16" : End Function
-        Friend Shared Function DecodeText34198x30() As String : Return "DecodeText34198x30" : End Function
-        Friend Shared Function DecodeText34216x12() As String : Return "DecodeText34216x12" : End Function
-        Friend Shared Function DecodeText3422x26() As String : Return "DecodeText3422x26" : End Function
-        Friend Shared Function DecodeText3522x72() As String : Return "DecodeText3522x72" : End Function
-        Friend Shared Function DecodeText35232x32() As String : Return "DecodeText35232x32" : End Function
-        Friend Shared Function DecodeText35400x28() As String : Return "DecodeText35400x28" : End Function
-        Friend Shared Function DecodeText35480x34() As String : Return "DecodeText35480x34" : End Function
-        Friend Shared Function DecodeText35588x40() As String : Return "DecodeText35588x40" : End Function
-        Friend Shared Function DecodeText35630x14() As String : Return "DecodeText35630x14" : End Function
-        Friend Shared Function DecodeText35682x82() As String : Return "DecodeText35682x82" : End Function
-        Friend Shared Function DecodeText3596x22() As String : Return "DecodeText3596x22" : End Function
-        Friend Shared Function DecodeText36014x16() As String : Return "DecodeText36014x16" : End Function
-        Friend Shared Function DecodeText36188x96() As String : Return "DecodeText36188x96" : End Function
-        Friend Shared Function DecodeText36672x18() As String : Return "DecodeText36672x18" : End Function
-        Friend Shared Function DecodeText3668x46() As String : Return "DecodeText3668x46" : End Function
-        Friend Shared Function DecodeText3668x8() As String : Return "DecodeText3668x8" : End Function
-        Friend Shared Function DecodeText36782x32() As String : Return "DecodeText36782x32" : End Function
-        Friend Shared Function DecodeText36936x210() As String : Return "DecodeText36936x210" : End Function
-        Friend Shared Function DecodeText3702x8() As String : Return "DecodeText3702x8" : End Function
-        Friend Shared Function DecodeText37430x26() As String : Return "DecodeText37430x26" : End Function
-        Friend Shared Function DecodeText37846x128() As String : Return "DecodeText37846x128" : End Function
-        Friend Shared Function DecodeText38354x76() As String : Return "DecodeText38354x76" : End Function
-        Friend Shared Function DecodeText38430x74() As String : Return "DecodeText38430x74" : End Function
-        Friend Shared Function DecodeText38756x20() As String : Return "DecodeText38756x20" : End Function
-        Friend Shared Function DecodeText38846x32() As String : Return "DecodeText38846x32" : End Function
-        Friend Shared Function DecodeText39454x22() As String : Return "DecodeText39454x22" : End Function
-        Friend Shared Function DecodeText39502x22() As String : Return "DecodeText39502x22" : End Function
-        Friend Shared Function DecodeText39524x176() As String : Return "DecodeText39524x176" : End Function
-        Friend Shared Function DecodeText39700x42() As String : Return "DecodeText39700x42" : End Function
-        Friend Shared Function DecodeText40318x32() As String : Return "DecodeText40318x32" : End Function
-        Friend Shared Function DecodeText40434x42() As String : Return "DecodeText40434x42" : End Function
-        Friend Shared Function DecodeText40860x30() As String : Return "DecodeText40860x30" : End Function
-        Friend Shared Function DecodeText41338x50() As String : Return "DecodeText41338x50" : End Function
-        Friend Shared Function DecodeText4136x12() As String : Return "DecodeText4136x12" : End Function
-        Friend Shared Function DecodeText41668x22() As String : Return "DecodeText41668x22" : End Function
-        Friend Shared Function DecodeText42410x6() As String : Return "DecodeText42410x6" : End Function
-        Friend Shared Function DecodeText42508x32() As String : Return "DecodeText42508x32" : End Function
-        Friend Shared Function DecodeText42960x26() As String : Return "DecodeText42960x26" : End Function
-        Friend Shared Function DecodeText43070x38() As String : Return "DecodeText43070x38" : End Function
-        Friend Shared Function DecodeText4336x36() As String : Return "DecodeText4336x36" : End Function
-        Friend Shared Function DecodeText43512x128() As String : Return "DecodeText43512x128" : End Function
-        Friend Shared Function DecodeText43692x26() As String : Return "DecodeText43692x26" : End Function
-        Friend Shared Function DecodeText43786x16() As String : Return "DecodeText43786x16" : End Function
-        Friend Shared Function DecodeText43786x6() As String : Return "DecodeText43786x6" : End Function
-        Friend Shared Function DecodeText43846x74() As String : Return "DecodeText43846x74" : End Function
-        Friend Shared Function DecodeText43920x8() As String : Return "DecodeText43920x8" : End Function
-        Friend Shared Function DecodeText44184x34() As String : Return "DecodeText44184x34" : End Function
-        Friend Shared Function DecodeText44494x32() As String : Return "DecodeText44494x32" : End Function
-        Friend Shared Function DecodeText44692x40() As String : Return "DecodeText44692x40" : End Function
-        Friend Shared Function DecodeText44760x32() As String : Return "DecodeText44760x32" : End Function
-        Friend Shared Function DecodeText44844x152() As String : Return "DecodeText44844x152" : End Function
-        Friend Shared Function DecodeText45340x10() As String : Return "DecodeText45340x10" : End Function
-        Friend Shared Function DecodeText45340x18() As String : Return "DecodeText45340x18" : End Function
-        Friend Shared Function DecodeText46006x86() As String : Return "DecodeText46006x86" : End Function
-        Friend Shared Function DecodeText46092x38() As String : Return "DecodeText46092x38" : End Function
-        Friend Shared Function DecodeText46178x20() As String : Return "DecodeText46178x20" : End Function
-        Friend Shared Function DecodeText46860x148() As String : Return "DecodeText46860x148" : End Function
-        Friend Shared Function DecodeText47070x44() As String : Return "DecodeText47070x44" : End Function
-        Friend Shared Function DecodeText47240x4() As String : Return "DecodeText47240x4" : End Function
-        Friend Shared Function DecodeText47240x6() As String : Return "DecodeText47240x6" : End Function
-        Friend Shared Function DecodeText47650x78() As String : Return "DecodeText47650x78" : End Function
-        Friend Shared Function DecodeText4822x14() As String : Return "DecodeText4822x14" : End Function
-        Friend Shared Function DecodeText48500x36() As String : Return "DecodeText48500x36" : End Function
-        Friend Shared Function DecodeText48724x62() As String : Return "DecodeText48724x62" : End Function
-        Friend Shared Function DecodeText49300x60() As String : Return "DecodeText49300x60" : End Function
-        Friend Shared Function DecodeText49360x36() As String : Return "DecodeText49360x36" : End Function
-        Friend Shared Function DecodeText4984x24() As String : Return "DecodeText4984x24" : End Function
-        Friend Shared Function DecodeText5142x14() As String : Return "DecodeText5142x14" : End Function
-        Friend Shared Function DecodeText52x4() As String : Return "DecodeText52x4" : End Function
-        Friend Shared Function DecodeText5412x10() As String : Return "DecodeText5412x10" : End Function
-        Friend Shared Function DecodeText5422x84() As String : Return "DecodeText5422x84" : End Function
-        Friend Shared Function DecodeText54x2() As String : Return "DecodeText54x2" : End Function
-        Friend Shared Function DecodeText5876x20() As String : Return "DecodeText5876x20" : End Function
-        Friend Shared Function DecodeText604x8() As String : Return "DecodeText604x8" : End Function
-        Friend Shared Function DecodeText612x8() As String : Return "DecodeText612x8" : End Function
-        Friend Shared Function DecodeText6348x66() As String : Return "DecodeText6348x66" : End Function
-        Friend Shared Function DecodeText6576x20() As String : Return "DecodeText6576x20" : End Function
-        Friend Shared Function DecodeText6644x6() As String : Return "DecodeText6644x6" : End Function
-        Friend Shared Function DecodeText6686x18() As String : Return "DecodeText6686x18" : End Function
-        Friend Shared Function DecodeText674x2() As String : Return "DecodeText674x2" : End Function
-        Friend Shared Function DecodeText682x24() As String : Return "DecodeText682x24" : End Function
-        Friend Shared Function DecodeText6940x16() As String : Return "DecodeText6940x16" : End Function
-        Friend Shared Function DecodeText6948x2() As String : Return "DecodeText6948x2" : End Function
-        Friend Shared Function DecodeText7064x12() As String : Return "DecodeText7064x12" : End Function
-        Friend Shared Function DecodeText706x2() As String : Return "DecodeText706x2" : End Function
-        Friend Shared Function DecodeText714x2() As String : Return "DecodeText714x2" : End Function
-        Friend Shared Function DecodeText7158x18() As String : Return "DecodeText7158x18" : End Function
-        Friend Shared Function DecodeText7332x78() As String : Return "DecodeText7332x78" : End Function
-        Friend Shared Function DecodeText740x2() As String : Return "DecodeText740x2" : End Function
-        Friend Shared Function DecodeText7528x30() As String : Return "DecodeText7528x30" : End Function
-        Friend Shared Function DecodeText7558x60() As String : Return "DecodeText7558x60" : End Function
-        Friend Shared Function DecodeText7674x20() As String : Return "DecodeText7674x20" : End Function
-        Friend Shared Function DecodeText7726x24() As String : Return "DecodeText7726x24" : End Function
-        Friend Shared Function DecodeText7920x14() As String : Return "DecodeText7920x14" : End Function
-        Friend Shared Function DecodeText7966x20() As String : Return "DecodeText7966x20" : End Function
-        Friend Shared Function DecodeText8484x38() As String : Return "DecodeText8484x38" : End Function
-        Friend Shared Function DecodeText8728x150() As String : Return "DecodeText8728x150" : End Function
-        Friend Shared Function DecodeText878x154() As String : Return "DecodeText878x154" : End Function
-        Friend Shared Function DecodeText878x4() As String : Return "DecodeText878x4" : End Function
-        Friend Shared Function DecodeText878x8() As String : Return "DecodeText878x8" : End Function
-        Friend Shared Function DecodeText9136x52() As String : Return "DecodeText9136x52" : End Function
-        Friend Shared Function DecodeText9316x40() As String : Return "DecodeText9316x40" : End Function
-        Friend Shared Function DecodeText9560x22() As String : Return "DecodeText9560x22" : End Function
-        Friend Shared Function DecodeText9568x14() As String : Return "DecodeText9568x14" : End Function
-        Friend Shared Function DecodeText9672x32() As String : Return "DecodeText9672x32" : End Function
-        Friend Shared Function DecodeText9760x78() As String : Return "DecodeText9760x78" : End Function
-        Friend Shared Function DecodeText9858x40() As String : Return "DecodeText9858x40" : End Function
-        Friend Shared Function DecodeTextGroupMessage() As String : Return "DecodeTextGroupMessage" : End Function
-        Friend Shared Function DecodeTextIdAttribute() As String : Return "DecodeTextIdAttribute" : End Function
-        Friend Shared Function DecodeTextItemLabel() As String : Return "DecodeTextItemLabel" : End Function
-        Friend Shared Function DecodeTextNameAttribute() As String : Return "DecodeTextNameAttribute" : End Function
-        Friend Shared Function DecodeTextRootLogSource() As String : Return "DecodeTextRootLogSource" : End Function
-        Friend Shared Function DecodedText001() As String : Return "DecodedText001" : End Function
-        Friend Shared Function DecodedText014() As String : Return "DecodedText014" : End Function
-        Friend Shared Function DecodedText015() As String : Return "DecodedText015" : End Function
-        Friend Shared Function DecodedText016() As String : Return "DecodedText016" : End Function
-        Friend Shared Function DecodedText017() As String : Return "DecodedText017" : End Function
-        Friend Shared Function DecodedText018() As String : Return "DecodedText018" : End Function
-        Friend Shared Function DecodedText019() As String : Return "DecodedText019" : End Function
-        Friend Shared Function DecodedText020() As String : Return "DecodedText020" : End Function
-        Friend Shared Function DecodedText258() As String : Return "DecodedText258" : End Function
-        Friend Shared Function DecodedText334() As String : Return "DecodedText334" : End Function
-        Friend Shared Function DecodedText338() As String : Return "DecodedText338" : End Function
-        Friend Shared Function DecodedText341() As String : Return "DecodedText341" : End Function
-        Friend Shared Function DecodedText342() As String : Return "DecodedText342" : End Function
-        Friend Shared Function DecodedText343() As String : Return "DecodedText343" : End Function
-        Friend Shared Function DecodedText344() As String : Return "DecodedText344" : End Function
-        Friend Shared Function DecodedText345() As String : Return "DecodedText345" : End Function
-        Friend Shared Function DecodedText346() As String : Return "DecodedText346" : End Function
-        Friend Shared Function DecodedText347() As String : Return "DecodedText347" : End Function
-        Friend Shared Function DecodedText353() As String : Return "DecodedText353" : End Function
-        Friend Shared Function DecodedText356() As String : Return "DecodedText356" : End Function
-        Friend Shared Function DecodedText359() As String : Return "DecodedText359" : End Function
-        Friend Shared Function DecodedText370() As String : Return "DecodedText370" : End Function
-        Friend Shared Function DecodedText371() As String : Return "DecodedText371" : End Function
-        Friend Shared Function DecodedText372() As String : Return "DecodedText372" : End Function
-        Friend Shared Function DecodedText374() As String : Return "DecodedText374" : End Function
-        Friend Shared Function DecodedText375() As String : Return "DecodedText375" : End Function
-        Friend Shared Function DecodedText376() As String : Return "DecodedText376" : End Function
-        Friend Shared Function DecodedText377() As String : Return "DecodedText377" : End Function
-        Friend Shared Function DecodedText378() As String : Return "DecodedText378" : End Function
-        Friend Shared Function DecodedText379() As String : Return "DecodedText379" : End Function
-        Friend Shared Function DecodedText380() As String : Return "DecodedText380" : End Function
-        Friend Shared Function DecodedText381() As String : Return "DecodedText381" : End Function
-        Friend Shared Function DecodedText382() As String : Return "DecodedText382" : End Function
-        Friend Shared Function DecodedText383() As String : Return "DecodedText383" : End Function
-        Friend Shared Function DecodedText384() As String : Return "DecodedText384" : End Function
-        Friend Shared Function DecodedText385() As String : Return "DecodedText385" : End Function
-        Friend Shared Function DecodedText386() As String : Return "DecodedText386" : End Function
-        Friend Shared Function DecodedText388() As String : Return "DecodedText388" : End Function
-        Friend Shared Function DecodedText389() As String : Return "DecodedText389" : End Function
-        Friend Shared Function DecodedText390() As String : Return "DecodedText390" : End Function
-        Friend Shared Function DecodedText391() As String : Return "DecodedText391" : End Function
-        Friend Shared Function DecodedText392() As String : Return "DecodedText392" : End Function
-        Friend Shared Function DecodedText393() As String : Return "DecodedText393" : End Function
-        Friend Shared Function DecodedText394() As String : Return "DecodedText394" : End Function
-        Friend Shared Function DecodedText395() As String : Return "DecodedText395" : End Function
-        Friend Shared Function DecodedText396() As String : Return "DecodedText396" : End Function
-        Friend Shared Function DecodedText397() As String : Return "DecodedText397" : End Function
-        Friend Shared Function DecodedText398() As String : Return "DecodedText398" : End Function
-        Friend Shared Function DecodedText399() As String : Return "DecodedText399" : End Function
-        Friend Shared Function DecodedText400() As String : Return "DecodedText400" : End Function
-        Friend Shared Function DecodedText401() As String : Return "DecodedText401" : End Function
-        Friend Shared Function DecodedText402() As String : Return "DecodedText402" : End Function
-        Friend Shared Function DecodedText403() As String : Return "DecodedText403" : End Function
-        Friend Shared Function DecodedText404() As String : Return "DecodedText404" : End Function
-        Friend Shared Function DecodedText405() As String : Return "DecodedText405" : End Function
-        Friend Shared Function DecodedText406() As String : Return "DecodedText406" : End Function
-        Friend Shared Function DecodedText407() As String : Return "DecodedText407" : End Function
-        Friend Shared Function DecodedText408() As String : Return "DecodedText408" : End Function
-        Friend Shared Function DecodedText409() As String : Return "DecodedText409" : End Function
-        Friend Shared Function DecodedText410() As String : Return "DecodedText410" : End Function
-        Friend Shared Function DecodedText411() As String : Return "DecodedText411" : End Function
-        Friend Shared Function DecodedText412() As String : Return "DecodedText412" : End Function
-        Friend Shared Function DecodedText413() As String : Return "DecodedText413" : End Function
-        Friend Shared Function DecodedText414() As String : Return "DecodedText414" : End Function
-        Friend Shared Function DecodedText415() As String : Return "DecodedText415" : End Function
-        Friend Shared Function DecodedText416() As String : Return "DecodedText416" : End Function
-        Friend Shared Function DecodedText417() As String : Return "DecodedText417" : End Function
-        Friend Shared Function DecodedText418() As String : Return "DecodedText418" : End Function
-        Friend Shared Function DecodedText419() As String : Return "DecodedText419" : End Function
-        Friend Shared Function DecodedText420() As String : Return "DecodedText420" : End Function
-        Friend Shared Function DecodedText421() As String : Return "DecodedText421" : End Function
-        Friend Shared Function DecodedText422() As String : Return "DecodedText422" : End Function
-        Friend Shared Function DecodedText423() As String : Return "DecodedText423" : End Function
-        Friend Shared Function DecodedTextEl() As String : Return "DecodedTextEl" : End Function
-        Friend Shared Function DecodedTextIota() As String : Return "DecodedTextIota" : End Function
-        Friend Shared Function DecodedTextNu() As String : Return "DecodedTextNu" : End Function
-        Friend Shared Function DecodedTextO() As String : Return "DecodedTextO" : End Function
-        Friend Shared Function DecodedTextOmicron() As String : Return "DecodedTextOmicron" : End Function
-        Friend Shared Function DecodedTextSha() As String : Return "DecodedTextSha" : End Function
-        Friend Shared Function DecodedTextShortI() As String : Return "DecodedTextShortI" : End Function
-        Friend Shared Function DecodedTextTse() As String : Return "DecodedTextTse" : End Function
-        Friend Shared Function DecodedTextUpsilon() As String : Return "DecodedTextUpsilon" : End Function
-        Friend Shared Function DecodedTextUpsilonAcute() As String : Return "DecodedTextUpsilonAcute" : End Function
-        Friend Shared Function DecodedTextYo() As String : Return "DecodedTextYo" : End Function
-        Friend Shared Function DecodedTextZe() As String : Return "DecodedTextZe" : End Function
-        Friend Shared Function DefaultHashParam() As String : Return "DefaultHashParam" : End Function
-        Friend Shared Function DefaultListUrl() As String : Return "DefaultListUrl" : End Function
-        Friend Shared Function DefaultPagingParam() As String : Return "DefaultPagingParam" : End Function
-        Friend Shared Function DefaultQueryXml() As String : Return "DefaultQueryXml" : End Function
-        Friend Shared Function DefaultVersion() As String : Return "DefaultVersion" : End Function
-        Friend Shared Function DefaultVersionText() As String : Return "DefaultVersionText" : End Function
-        Friend Shared Function DefaultViewFieldsXml() As String : Return "DefaultViewFieldsXml" : End Function
-        Friend Shared Function DefaultsElementName() As String : Return "DefaultsElementName" : End Function
-        Friend Shared Function DeleteAttachmentErrorMessage() As String : Return "DeleteAttachmentErrorMessage" : End Function
-        Friend Shared Function DescriptionAttributeName() As String : Return "DescriptionAttributeName" : End Function
-        Friend Shared Function DisplayAttributeText() As String : Return "DisplayAttributeText" : End Function
-        Friend Shared Function DisplayNameAttribute() As String : Return "DisplayNameAttribute" : End Function
-        Friend Shared Function DisposeEntryContext() As String : Return "DisposeEntryContext" : End Function
-        Friend Shared Function DisposeEntryFailedText() As String : Return "DisposeEntryFailedText" : End Function
-        Friend Shared Function DisposeMethodText() As String : Return "DisposeMethodText" : End Function
-        Friend Shared Function DisposingEntryText() As String : Return "DisposingEntryText" : End Function
-        Friend Shared Function DownloadMethod() As String : Return "DownloadMethod" : End Function
-        Friend Shared Function ElementEnd() As String : Return "ElementEnd" : End Function
-        Friend Shared Function ElementLoadError() As String : Return "ElementLoadError" : End Function
-        Friend Shared Function EmptyContentClass() As String : Return "EmptyContentClass" : End Function
-        Friend Shared Function EmptyDocumentText() As String : Return "EmptyDocumentText" : End Function
-        Friend Shared Function EmptyItemText() As String : Return "EmptyItemText" : End Function
-        Friend Shared Function EmptyResultMessage() As String : Return "EmptyResultMessage" : End Function
-        Friend Shared Function EmptyTagXml() As String : Return "EmptyTagXml" : End Function
-        Friend Shared Function EncodedTypeText() As String : Return "EncodedTypeText" : End Function
-        Friend Shared Function EndCollectErrorText() As String : Return "EndCollectErrorText" : End Function
-        Friend Shared Function EnterpriseCompletedSource() As String : Return "EnterpriseCompletedSource" : End Function
-        Friend Shared Function EnterpriseQuerySource() As String : Return "EnterpriseQuerySource" : End Function
-        Friend Shared Function EntryFoundText() As String : Return "EntryFoundText" : End Function
-        Friend Shared Function EntryLabel() As String : Return "EntryLabel" : End Function
-        Friend Shared Function EntryNotFoundText() As String : Return "EntryNotFoundText" : End Function
-        Friend Shared Function EntryStillActive() As String : Return "EntryStillActive" : End Function
-        Friend Shared Function ErrorMessageLabel() As String : Return "ErrorMessageLabel" : End Function
-        Friend Shared Function ErrorNodeName() As String : Return "ErrorNodeName" : End Function
-        Friend Shared Function ExtraParamName() As String : Return "ExtraParamName" : End Function
-        Friend Shared Function FailureLogCategory() As String : Return "FailureLogCategory" : End Function
-        Friend Shared Function FieldAlias01() As String : Return "FieldAlias01" : End Function
-        Friend Shared Function FieldAlias02() As String : Return "FieldAlias02" : End Function
-        Friend Shared Function FieldAlias03() As String : Return "FieldAlias03" : End Function
-        Friend Shared Function FieldAlias04() As String : Return "FieldAlias04" : End Function
-        Friend Shared Function FieldAlias05() As String : Return "FieldAlias05" : End Function
-        Friend Shared Function FieldAlias06() As String : Return "FieldAlias06" : End Function
-        Friend Shared Function FieldAlias07() As String : Return "FieldAlias07" : End Function
-        Friend Shared Function FieldAlias08() As String : Return "FieldAlias08" : End Function
-        Friend Shared Function FieldAlias09() As String : Return "FieldAlias09" : End Function
-        Friend Shared Function FieldAlias10() As String : Return "FieldAlias10" : End Function
-        Friend Shared Function FieldAlias11() As String : Return "FieldAlias11" : End Function
-        Friend Shared Function FieldAlias12() As String : Return "FieldAlias12" : End Function
-        Friend Shared Function FieldElementName() As String : Return "FieldElementName" : End Function
-        Friend Shared Function FieldLoadContext() As String : Return "FieldLoadContext" : End Function
-        Friend Shared Function FieldMethodElementName() As String : Return "FieldMethodElementName" : End Function
-        Friend Shared Function FieldNameAttributeText() As String : Return "FieldNameAttributeText" : End Function
-        Friend Shared Function FieldNameLogSource() As String : Return "FieldNameLogSource" : End Function
-        Friend Shared Function FieldRefStartTag() As String : Return "FieldRefStartTag" : End Function
-        Friend Shared Function FieldTarget12() As String : Return "FieldTarget12" : End Function
-        Friend Shared Function FieldsElementName() As String : Return "FieldsElementName" : End Function
-        Friend Shared Function FieldsLogText() As String : Return "FieldsLogText" : End Function
-        Friend Shared Function FieldsParam() As String : Return "FieldsParam" : End Function
-        Friend Shared Function FieldsTag() As String : Return "FieldsTag" : End Function
-        Friend Shared Function FileDirRefField() As String : Return "FileDirRefField" : End Function
-        Friend Shared Function FileExtensionKey() As String : Return "FileExtensionKey" : End Function
-        Friend Shared Function FileKeyPrefix() As String : Return "FileKeyPrefix" : End Function
-        Friend Shared Function FileOptionName() As String : Return "FileOptionName" : End Function
-        Friend Shared Function FileOptionsTemplate() As String : Return "FileOptionsTemplate" : End Function
-        Friend Shared Function FileRefText() As String : Return "FileRefText" : End Function
-        Friend Shared Function FileRequestTemplate() As String : Return "FileRequestTemplate" : End Function
-        Friend Shared Function FileTypeSuffixText() As String : Return "FileTypeSuffixText" : End Function
-        Friend Shared Function FileUrlKey() As String : Return "FileUrlKey" : End Function
-        Friend Shared Function FindAreaTitle() As String : Return "FindAreaTitle" : End Function
-        Friend Shared Function FindMissingContext() As String : Return "FindMissingContext" : End Function
-        Friend Shared Function FindMissingFailed() As String : Return "FindMissingFailed" : End Function
-        Friend Shared Function FindViewFailed() As String : Return "FindViewFailed" : End Function
-        Friend Shared Function FlagParamName() As String : Return "FlagParamName" : End Function
-        Friend Shared Function FlagParamValue() As String : Return "FlagParamValue" : End Function
-        Friend Shared Function FlatBaseViewPrefix() As String : Return "FlatBaseViewPrefix" : End Function
-        Friend Shared Function FlushPendingContext() As String : Return "FlushPendingContext" : End Function
-        Friend Shared Function FolderAttribute() As String : Return "FolderAttribute" : End Function
-        Friend Shared Function FolderAttributeText() As String : Return "FolderAttributeText" : End Function
-        Friend Shared Function FolderMarker() As String : Return "FolderMarker" : End Function
-        Friend Shared Function FolderSeparator() As String : Return "FolderSeparator" : End Function
-        Friend Shared Function FolderTagEnd() As String : Return "FolderTagEnd" : End Function
-        Friend Shared Function FolderTagStart() As String : Return "FolderTagStart" : End Function
-        Friend Shared Function FolderTypeSuffix() As String : Return "FolderTypeSuffix" : End Function
-        Friend Shared Function FolderTypeText() As String : Return "FolderTypeText" : End Function
-        Friend Shared Function FormFieldEnd() As String : Return "FormFieldEnd" : End Function
-        Friend Shared Function FormFieldSeparator() As String : Return "FormFieldSeparator" : End Function
-        Friend Shared Function FormFieldStart() As String : Return "FormFieldStart" : End Function
-        Friend Shared Function FormPostMethod() As String : Return "FormPostMethod" : End Function
-        Friend Shared Function FormValueEnd() As String : Return "FormValueEnd" : End Function
-        Friend Shared Function FormValueStart() As String : Return "FormValueStart" : End Function
-        Friend Shared Function FormatParamName() As String : Return "FormatParamName" : End Function
-        Friend Shared Function FormatParamValue() As String : Return "FormatParamValue" : End Function
-        Friend Shared Function ForwardSlashText() As String : Return "ForwardSlashText" : End Function
-        Friend Shared Function GetListByUrlPauseText() As String : Return "GetListByUrlPauseText" : End Function
-        Friend Shared Function GetListByUrlRetriedText() As String : Return "GetListByUrlRetriedText" : End Function
-        Friend Shared Function GetListByUrlRetryText() As String : Return "GetListByUrlRetryText" : End Function
-        Friend Shared Function GetListContext() As String : Return "GetListContext" : End Function
-        Friend Shared Function GetListFailedText() As String : Return "GetListFailedText" : End Function
-        Friend Shared Function GetListItemsErrorMessage() As String : Return "GetListItemsErrorMessage" : End Function
-        Friend Shared Function GetListItemsFaultText() As String : Return "GetListItemsFaultText" : End Function
-        Friend Shared Function GetListItemsPrefix() As String : Return "GetListItemsPrefix" : End Function
-        Friend Shared Function GetListPauseText() As String : Return "GetListPauseText" : End Function
-        Friend Shared Function GetListRetriedText() As String : Return "GetListRetriedText" : End Function
-        Friend Shared Function GetListRetryText() As String : Return "GetListRetryText" : End Function
-        Friend Shared Function GetUrlSegmentsContext() As String : Return "GetUrlSegmentsContext" : End Function
-        Friend Shared Function GetUrlSegmentsFailedText() As String : Return "GetUrlSegmentsFailedText" : End Function
-        Friend Shared Function GetVersionsContext() As String : Return "GetVersionsContext" : End Function
-        Friend Shared Function GetVersionsFailedText() As String : Return "GetVersionsFailedText" : End Function
-        Friend Shared Function GetVersionsFaultText() As String : Return "GetVersionsFaultText" : End Function
-        Friend Shared Function GetVersionsWithMetadataFaultText() As String : Return "GetVersionsWithMetadataFaultText" : End Function
-        Friend Shared Function GetViewContext() As String : Return "GetViewContext" : End Function
-        Friend Shared Function GetViewFailedText() As String : Return "GetViewFailedText" : End Function
-        Friend Shared Function HandlerErrorText() As String : Return "HandlerErrorText" : End Function
-        Friend Shared Function HashParamPrefix() As String : Return "HashParamPrefix" : End Function
-        Friend Shared Function HashSeparator() As String : Return "HashSeparator" : End Function
-        Friend Shared Function HashSuffix() As String : Return "HashSuffix" : End Function
-        Friend Shared Function HiddenAttribute() As String : Return "HiddenAttribute" : End Function
-        Friend Shared Function IdAttribute() As String : Return "IdAttribute" : End Function
-        Friend Shared Function IdAttributeName() As String : Return "IdAttributeName" : End Function
-        Friend Shared Function IdField() As String : Return "IdField" : End Function
-        Friend Shared Function IdFieldName() As String : Return "IdFieldName" : End Function
-        Friend Shared Function IncludeContentTypeIdText() As String : Return "IncludeContentTypeIdText" : End Function
-        Friend Shared Function InnerErrorText() As String : Return "InnerErrorText" : End Function
-        Friend Shared Function InnerSoapFaultText() As String : Return "InnerSoapFaultText" : End Function
-        Friend Shared Function InputSuffix() As String : Return "InputSuffix" : End Function
-        Friend Shared Function InsertText() As String : Return "InsertText" : End Function
-        Friend Shared Function InvalidAttachmentText() As String : Return "InvalidAttachmentText" : End Function
-        Friend Shared Function InvalidInputUrlText() As String : Return "InvalidInputUrlText" : End Function
-        Friend Shared Function ItemCountSuffix() As String : Return "ItemCountSuffix" : End Function
-        Friend Shared Function ItemError() As String : Return "ItemError" : End Function
-        Friend Shared Function ItemErrorText() As String : Return "ItemErrorText" : End Function
-        Friend Shared Function ItemIdKey() As String : Return "ItemIdKey" : End Function
-        Friend Shared Function ItemNameAttributeText() As String : Return "ItemNameAttributeText" : End Function
-        Friend Shared Function ItemTypeText() As String : Return "ItemTypeText" : End Function
-        Friend Shared Function ItemUrlSuffix() As String : Return "ItemUrlSuffix" : End Function
-        Friend Shared Function ItemsCompletedMethodText() As String : Return "ItemsCompletedMethodText" : End Function
-        Friend Shared Function LabelKeyText() As String : Return "LabelKeyText" : End Function
-        Friend Shared Function LeafAttributeText() As String : Return "LeafAttributeText" : End Function
-        Friend Shared Function LinkExtensionText() As String : Return "LinkExtensionText" : End Function
-        Friend Shared Function LinkFallbackAttributeText() As String : Return "LinkFallbackAttributeText" : End Function
-        Friend Shared Function LinkPrefixText() As String : Return "LinkPrefixText" : End Function
-        Friend Shared Function LinkSuffixText() As String : Return "LinkSuffixText" : End Function
-        Friend Shared Function ListCommandMethod() As String : Return "ListCommandMethod" : End Function
-        Friend Shared Function ListDataCommand() As String : Return "ListDataCommand" : End Function
-        Friend Shared Function ListDataLogSource() As String : Return "ListDataLogSource" : End Function
-        Friend Shared Function ListDataUrlTemplate() As String : Return "ListDataUrlTemplate" : End Function
-        Friend Shared Function ListEntryLabel() As String : Return "ListEntryLabel" : End Function
-        Friend Shared Function ListItemsEventId() As String : Return "ListItemsEventId" : End Function
-        Friend Shared Function ListMetadataIssueText() As String : Return "ListMetadataIssueText" : End Function
-        Friend Shared Function ListParamPrefix() As String : Return "ListParamPrefix" : End Function
-        Friend Shared Function ListQueryMethod() As String : Return "ListQueryMethod" : End Function
-        Friend Shared Function ListQueryTemplate() As String : Return "ListQueryTemplate" : End Function
-        Friend Shared Function ListUrlAttributeName() As String : Return "ListUrlAttributeName" : End Function
-        Friend Shared Function ListsEventId() As String : Return "ListsEventId" : End Function
-        Friend Shared Function LoadAttachmentsContext() As String : Return "LoadAttachmentsContext" : End Function
-        Friend Shared Function LoadFailedText() As String : Return "LoadFailedText" : End Function
-        Friend Shared Function LoadPermissionsContext() As String : Return "LoadPermissionsContext" : End Function
-        Friend Shared Function LoadRecordsLogSource() As String : Return "LoadRecordsLogSource" : End Function
-        Friend Shared Function LoadRolesContext() As String : Return "LoadRolesContext" : End Function
-        Friend Shared Function LoadXmlLogSource() As String : Return "LoadXmlLogSource" : End Function
-        Friend Shared Function LogCategory() As String : Return "LogCategory" : End Function
-        Friend Shared Function LogCategoryError() As String : Return "LogCategoryError" : End Function
-        Friend Shared Function LogCategoryFailure() As String : Return "LogCategoryFailure" : End Function
-        Friend Shared Function LogCategoryRequest() As String : Return "LogCategoryRequest" : End Function
-        Friend Shared Function LogCategoryWarning() As String : Return "LogCategoryWarning" : End Function
-        Friend Shared Function LogClassName() As String : Return "LogClassName" : End Function
-        Friend Shared Function LogCollectListItems() As String : Return "LogCollectListItems" : End Function
-        Friend Shared Function LogCollectLists() As String : Return "LogCollectLists" : End Function
-        Friend Shared Function LogCollectSubAreas() As String : Return "LogCollectSubAreas" : End Function
-        Friend Shared Function LogCollectSystemLists() As String : Return "LogCollectSystemLists" : End Function
-        Friend Shared Function LogCollectViews() As String : Return "LogCollectViews" : End Function
-        Friend Shared Function LogCollectWebEntry() As String : Return "LogCollectWebEntry" : End Function
-        Friend Shared Function LogCollectWebs() As String : Return "LogCollectWebs" : End Function
-        Friend Shared Function LogFailureText() As String : Return "LogFailureText" : End Function
-        Friend Shared Function LogGetListElement() As String : Return "LogGetListElement" : End Function
-        Friend Shared Function LogGetWebMetadata() As String : Return "LogGetWebMetadata" : End Function
-        Friend Shared Function LogListCollection() As String : Return "LogListCollection" : End Function
-        Friend Shared Function LogMessage1() As String : Return "LogMessage1" : End Function
-        Friend Shared Function LogMessage10() As String : Return "LogMessage10" : End Function
-        Friend Shared Function LogMessage11() As String : Return "LogMessage11" : End Function
-        Friend Shared Function LogMessage12() As String : Return "LogMessage12" : End Function
-        Friend Shared Function LogMessage2() As String : Return "LogMessage2" : End Function
-        Friend Shared Function LogMessage3() As String : Return "LogMessage3" : End Function
-        Friend Shared Function LogMessage4() As String : Return "LogMessage4" : End Function
-        Friend Shared Function LogMessage5() As String : Return "LogMessage5" : End Function
-        Friend Shared Function LogMessage6() As String : Return "LogMessage6" : End Function
-        Friend Shared Function LogMessage7() As String : Return "LogMessage7" : End Function
-        Friend Shared Function LogMessage8() As String : Return "LogMessage8" : End Function
-        Friend Shared Function LogMessage9() As String : Return "LogMessage9" : End Function
-        Friend Shared Function LogSeparator() As String : Return "LogSeparator" : End Function
-        Friend Shared Function LogSource() As String : Return "LogSource" : End Function
-        Friend Shared Function LogSourceText() As String : Return "LogSourceText" : End Function
-        Friend Shared Function LogStartCollection() As String : Return "LogStartCollection" : End Function
-        Friend Shared Function LoggedInnerErrorText() As String : Return "LoggedInnerErrorText" : End Function
-        Friend Shared Function LoggedInnerSoapFaultText() As String : Return "LoggedInnerSoapFaultText" : End Function
-        Friend Shared Function LoggedNoInnerErrorText() As String : Return "LoggedNoInnerErrorText" : End Function
-        Friend Shared Function LookupDelimiter() As String : Return "LookupDelimiter" : End Function
-        Friend Shared Function LookupTypeText() As String : Return "LookupTypeText" : End Function
-        Friend Shared Function MessagePrefixText() As String : Return "MessagePrefixText" : End Function
-        Friend Shared Function MessageSeparator() As String : Return "MessageSeparator" : End Function
-        Friend Shared Function MethodElementName() As String : Return "MethodElementName" : End Function
-        Friend Shared Function MissingValueText() As String : Return "MissingValueText" : End Function
-        Friend Shared Function ModifiedDateError() As String : Return "ModifiedDateError" : End Function
-        Friend Shared Function ModifiedKey() As String : Return "ModifiedKey" : End Function
-        Friend Shared Function ModifiedSplitError() As String : Return "ModifiedSplitError" : End Function
-        Friend Shared Function NameAttribute() As String : Return "NameAttribute" : End Function
-        Friend Shared Function NameAttributeName() As String : Return "NameAttributeName" : End Function
-        Friend Shared Function NextPageAttribute() As String : Return "NextPageAttribute" : End Function
-        Friend Shared Function NoInnerErrorText() As String : Return "NoInnerErrorText" : End Function
-        Friend Shared Function NodeValueStart() As String : Return "NodeValueStart" : End Function
-        Friend Shared Function NotificationMethod() As String : Return "NotificationMethod" : End Function
-        Friend Shared Function NotificationTemplate() As String : Return "NotificationTemplate" : End Function
-        Friend Shared Function ObjectTypeAttribute() As String : Return "ObjectTypeAttribute" : End Function
-        Friend Shared Function ObjectTypeAttributeText() As String : Return "ObjectTypeAttributeText" : End Function
-        Friend Shared Function OptionParam1() As String : Return "OptionParam1" : End Function
-        Friend Shared Function OptionParam2() As String : Return "OptionParam2" : End Function
-        Friend Shared Function OrdinalAttributeName() As String : Return "OrdinalAttributeName" : End Function
-        Friend Shared Function OtherInformationMessage() As String : Return "OtherInformationMessage" : End Function
-        Friend Shared Function PagedAttribute() As String : Return "PagedAttribute" : End Function
-        Friend Shared Function PagedQueryParam() As String : Return "PagedQueryParam" : End Function
-        Friend Shared Function PagingAttributeText() As String : Return "PagingAttributeText" : End Function
-        Friend Shared Function PagingErrorMethodText() As String : Return "PagingErrorMethodText" : End Function
-        Friend Shared Function PagingParamPrefix() As String : Return "PagingParamPrefix" : End Function
-        Friend Shared Function PagingPrefixText() As String : Return "PagingPrefixText" : End Function
-        Friend Shared Function PagingSuffixText() As String : Return "PagingSuffixText" : End Function
-        Friend Shared Function PagingTagEnd() As String : Return "PagingTagEnd" : End Function
-        Friend Shared Function PagingTagStart() As String : Return "PagingTagStart" : End Function
-        Friend Shared Function PagingWebErrorMethodText() As String : Return "PagingWebErrorMethodText" : End Function
-        Friend Shared Function PairMethod() As String : Return "PairMethod" : End Function
-        Friend Shared Function PairTemplate() As String : Return "PairTemplate" : End Function
-        Friend Shared Function ParamXmlEnd() As String : Return "ParamXmlEnd" : End Function
-        Friend Shared Function ParamXmlLogSource() As String : Return "ParamXmlLogSource" : End Function
-        Friend Shared Function ParamXmlStart() As String : Return "ParamXmlStart" : End Function
-        Friend Shared Function ParentTypeName() As String : Return "ParentTypeName" : End Function
-        Friend Shared Function ParseRecordLogSource() As String : Return "ParseRecordLogSource" : End Function
-        Friend Shared Function PathSeparator() As String : Return "PathSeparator" : End Function
-        Friend Shared Function PermissionMaskAttributeName() As String : Return "PermissionMaskAttributeName" : End Function
-        Friend Shared Function PermissionObjectType() As String : Return "PermissionObjectType" : End Function
-        Friend Shared Function PostMethod() As String : Return "PostMethod" : End Function
-        Friend Shared Function ProcessResultLogSource() As String : Return "ProcessResultLogSource" : End Function
-        Friend Shared Function ProcessResultSource() As String : Return "ProcessResultSource" : End Function
-        Friend Shared Function PropertyLoadError() As String : Return "PropertyLoadError" : End Function
-        Friend Shared Function QueryConstructionIssueText() As String : Return "QueryConstructionIssueText" : End Function
-        Friend Shared Function QueryElementName() As String : Return "QueryElementName" : End Function
-        Friend Shared Function QueryJoinText() As String : Return "QueryJoinText" : End Function
-        Friend Shared Function QueryLogCategory() As String : Return "QueryLogCategory" : End Function
-        Friend Shared Function QueryNodeName() As String : Return "QueryNodeName" : End Function
-        Friend Shared Function QueryOptionsElementName() As String : Return "QueryOptionsElementName" : End Function
-        Friend Shared Function QueryOptionsPrefix() As String : Return "QueryOptionsPrefix" : End Function
-        Friend Shared Function QueryOptionsSuffix() As String : Return "QueryOptionsSuffix" : End Function
-        Friend Shared Function QueryPagePath() As String : Return "QueryPagePath" : End Function
-        Friend Shared Function QueryPrefixText() As String : Return "QueryPrefixText" : End Function
-        Friend Shared Function QueryRequestLogSource() As String : Return "QueryRequestLogSource" : End Function
-        Friend Shared Function QueryStringFirstTemplate() As String : Return "QueryStringFirstTemplate" : End Function
-        Friend Shared Function QueryStringLogSource() As String : Return "QueryStringLogSource" : End Function
-        Friend Shared Function QueryStringNextTemplate() As String : Return "QueryStringNextTemplate" : End Function
-        Friend Shared Function QuerySuffixText() As String : Return "QuerySuffixText" : End Function
-        Friend Shared Function QueryWhereStartText() As String : Return "QueryWhereStartText" : End Function
-        Friend Shared Function QueryXmlLogSource() As String : Return "QueryXmlLogSource" : End Function
-        Friend Shared Function QueryXmlPageLogSource() As String : Return "QueryXmlPageLogSource" : End Function
-        Friend Shared Function RawResponseMethod() As String : Return "RawResponseMethod" : End Function
-        Friend Shared Function ReadFieldMethodText() As String : Return "ReadFieldMethodText" : End Function
-        Friend Shared Function ReadFieldsMethodText() As String : Return "ReadFieldsMethodText" : End Function
-        Friend Shared Function ReadItemsMethodText() As String : Return "ReadItemsMethodText" : End Function
-        Friend Shared Function ReadRowsLogSource() As String : Return "ReadRowsLogSource" : End Function
-        Friend Shared Function RecordDictionaryLogSource() As String : Return "RecordDictionaryLogSource" : End Function
-        Friend Shared Function RecordsTableName() As String : Return "RecordsTableName" : End Function
-        Friend Shared Function RecursiveAllAttributeText() As String : Return "RecursiveAllAttributeText" : End Function
-        Friend Shared Function RefAttributeText() As String : Return "RefAttributeText" : End Function
-        Friend Shared Function RegisterEntryContext() As String : Return "RegisterEntryContext" : End Function
-        Friend Shared Function ReleaseEntryContext() As String : Return "ReleaseEntryContext" : End Function
-        Friend Shared Function RequestBodyStart() As String : Return "RequestBodyStart" : End Function
-        Friend Shared Function RequestCancelledText() As String : Return "RequestCancelledText" : End Function
-        Friend Shared Function RequestContentType() As String : Return "RequestContentType" : End Function
-        Friend Shared Function RequestEnvelopeEnd() As String : Return "RequestEnvelopeEnd" : End Function
-        Friend Shared Function RequestEnvelopeTemplate() As String : Return "RequestEnvelopeTemplate" : End Function
-        Friend Shared Function ResponseHeaderEnd() As String : Return "ResponseHeaderEnd" : End Function
-        Friend Shared Function ResultDocumentXml() As String : Return "ResultDocumentXml" : End Function
-        Friend Shared Function ResultLogCategory() As String : Return "ResultLogCategory" : End Function
-        Friend Shared Function ResultRootName() As String : Return "ResultRootName" : End Function
-        Friend Shared Function ResultSetLogSource() As String : Return "ResultSetLogSource" : End Function
-        Friend Shared Function ResultStartTag() As String : Return "ResultStartTag" : End Function
-        Friend Shared Function RetryFailedText() As String : Return "RetryFailedText" : End Function
-        Friend Shared Function RetryMarker() As String : Return "RetryMarker" : End Function
-        Friend Shared Function RetryRequestText() As String : Return "RetryRequestText" : End Function
-        Friend Shared Function RoleIdAttributeName() As String : Return "RoleIdAttributeName" : End Function
-        Friend Shared Function RootPathText() As String : Return "RootPathText" : End Function
-        Friend Shared Function RowClose() As String : Return "RowClose" : End Function
-        Friend Shared Function RowElementName() As String : Return "RowElementName" : End Function
-        Friend Shared Function RowLimitElementName() As String : Return "RowLimitElementName" : End Function
-        Friend Shared Function RowTag() As String : Return "RowTag" : End Function
-        Friend Shared Function RowTagText() As String : Return "RowTagText" : End Function
-        Friend Shared Function RowsNodeText() As String : Return "RowsNodeText" : End Function
-        Friend Shared Function RowsTag() As String : Return "RowsTag" : End Function
-        Friend Shared Function SchemaNameColumn() As String : Return "SchemaNameColumn" : End Function
-        Friend Shared Function SchemaTableName() As String : Return "SchemaTableName" : End Function
-        Friend Shared Function ScopeText() As String : Return "ScopeText" : End Function
-        Friend Shared Function SearchCategoryText() As String : Return "SearchCategoryText" : End Function
-        Friend Shared Function SeekText() As String : Return "SeekText" : End Function
-        Friend Shared Function SendRequestLogSource() As String : Return "SendRequestLogSource" : End Function
-        Friend Shared Function ServerUrlAttributeText() As String : Return "ServerUrlAttributeText" : End Function
-        Friend Shared Function ServicePath() As String : Return "ServicePath" : End Function
-        Friend Shared Function SiteRequestLogSource() As String : Return "SiteRequestLogSource" : End Function
-        Friend Shared Function SiteServicePath() As String : Return "SiteServicePath" : End Function
-        Friend Shared Function SlashText() As String : Return "SlashText" : End Function
-        Friend Shared Function SoapActionHeader() As String : Return "SoapActionHeader" : End Function
-        Friend Shared Function SoapActionValue() As String : Return "SoapActionValue" : End Function
-        Friend Shared Function SoapFaultText() As String : Return "SoapFaultText" : End Function
-        Friend Shared Function SoapStackTraceText() As String : Return "SoapStackTraceText" : End Function
-        Friend Shared Function SpecialTypeText() As String : Return "SpecialTypeText" : End Function
-        Friend Shared Function StandardCompletedSource() As String : Return "StandardCompletedSource" : End Function
-        Friend Shared Function StandardQuerySource() As String : Return "StandardQuerySource" : End Function
-        Friend Shared Function StartParamName() As String : Return "StartParamName" : End Function
-        Friend Shared Function StartQuerySource() As String : Return "StartQuerySource" : End Function
-        Friend Shared Function StopMarker() As String : Return "StopMarker" : End Function
-        Friend Shared Function StoppedMessage() As String : Return "StoppedMessage" : End Function
-        Friend Shared Function SubAreaErrorText() As String : Return "SubAreaErrorText" : End Function
-        Friend Shared Function SubAreasEventId() As String : Return "SubAreasEventId" : End Function
-        Friend Shared Function SubCustomNodeFormat() As String : Return "SubCustomNodeFormat" : End Function
-        Friend Shared Function SubCustomNodeText() As String : Return "SubCustomNodeText" : End Function
-        Friend Shared Function TagCloseText() As String : Return "TagCloseText" : End Function
-        Friend Shared Function TimestampInvariantLogSource() As String : Return "TimestampInvariantLogSource" : End Function
-        Friend Shared Function TimestampLogSource() As String : Return "TimestampLogSource" : End Function
-        Friend Shared Function TitleAttribute() As String : Return "TitleAttribute" : End Function
-        Friend Shared Function TitleField() As String : Return "TitleField" : End Function
-        Friend Shared Function TotalCountError() As String : Return "TotalCountError" : End Function
-        Friend Shared Function TrackerCategoryText() As String : Return "TrackerCategoryText" : End Function
-        Friend Shared Function TrueText() As String : Return "TrueText" : End Function
-        Friend Shared Function TypeAttributeName() As String : Return "TypeAttributeName" : End Function
-        Friend Shared Function TypeAttributeText() As String : Return "TypeAttributeText" : End Function
-        Friend Shared Function TypeSeparator() As String : Return "TypeSeparator" : End Function
-        Friend Shared Function UpdateCommand() As String : Return "UpdateCommand" : End Function
-        Friend Shared Function UpdateListElementName() As String : Return "UpdateListElementName" : End Function
-        Friend Shared Function UpdateViewFailed() As String : Return "UpdateViewFailed" : End Function
-        Friend Shared Function UploadListTemplate() As String : Return "UploadListTemplate" : End Function
-        Friend Shared Function UploadMethod() As String : Return "UploadMethod" : End Function
-        Friend Shared Function UploadMethodName() As String : Return "UploadMethodName" : End Function
-        Friend Shared Function UploadTemplate() As String : Return "UploadTemplate" : End Function
-        Friend Shared Function UrlAttribute() As String : Return "UrlAttribute" : End Function
-        Friend Shared Function UrlAttributeText() As String : Return "UrlAttributeText" : End Function
-        Friend Shared Function UrlConstructionIssueText() As String : Return "UrlConstructionIssueText" : End Function
-        Friend Shared Function UrlLookupMethod() As String : Return "UrlLookupMethod" : End Function
-        Friend Shared Function UrlLookupTemplate() As String : Return "UrlLookupTemplate" : End Function
-        Friend Shared Function UserFieldType() As String : Return "UserFieldType" : End Function
-        Friend Shared Function UserLookupMethod() As String : Return "UserLookupMethod" : End Function
-        Friend Shared Function UserLookupTemplate() As String : Return "UserLookupTemplate" : End Function
-        Friend Shared Function UserNameSeparator() As String : Return "UserNameSeparator" : End Function
-        Friend Shared Function UserParamPrefix() As String : Return "UserParamPrefix" : End Function
-        Friend Shared Function UserParamXmlLogSource() As String : Return "UserParamXmlLogSource" : End Function
-        Friend Shared Function UserResultLogSource() As String : Return "UserResultLogSource" : End Function
-        Friend Shared Function UserResultStartTag() As String : Return "UserResultStartTag" : End Function
-        Friend Shared Function ValueDelimiter() As String : Return "ValueDelimiter" : End Function
-        Friend Shared Function ValuePrefix() As String : Return "ValuePrefix" : End Function
-        Friend Shared Function ValueSeparatorText() As String : Return "ValueSeparatorText" : End Function
-        Friend Shared Function VersionFlagKey() As String : Return "VersionFlagKey" : End Function
-        Friend Shared Function VersionFormat() As String : Return "VersionFormat" : End Function
-        Friend Shared Function VersionLogSource() As String : Return "VersionLogSource" : End Function
-        Friend Shared Function VersionMethod() As String : Return "VersionMethod" : End Function
-        Friend Shared Function VersionNode1() As String : Return "VersionNode1" : End Function
-        Friend Shared Function VersionNode2() As String : Return "VersionNode2" : End Function
-        Friend Shared Function VersionNode3() As String : Return "VersionNode3" : End Function
-        Friend Shared Function VersionNode4() As String : Return "VersionNode4" : End Function
-        Friend Shared Function ViewCollectionSource() As String : Return "ViewCollectionSource" : End Function
-        Friend Shared Function ViewEntryLabel() As String : Return "ViewEntryLabel" : End Function
-        Friend Shared Function ViewFieldsElementName() As String : Return "ViewFieldsElementName" : End Function
-        Friend Shared Function ViewFieldsIssueText() As String : Return "ViewFieldsIssueText" : End Function
-        Friend Shared Function ViewFieldsMismatchText() As String : Return "ViewFieldsMismatchText" : End Function
-        Friend Shared Function ViewInfoSource() As String : Return "ViewInfoSource" : End Function
-        Friend Shared Function ViewNameAttribute() As String : Return "ViewNameAttribute" : End Function
-        Friend Shared Function ViewParamName() As String : Return "ViewParamName" : End Function
-        Friend Shared Function ViewParamPrefix() As String : Return "ViewParamPrefix" : End Function
-        Friend Shared Function ViewsEventId() As String : Return "ViewsEventId" : End Function
-        Friend Shared Function WebIdNode() As String : Return "WebIdNode" : End Function
-        Friend Shared Function WebUrlNode() As String : Return "WebUrlNode" : End Function
-        Friend Shared Function WebsEventId() As String : Return "WebsEventId" : End Function
-        Friend Shared Function buv() As String : Return "buv" : End Function
-        Friend Shared Function buw() As String : Return "buw" : End Function
-        Friend Shared Function bux() As String : Return "bux" : End Function
-        Friend Shared Function bvb() As String : Return "bvb" : End Function
-        Friend Shared Function cbb() As String : Return "cbb" : End Function
-        Friend Shared Function cbc() As String : Return "cbc" : End Function
-        Friend Shared Function cbd() As String : Return "cbd" : End Function
-        Friend Shared Function cbe() As String : Return "cbe" : End Function
-        Friend Shared Function cbf() As String : Return "cbf" : End Function
-        Friend Shared Function cbg() As String : Return "cbg" : End Function
-        Friend Shared Function cbh() As String : Return "cbh" : End Function
-        Friend Shared Function cbi() As String : Return "cbi" : End Function
-        Friend Shared Function cbj() As String : Return "cbj" : End Function
-        Friend Shared Function cbk() As String : Return "cbk" : End Function
-        Friend Shared Function cbl() As String : Return "cbl" : End Function
-        Friend Shared Function cbm() As String : Return "cbm" : End Function
-        Friend Shared Function cbn() As String : Return "cbn" : End Function
-        Friend Shared Function cbo() As String : Return "cbo" : End Function
-        Friend Shared Function cbp() As String : Return "cbp" : End Function
-        Friend Shared Function cbq() As String : Return "cbq" : End Function
-        Friend Shared Function cbr() As String : Return "cbr" : End Function
-        Friend Shared Function cbs() As String : Return "cbs" : End Function
-        Friend Shared Function cbt() As String : Return "cbt" : End Function
-        Friend Shared Function cbu() As String : Return "cbu" : End Function
-        Friend Shared Function cbv() As String : Return "cbv" : End Function
-        Friend Shared Function cbw() As String : Return "cbw" : End Function
+        Friend Shared ReadOnly Property ActionMethod As String = "ActionMethod"
+        Friend Shared ReadOnly Property ActionTemplate As String = "ActionTemplate"
+        Friend Shared ReadOnly Property ActivateEntryContext As String = "ActivateEntryContext"
+        Friend Shared ReadOnly Property AlternateRetryMarker As String = "AlternateRetryMarker"
+        Friend Shared ReadOnly Property AlternateStopMarker As String = "AlternateStopMarker"
+        Friend Shared ReadOnly Property AttributeMarker As String = "AttributeMarker"
+        Friend Shared ReadOnly Property BasePermissionsAttributeName As String = "BasePermissionsAttributeName"
+        Friend Shared ReadOnly Property BaseViewIdAttribute As String = "BaseViewIdAttribute"
+        Friend Shared ReadOnly Property BatchCountText As String = "BatchCountText"
+        Friend Shared ReadOnly Property BooleanFieldsLogSource As String = "BooleanFieldsLogSource"
+        Friend Shared ReadOnly Property BooleanTypeText As String = "BooleanTypeText"
+        Friend Shared ReadOnly Property CancelMethodText As String = "CancelMethodText"
+        Friend Shared ReadOnly Property CancelledMessage As String = "CancelledMessage"
+        Friend Shared ReadOnly Property CheckInCommentFormat As String = "CheckInCommentFormat"
+        Friend Shared ReadOnly Property CollectCancelledText As String = "CollectCancelledText"
+        Friend Shared ReadOnly Property CollectErrorText As String = "CollectErrorText"
+        Friend Shared ReadOnly Property CollectItemsErrorText As String = "CollectItemsErrorText"
+        Friend Shared ReadOnly Property CollectListItemsFaultText As String = "CollectListItemsFaultText"
+        Friend Shared ReadOnly Property CollectListItemsTitle As String = "CollectListItemsTitle"
+        Friend Shared ReadOnly Property CollectSiteListItemsTitle As String = "CollectSiteListItemsTitle"
+        Friend Shared ReadOnly Property CollectVersionXmlTitle As String = "CollectVersionXmlTitle"
+        Friend Shared ReadOnly Property CollectVersionsTitle As String = "CollectVersionsTitle"
+        Friend Shared ReadOnly Property CollectVersionsWithMetadataTitle As String = "CollectVersionsWithMetadataTitle"
+        Friend Shared ReadOnly Property CollectWithoutMetadataTitle As String = "CollectWithoutMetadataTitle"
+        Friend Shared ReadOnly Property CollectionCancelled As String = "CollectionCancelled"
+        Friend Shared ReadOnly Property CollectorCategoryText As String = "CollectorCategoryText"
+        Friend Shared ReadOnly Property CommandDocumentXml As String = "CommandDocumentXml"
+        Friend Shared ReadOnly Property CommandMethod As String = "CommandMethod"
+        Friend Shared ReadOnly Property CommandParamName As String = "CommandParamName"
+        Friend Shared ReadOnly Property CommandParamValue As String = "CommandParamValue"
+        Friend Shared ReadOnly Property CommandTemplate As String = "CommandTemplate"
+        Friend Shared ReadOnly Property ContentClassMarker As String = "ContentClassMarker"
+        Friend Shared ReadOnly Property ContextParamPrefix As String = "ContextParamPrefix"
+        Friend Shared ReadOnly Property CountSuffixText As String = "CountSuffixText"
+        Friend Shared ReadOnly Property CreateRequestLogSource As String = "CreateRequestLogSource"
+        Friend Shared ReadOnly Property CreateViewFailed As String = "CreateViewFailed"
+        Friend Shared ReadOnly Property CreateViewsFailed As String = "CreateViewsFailed"
+        Friend Shared ReadOnly Property CreatedAttribute As String = "CreatedAttribute"
+        Friend Shared ReadOnly Property CreatedDateError As String = "CreatedDateError"
+        Friend Shared ReadOnly Property CreatedKey As String = "CreatedKey"
+        Friend Shared ReadOnly Property CreatedSplitError As String = "CreatedSplitError"
+        Friend Shared ReadOnly Property CustomNodeText As String = "CustomNodeText"
+        Friend Shared ReadOnly Property DataSetName As String = "DataSetName"
+        Friend Shared ReadOnly Property DecodeText10064x36 As String = "DecodeText10064x36"
+        Friend Shared ReadOnly Property DecodeText10298x46 As String = "DecodeText10298x46"
+        Friend Shared ReadOnly Property DecodeText1032x6 As String = "DecodeText1032x6"
+        Friend Shared ReadOnly Property DecodeText1032x78 As String = "DecodeText1032x78"
+        Friend Shared ReadOnly Property DecodeText10508x2 As String = "DecodeText10508x2"
+        Friend Shared ReadOnly Property DecodeText10536x58 As String = "DecodeText10536x58"
+        Friend Shared ReadOnly Property DecodeText10662x36 As String = "DecodeText10662x36"
+        Friend Shared ReadOnly Property DecodeText10698x14 As String = "DecodeText10698x14"
+        Friend Shared ReadOnly Property DecodeText10822x48 As String = "DecodeText10822x48"
+        Friend Shared ReadOnly Property DecodeText10x2 As String = "DecodeText10x2"
+        Friend Shared ReadOnly Property DecodeText11000x54 As String = "DecodeText11000x54"
+        Friend Shared ReadOnly Property DecodeText11176x24 As String = "DecodeText11176x24"
+        Friend Shared ReadOnly Property DecodeText11396x42 As String = "DecodeText11396x42"
+        Friend Shared ReadOnly Property DecodeText1144x68 As String = "DecodeText1144x68"
+        Friend Shared ReadOnly Property DecodeText11518x12 As String = "DecodeText11518x12"
+        Friend Shared ReadOnly Property DecodeText11798x104 As String = "DecodeText11798x104"
+        Friend Shared ReadOnly Property DecodeText11798x16 As String = "DecodeText11798x16"
+        Friend Shared ReadOnly Property DecodeText11798x54 As String = "DecodeText11798x54"
+        Friend Shared ReadOnly Property DecodeText11818x34 As String = "DecodeText11818x34"
+        Friend Shared ReadOnly Property DecodeText12008x40 As String = "DecodeText12008x40"
+        Friend Shared ReadOnly Property DecodeText12238x16 As String = "DecodeText12238x16"
+        Friend Shared ReadOnly Property DecodeText12310x36 As String = "DecodeText12310x36"
+        Friend Shared ReadOnly Property DecodeText1268x80 As String = "DecodeText1268x80"
+        Friend Shared ReadOnly Property DecodeText13166x66 As String = "DecodeText13166x66"
+        Friend Shared ReadOnly Property DecodeText13528x4 As String = "DecodeText13528x4"
+        Friend Shared ReadOnly Property DecodeText13632x56 As String = "DecodeText13632x56"
+        Friend Shared ReadOnly Property DecodeText13688x22 As String = "DecodeText13688x22"
+        Friend Shared ReadOnly Property DecodeText14082x34 As String = "DecodeText14082x34"
+        Friend Shared ReadOnly Property DecodeText14280x8 As String = "DecodeText14280x8"
+        Friend Shared ReadOnly Property DecodeText14358x34 As String = "DecodeText14358x34"
+        Friend Shared ReadOnly Property DecodeText14520x28 As String = "DecodeText14520x28"
+        Friend Shared ReadOnly Property DecodeText14966x38 As String = "DecodeText14966x38"
+        Friend Shared ReadOnly Property DecodeText14966x58 As String = "DecodeText14966x58"
+        Friend Shared ReadOnly Property DecodeText14x2 As String = "DecodeText14x2"
+        Friend Shared ReadOnly Property DecodeText15106x6 As String = "DecodeText15106x6"
+        Friend Shared ReadOnly Property DecodeText1510x44 As String = "DecodeText1510x44"
+        Friend Shared ReadOnly Property DecodeText15174x2 As String = "DecodeText15174x2"
+        Friend Shared ReadOnly Property DecodeText15432x64 As String = "DecodeText15432x64"
+        Friend Shared ReadOnly Property DecodeText1554x10 As String = "DecodeText1554x10"
+        Friend Shared ReadOnly Property DecodeText15856x34 As String = "DecodeText15856x34"
+        Friend Shared ReadOnly Property DecodeText1622x8 As String = "DecodeText1622x8"
+        Friend Shared ReadOnly Property DecodeText16378x44 As String = "DecodeText16378x44"
+        Friend Shared ReadOnly Property DecodeText16684x52 As String = "DecodeText16684x52"
+        Friend Shared ReadOnly Property DecodeText16934x112 As String = "DecodeText16934x112"
+        Friend Shared ReadOnly Property DecodeText16934x190 As String = "DecodeText16934x190"
+        Friend Shared ReadOnly Property DecodeText17046x78 As String = "DecodeText17046x78"
+        Friend Shared ReadOnly Property DecodeText1730x150 As String = "DecodeText1730x150"
+        Friend Shared ReadOnly Property DecodeText17566x156 As String = "DecodeText17566x156"
+        Friend Shared ReadOnly Property DecodeText17866x36 As String = "DecodeText17866x36"
+        Friend Shared ReadOnly Property DecodeText18534x72 As String = "DecodeText18534x72"
+        Friend Shared ReadOnly Property DecodeText190x2 As String = "DecodeText190x2"
+        Friend Shared ReadOnly Property DecodeText19172x148 As String = "DecodeText19172x148"
+        Friend Shared ReadOnly Property DecodeText19372x46 As String = "DecodeText19372x46"
+        Friend Shared ReadOnly Property DecodeText20514x26 As String = "DecodeText20514x26"
+        Friend Shared ReadOnly Property DecodeText20986x130 As String = "DecodeText20986x130"
+        Friend Shared ReadOnly Property DecodeText21258x6 As String = "DecodeText21258x6"
+        Friend Shared ReadOnly Property DecodeText21320x20 As String = "DecodeText21320x20"
+        Friend Shared ReadOnly Property DecodeText21440x28 As String = "DecodeText21440x28"
+        Friend Shared ReadOnly Property DecodeText22308x8 As String = "DecodeText22308x8"
+        Friend Shared ReadOnly Property DecodeText22534x24 As String = "DecodeText22534x24"
+        Friend Shared ReadOnly Property DecodeText22534x46 As String = "DecodeText22534x46"
+        Friend Shared ReadOnly Property DecodeText22958x26 As String = "DecodeText22958x26"
+        Friend Shared ReadOnly Property DecodeText22958x28 As String = "DecodeText22958x28"
+        Friend Shared ReadOnly Property DecodeText23764x62 As String = "DecodeText23764x62"
+        Friend Shared ReadOnly Property DecodeText23826x30 As String = "DecodeText23826x30"
+        Friend Shared ReadOnly Property DecodeText23856x30 As String = "DecodeText23856x30"
+        Friend Shared ReadOnly Property DecodeText2392x20 As String = "DecodeText2392x20"
+        Friend Shared ReadOnly Property DecodeText2396x10 As String = "DecodeText2396x10"
+        Friend Shared ReadOnly Property DecodeText2412x4 As String = "DecodeText2412x4"
+        Friend Shared ReadOnly Property DecodeText2416x18 As String = "DecodeText2416x18"
+        Friend Shared ReadOnly Property DecodeText24696x28 As String = "DecodeText24696x28"
+        Friend Shared ReadOnly Property DecodeText24778x56 As String = "DecodeText24778x56"
+        Friend Shared ReadOnly Property DecodeText24934x246 As String = "DecodeText24934x246"
+        Friend Shared ReadOnly Property DecodeText25358x6 As String = "DecodeText25358x6"
+        Friend Shared ReadOnly Property DecodeText2584x72 As String = "DecodeText2584x72"
+        Friend Shared ReadOnly Property DecodeText26002x12 As String = "DecodeText26002x12"
+        Friend Shared ReadOnly Property DecodeText26286x52 As String = "DecodeText26286x52"
+        Friend Shared ReadOnly Property DecodeText26724x70 As String = "DecodeText26724x70"
+        Friend Shared ReadOnly Property DecodeText26726x42 As String = "DecodeText26726x42"
+        Friend Shared ReadOnly Property DecodeText26964x296 As String = "DecodeText26964x296"
+        Friend Shared ReadOnly Property DecodeText27352x94 As String = "DecodeText27352x94"
+        Friend Shared ReadOnly Property DecodeText27736x22 As String = "DecodeText27736x22"
+        Friend Shared ReadOnly Property DecodeText27754x4 As String = "DecodeText27754x4"
+        Friend Shared ReadOnly Property DecodeText27884x22 As String = "DecodeText27884x22"
+        Friend Shared ReadOnly Property DecodeText28216x20 As String = "DecodeText28216x20"
+        Friend Shared ReadOnly Property DecodeText28280x284 As String = "DecodeText28280x284"
+        Friend Shared ReadOnly Property DecodeText28564x172 As String = "DecodeText28564x172"
+        Friend Shared ReadOnly Property DecodeText28950x20 As String = "DecodeText28950x20"
+        Friend Shared ReadOnly Property DecodeText29006x30 As String = "DecodeText29006x30"
+        Friend Shared ReadOnly Property DecodeText29036x6 As String = "DecodeText29036x6"
+        Friend Shared ReadOnly Property DecodeText29238x44 As String = "DecodeText29238x44"
+        Friend Shared ReadOnly Property DecodeText2926x74 As String = "DecodeText2926x74"
+        Friend Shared ReadOnly Property DecodeText29380x62 As String = "DecodeText29380x62"
+        Friend Shared ReadOnly Property DecodeText29572x16 As String = "DecodeText29572x16"
+        Friend Shared ReadOnly Property DecodeText29812x32 As String = "DecodeText29812x32"
+        Friend Shared ReadOnly Property DecodeText30378x28 As String = "DecodeText30378x28"
+        Friend Shared ReadOnly Property DecodeText30488x16 As String = "DecodeText30488x16"
+        Friend Shared ReadOnly Property DecodeText30796x72 As String = "DecodeText30796x72"
+        Friend Shared ReadOnly Property DecodeText30940x40 As String = "DecodeText30940x40"
+        Friend Shared ReadOnly Property DecodeText30980x16 As String = "DecodeText30980x16"
+        Friend Shared ReadOnly Property DecodeText31788x38 As String = "DecodeText31788x38"
+        Friend Shared ReadOnly Property DecodeText32122x186 As String = "DecodeText32122x186"
+        Friend Shared ReadOnly Property DecodeText32440x26 As String = "DecodeText32440x26"
+        Friend Shared ReadOnly Property DecodeText32512x92 As String = "DecodeText32512x92"
+        Friend Shared ReadOnly Property DecodeText32604x38 As String = "DecodeText32604x38"
+        Friend Shared ReadOnly Property DecodeText32682x206 As String = "DecodeText32682x206"
+        Friend Shared ReadOnly Property DecodeText33118x10 As String = "DecodeText33118x10"
+        Friend Shared ReadOnly Property DecodeText3312x4 As String = "DecodeText3312x4"
+        Friend Shared ReadOnly Property DecodeText33206x58 As String = "DecodeText33206x58"
+        Friend Shared ReadOnly Property DecodeText33386x26 As String = "DecodeText33386x26"
+        Friend Shared ReadOnly Property DecodeText3368x54 As String = "DecodeText3368x54"
+        Friend Shared ReadOnly Property DecodeText33840x16 As String = "DecodeText33840x16"
+        Friend Shared ReadOnly Property DecodeText34198x30 As String = "DecodeText34198x30"
+        Friend Shared ReadOnly Property DecodeText34216x12 As String = "DecodeText34216x12"
+        Friend Shared ReadOnly Property DecodeText3422x26 As String = "DecodeText3422x26"
+        Friend Shared ReadOnly Property DecodeText3522x72 As String = "DecodeText3522x72"
+        Friend Shared ReadOnly Property DecodeText35232x32 As String = "DecodeText35232x32"
+        Friend Shared ReadOnly Property DecodeText35400x28 As String = "DecodeText35400x28"
+        Friend Shared ReadOnly Property DecodeText35480x34 As String = "DecodeText35480x34"
+        Friend Shared ReadOnly Property DecodeText35588x40 As String = "DecodeText35588x40"
+        Friend Shared ReadOnly Property DecodeText35630x14 As String = "DecodeText35630x14"
+        Friend Shared ReadOnly Property DecodeText35682x82 As String = "DecodeText35682x82"
+        Friend Shared ReadOnly Property DecodeText3596x22 As String = "DecodeText3596x22"
+        Friend Shared ReadOnly Property DecodeText36014x16 As String = "DecodeText36014x16"
+        Friend Shared ReadOnly Property DecodeText36188x96 As String = "DecodeText36188x96"
+        Friend Shared ReadOnly Property DecodeText36672x18 As String = "DecodeText36672x18"
+        Friend Shared ReadOnly Property DecodeText3668x46 As String = "DecodeText3668x46"
+        Friend Shared ReadOnly Property DecodeText3668x8 As String = "DecodeText3668x8"
+        Friend Shared ReadOnly Property DecodeText36782x32 As String = "DecodeText36782x32"
+        Friend Shared ReadOnly Property DecodeText36936x210 As String = "DecodeText36936x210"
+        Friend Shared ReadOnly Property DecodeText3702x8 As String = "DecodeText3702x8"
+        Friend Shared ReadOnly Property DecodeText37430x26 As String = "DecodeText37430x26"
+        Friend Shared ReadOnly Property DecodeText37846x128 As String = "DecodeText37846x128"
+        Friend Shared ReadOnly Property DecodeText38354x76 As String = "DecodeText38354x76"
+        Friend Shared ReadOnly Property DecodeText38430x74 As String = "DecodeText38430x74"
+        Friend Shared ReadOnly Property DecodeText38756x20 As String = "DecodeText38756x20"
+        Friend Shared ReadOnly Property DecodeText38846x32 As String = "DecodeText38846x32"
+        Friend Shared ReadOnly Property DecodeText39454x22 As String = "DecodeText39454x22"
+        Friend Shared ReadOnly Property DecodeText39502x22 As String = "DecodeText39502x22"
+        Friend Shared ReadOnly Property DecodeText39524x176 As String = "DecodeText39524x176"
+        Friend Shared ReadOnly Property DecodeText39700x42 As String = "DecodeText39700x42"
+        Friend Shared ReadOnly Property DecodeText40318x32 As String = "DecodeText40318x32"
+        Friend Shared ReadOnly Property DecodeText40434x42 As String = "DecodeText40434x42"
+        Friend Shared ReadOnly Property DecodeText40860x30 As String = "DecodeText40860x30"
+        Friend Shared ReadOnly Property DecodeText41338x50 As String = "DecodeText41338x50"
+        Friend Shared ReadOnly Property DecodeText4136x12 As String = "DecodeText4136x12"
+        Friend Shared ReadOnly Property DecodeText41668x22 As String = "DecodeText41668x22"
+        Friend Shared ReadOnly Property DecodeText42410x6 As String = "DecodeText42410x6"
+        Friend Shared ReadOnly Property DecodeText42508x32 As String = "DecodeText42508x32"
+        Friend Shared ReadOnly Property DecodeText42960x26 As String = "DecodeText42960x26"
+        Friend Shared ReadOnly Property DecodeText43070x38 As String = "DecodeText43070x38"
+        Friend Shared ReadOnly Property DecodeText4336x36 As String = "DecodeText4336x36"
+        Friend Shared ReadOnly Property DecodeText43512x128 As String = "DecodeText43512x128"
+        Friend Shared ReadOnly Property DecodeText43692x26 As String = "DecodeText43692x26"
+        Friend Shared ReadOnly Property DecodeText43786x16 As String = "DecodeText43786x16"
+        Friend Shared ReadOnly Property DecodeText43786x6 As String = "DecodeText43786x6"
+        Friend Shared ReadOnly Property DecodeText43846x74 As String = "DecodeText43846x74"
+        Friend Shared ReadOnly Property DecodeText43920x8 As String = "DecodeText43920x8"
+        Friend Shared ReadOnly Property DecodeText44184x34 As String = "DecodeText44184x34"
+        Friend Shared ReadOnly Property DecodeText44494x32 As String = "DecodeText44494x32"
+        Friend Shared ReadOnly Property DecodeText44692x40 As String = "DecodeText44692x40"
+        Friend Shared ReadOnly Property DecodeText44760x32 As String = "DecodeText44760x32"
+        Friend Shared ReadOnly Property DecodeText44844x152 As String = "DecodeText44844x152"
+        Friend Shared ReadOnly Property DecodeText45340x10 As String = "DecodeText45340x10"
+        Friend Shared ReadOnly Property DecodeText45340x18 As String = "DecodeText45340x18"
+        Friend Shared ReadOnly Property DecodeText46006x86 As String = "DecodeText46006x86"
+        Friend Shared ReadOnly Property DecodeText46092x38 As String = "DecodeText46092x38"
+        Friend Shared ReadOnly Property DecodeText46178x20 As String = "DecodeText46178x20"
+        Friend Shared ReadOnly Property DecodeText46860x148 As String = "DecodeText46860x148"
+        Friend Shared ReadOnly Property DecodeText47070x44 As String = "DecodeText47070x44"
+        Friend Shared ReadOnly Property DecodeText47240x4 As String = "DecodeText47240x4"
+        Friend Shared ReadOnly Property DecodeText47240x6 As String = "DecodeText47240x6"
+        Friend Shared ReadOnly Property DecodeText47650x78 As String = "DecodeText47650x78"
+        Friend Shared ReadOnly Property DecodeText4822x14 As String = "DecodeText4822x14"
+        Friend Shared ReadOnly Property DecodeText48500x36 As String = "DecodeText48500x36"
+        Friend Shared ReadOnly Property DecodeText48724x62 As String = "DecodeText48724x62"
+        Friend Shared ReadOnly Property DecodeText49300x60 As String = "DecodeText49300x60"
+        Friend Shared ReadOnly Property DecodeText49360x36 As String = "DecodeText49360x36"
+        Friend Shared ReadOnly Property DecodeText4984x24 As String = "DecodeText4984x24"
+        Friend Shared ReadOnly Property DecodeText5142x14 As String = "DecodeText5142x14"
+        Friend Shared ReadOnly Property DecodeText52x4 As String = "DecodeText52x4"
+        Friend Shared ReadOnly Property DecodeText5412x10 As String = "DecodeText5412x10"
+        Friend Shared ReadOnly Property DecodeText5422x84 As String = "DecodeText5422x84"
+        Friend Shared ReadOnly Property DecodeText54x2 As String = "DecodeText54x2"
+        Friend Shared ReadOnly Property DecodeText5876x20 As String = "DecodeText5876x20"
+        Friend Shared ReadOnly Property DecodeText604x8 As String = "DecodeText604x8"
+        Friend Shared ReadOnly Property DecodeText612x8 As String = "DecodeText612x8"
+        Friend Shared ReadOnly Property DecodeText6348x66 As String = "DecodeText6348x66"
+        Friend Shared ReadOnly Property DecodeText6576x20 As String = "DecodeText6576x20"
+        Friend Shared ReadOnly Property DecodeText6644x6 As String = "DecodeText6644x6"
+        Friend Shared ReadOnly Property DecodeText6686x18 As String = "DecodeText6686x18"
+        Friend Shared ReadOnly Property DecodeText674x2 As String = "DecodeText674x2"
+        Friend Shared ReadOnly Property DecodeText682x24 As String = "DecodeText682x24"
+        Friend Shared ReadOnly Property DecodeText6940x16 As String = "DecodeText6940x16"
+        Friend Shared ReadOnly Property DecodeText6948x2 As String = "DecodeText6948x2"
+        Friend Shared ReadOnly Property DecodeText7064x12 As String = "DecodeText7064x12"
+        Friend Shared ReadOnly Property DecodeText706x2 As String = "DecodeText706x2"
+        Friend Shared ReadOnly Property DecodeText714x2 As String = "DecodeText714x2"
+        Friend Shared ReadOnly Property DecodeText7158x18 As String = "DecodeText7158x18"
+        Friend Shared ReadOnly Property DecodeText7332x78 As String = "DecodeText7332x78"
+        Friend Shared ReadOnly Property DecodeText740x2 As String = "DecodeText740x2"
+        Friend Shared ReadOnly Property DecodeText7528x30 As String = "DecodeText7528x30"
+        Friend Shared ReadOnly Property DecodeText7558x60 As String = "DecodeText7558x60"
+        Friend Shared ReadOnly Property DecodeText7674x20 As String = "DecodeText7674x20"
+        Friend Shared ReadOnly Property DecodeText7726x24 As String = "DecodeText7726x24"
+        Friend Shared ReadOnly Property DecodeText7920x14 As String = "DecodeText7920x14"
+        Friend Shared ReadOnly Property DecodeText7966x20 As String = "DecodeText7966x20"
+        Friend Shared ReadOnly Property DecodeText8484x38 As String = "DecodeText8484x38"
+        Friend Shared ReadOnly Property DecodeText8728x150 As String = "DecodeText8728x150"
+        Friend Shared ReadOnly Property DecodeText878x154 As String = "DecodeText878x154"
+        Friend Shared ReadOnly Property DecodeText878x4 As String = "DecodeText878x4"
+        Friend Shared ReadOnly Property DecodeText878x8 As String = "DecodeText878x8"
+        Friend Shared ReadOnly Property DecodeText9136x52 As String = "DecodeText9136x52"
+        Friend Shared ReadOnly Property DecodeText9316x40 As String = "DecodeText9316x40"
+        Friend Shared ReadOnly Property DecodeText9560x22 As String = "DecodeText9560x22"
+        Friend Shared ReadOnly Property DecodeText9568x14 As String = "DecodeText9568x14"
+        Friend Shared ReadOnly Property DecodeText9672x32 As String = "DecodeText9672x32"
+        Friend Shared ReadOnly Property DecodeText9760x78 As String = "DecodeText9760x78"
+        Friend Shared ReadOnly Property DecodeText9858x40 As String = "DecodeText9858x40"
+        Friend Shared ReadOnly Property DecodeTextGroupMessage As String = "DecodeTextGroupMessage"
+        Friend Shared ReadOnly Property DecodeTextIdAttribute As String = "DecodeTextIdAttribute"
+        Friend Shared ReadOnly Property DecodeTextItemLabel As String = "DecodeTextItemLabel"
+        Friend Shared ReadOnly Property DecodeTextNameAttribute As String = "DecodeTextNameAttribute"
+        Friend Shared ReadOnly Property DecodeTextRootLogSource As String = "DecodeTextRootLogSource"
+        Friend Shared ReadOnly Property DecodedText001 As String = "DecodedText001"
+        Friend Shared ReadOnly Property DecodedText014 As String = "DecodedText014"
+        Friend Shared ReadOnly Property DecodedText015 As String = "DecodedText015"
+        Friend Shared ReadOnly Property DecodedText016 As String = "DecodedText016"
+        Friend Shared ReadOnly Property DecodedText017 As String = "DecodedText017"
+        Friend Shared ReadOnly Property DecodedText018 As String = "DecodedText018"
+        Friend Shared ReadOnly Property DecodedText019 As String = "DecodedText019"
+        Friend Shared ReadOnly Property DecodedText020 As String = "DecodedText020"
+        Friend Shared ReadOnly Property DecodedText258 As String = "DecodedText258"
+        Friend Shared ReadOnly Property DecodedText334 As String = "DecodedText334"
+        Friend Shared ReadOnly Property DecodedText338 As String = "DecodedText338"
+        Friend Shared ReadOnly Property DecodedText341 As String = "DecodedText341"
+        Friend Shared ReadOnly Property DecodedText342 As String = "DecodedText342"
+        Friend Shared ReadOnly Property DecodedText343 As String = "DecodedText343"
+        Friend Shared ReadOnly Property DecodedText344 As String = "DecodedText344"
+        Friend Shared ReadOnly Property DecodedText345 As String = "DecodedText345"
+        Friend Shared ReadOnly Property DecodedText346 As String = "DecodedText346"
+        Friend Shared ReadOnly Property DecodedText347 As String = "DecodedText347"
+        Friend Shared ReadOnly Property DecodedText353 As String = "DecodedText353"
+        Friend Shared ReadOnly Property DecodedText356 As String = "DecodedText356"
+        Friend Shared ReadOnly Property DecodedText359 As String = "DecodedText359"
+        Friend Shared ReadOnly Property DecodedText370 As String = "DecodedText370"
+        Friend Shared ReadOnly Property DecodedText371 As String = "DecodedText371"
+        Friend Shared ReadOnly Property DecodedText372 As String = "DecodedText372"
+        Friend Shared ReadOnly Property DecodedText374 As String = "DecodedText374"
+        Friend Shared ReadOnly Property DecodedText375 As String = "DecodedText375"
+        Friend Shared ReadOnly Property DecodedText376 As String = "DecodedText376"
+        Friend Shared ReadOnly Property DecodedText377 As String = "DecodedText377"
+        Friend Shared ReadOnly Property DecodedText378 As String = "DecodedText378"
+        Friend Shared ReadOnly Property DecodedText379 As String = "DecodedText379"
+        Friend Shared ReadOnly Property DecodedText380 As String = "DecodedText380"
+        Friend Shared ReadOnly Property DecodedText381 As String = "DecodedText381"
+        Friend Shared ReadOnly Property DecodedText382 As String = "DecodedText382"
+        Friend Shared ReadOnly Property DecodedText383 As String = "DecodedText383"
+        Friend Shared ReadOnly Property DecodedText384 As String = "DecodedText384"
+        Friend Shared ReadOnly Property DecodedText385 As String = "DecodedText385"
+        Friend Shared ReadOnly Property DecodedText386 As String = "DecodedText386"
+        Friend Shared ReadOnly Property DecodedText388 As String = "DecodedText388"
+        Friend Shared ReadOnly Property DecodedText389 As String = "DecodedText389"
+        Friend Shared ReadOnly Property DecodedText390 As String = "DecodedText390"
+        Friend Shared ReadOnly Property DecodedText391 As String = "DecodedText391"
+        Friend Shared ReadOnly Property DecodedText392 As String = "DecodedText392"
+        Friend Shared ReadOnly Property DecodedText393 As String = "DecodedText393"
+        Friend Shared ReadOnly Property DecodedText394 As String = "DecodedText394"
+        Friend Shared ReadOnly Property DecodedText395 As String = "DecodedText395"
+        Friend Shared ReadOnly Property DecodedText396 As String = "DecodedText396"
+        Friend Shared ReadOnly Property DecodedText397 As String = "DecodedText397"
+        Friend Shared ReadOnly Property DecodedText398 As String = "DecodedText398"
+        Friend Shared ReadOnly Property DecodedText399 As String = "DecodedText399"
+        Friend Shared ReadOnly Property DecodedText400 As String = "DecodedText400"
+        Friend Shared ReadOnly Property DecodedText401 As String = "DecodedText401"
+        Friend Shared ReadOnly Property DecodedText402 As String = "DecodedText402"
+        Friend Shared ReadOnly Property DecodedText403 As String = "DecodedText403"
+        Friend Shared ReadOnly Property DecodedText404 As String = "DecodedText404"
+        Friend Shared ReadOnly Property DecodedText405 As String = "DecodedText405"
+        Friend Shared ReadOnly Property DecodedText406 As String = "DecodedText406"
+        Friend Shared ReadOnly Property DecodedText407 As String = "DecodedText407"
+        Friend Shared ReadOnly Property DecodedText408 As String = "DecodedText408"
+        Friend Shared ReadOnly Property DecodedText409 As String = "DecodedText409"
+        Friend Shared ReadOnly Property DecodedText410 As String = "DecodedText410"
+        Friend Shared ReadOnly Property DecodedText411 As String = "DecodedText411"
+        Friend Shared ReadOnly Property DecodedText412 As String = "DecodedText412"
+        Friend Shared ReadOnly Property DecodedText413 As String = "DecodedText413"
+        Friend Shared ReadOnly Property DecodedText414 As String = "DecodedText414"
+        Friend Shared ReadOnly Property DecodedText415 As String = "DecodedText415"
+        Friend Shared ReadOnly Property DecodedText416 As String = "DecodedText416"
+        Friend Shared ReadOnly Property DecodedText417 As String = "DecodedText417"
+        Friend Shared ReadOnly Property DecodedText418 As String = "DecodedText418"
+        Friend Shared ReadOnly Property DecodedText419 As String = "DecodedText419"
+        Friend Shared ReadOnly Property DecodedText420 As String = "DecodedText420"
+        Friend Shared ReadOnly Property DecodedText421 As String = "DecodedText421"
+        Friend Shared ReadOnly Property DecodedText422 As String = "DecodedText422"
+        Friend Shared ReadOnly Property DecodedText423 As String = "DecodedText423"
+        Friend Shared ReadOnly Property DecodedTextEl As String = "DecodedTextEl"
+        Friend Shared ReadOnly Property DecodedTextIota As String = "DecodedTextIota"
+        Friend Shared ReadOnly Property DecodedTextNu As String = "DecodedTextNu"
+        Friend Shared ReadOnly Property DecodedTextO As String = "DecodedTextO"
+        Friend Shared ReadOnly Property DecodedTextOmicron As String = "DecodedTextOmicron"
+        Friend Shared ReadOnly Property DecodedTextSha As String = "DecodedTextSha"
+        Friend Shared ReadOnly Property DecodedTextShortI As String = "DecodedTextShortI"
+        Friend Shared ReadOnly Property DecodedTextTse As String = "DecodedTextTse"
+        Friend Shared ReadOnly Property DecodedTextUpsilon As String = "DecodedTextUpsilon"
+        Friend Shared ReadOnly Property DecodedTextUpsilonAcute As String = "DecodedTextUpsilonAcute"
+        Friend Shared ReadOnly Property DecodedTextYo As String = "DecodedTextYo"
+        Friend Shared ReadOnly Property DecodedTextZe As String = "DecodedTextZe"
+        Friend Shared ReadOnly Property DefaultHashParam As String = "DefaultHashParam"
+        Friend Shared ReadOnly Property DefaultListUrl As String = "DefaultListUrl"
+        Friend Shared ReadOnly Property DefaultPagingParam As String = "DefaultPagingParam"
+        Friend Shared ReadOnly Property DefaultQueryXml As String = "DefaultQueryXml"
+        Friend Shared ReadOnly Property DefaultVersion As String = "DefaultVersion"
+        Friend Shared ReadOnly Property DefaultVersionText As String = "DefaultVersionText"
+        Friend Shared ReadOnly Property DefaultViewFieldsXml As String = "DefaultViewFieldsXml"
+        Friend Shared ReadOnly Property DefaultsElementName As String = "DefaultsElementName"
+        Friend Shared ReadOnly Property DeleteAttachmentErrorMessage As String = "DeleteAttachmentErrorMessage"
+        Friend Shared ReadOnly Property DescriptionAttributeName As String = "DescriptionAttributeName"
+        Friend Shared ReadOnly Property DisplayAttributeText As String = "DisplayAttributeText"
+        Friend Shared ReadOnly Property DisplayNameAttribute As String = "DisplayNameAttribute"
+        Friend Shared ReadOnly Property DisposeEntryContext As String = "DisposeEntryContext"
+        Friend Shared ReadOnly Property DisposeEntryFailedText As String = "DisposeEntryFailedText"
+        Friend Shared ReadOnly Property DisposeMethodText As String = "DisposeMethodText"
+        Friend Shared ReadOnly Property DisposingEntryText As String = "DisposingEntryText"
+        Friend Shared ReadOnly Property DownloadMethod As String = "DownloadMethod"
+        Friend Shared ReadOnly Property ElementEnd As String = "ElementEnd"
+        Friend Shared ReadOnly Property ElementLoadError As String = "ElementLoadError"
+        Friend Shared ReadOnly Property EmptyContentClass As String = "EmptyContentClass"
+        Friend Shared ReadOnly Property EmptyDocumentText As String = "EmptyDocumentText"
+        Friend Shared ReadOnly Property EmptyItemText As String = "EmptyItemText"
+        Friend Shared ReadOnly Property EmptyResultMessage As String = "EmptyResultMessage"
+        Friend Shared ReadOnly Property EmptyTagXml As String = "EmptyTagXml"
+        Friend Shared ReadOnly Property EncodedTypeText As String = "EncodedTypeText"
+        Friend Shared ReadOnly Property EndCollectErrorText As String = "EndCollectErrorText"
+        Friend Shared ReadOnly Property EnterpriseCompletedSource As String = "EnterpriseCompletedSource"
+        Friend Shared ReadOnly Property EnterpriseQuerySource As String = "EnterpriseQuerySource"
+        Friend Shared ReadOnly Property EntryFoundText As String = "EntryFoundText"
+        Friend Shared ReadOnly Property EntryLabel As String = "EntryLabel"
+        Friend Shared ReadOnly Property EntryNotFoundText As String = "EntryNotFoundText"
+        Friend Shared ReadOnly Property EntryStillActive As String = "EntryStillActive"
+        Friend Shared ReadOnly Property ErrorMessageLabel As String = "ErrorMessageLabel"
+        Friend Shared ReadOnly Property ErrorNodeName As String = "ErrorNodeName"
+        Friend Shared ReadOnly Property ExtraParamName As String = "ExtraParamName"
+        Friend Shared ReadOnly Property FailureLogCategory As String = "FailureLogCategory"
+        Friend Shared ReadOnly Property FieldAlias01 As String = "FieldAlias01"
+        Friend Shared ReadOnly Property FieldAlias02 As String = "FieldAlias02"
+        Friend Shared ReadOnly Property FieldAlias03 As String = "FieldAlias03"
+        Friend Shared ReadOnly Property FieldAlias04 As String = "FieldAlias04"
+        Friend Shared ReadOnly Property FieldAlias05 As String = "FieldAlias05"
+        Friend Shared ReadOnly Property FieldAlias06 As String = "FieldAlias06"
+        Friend Shared ReadOnly Property FieldAlias07 As String = "FieldAlias07"
+        Friend Shared ReadOnly Property FieldAlias08 As String = "FieldAlias08"
+        Friend Shared ReadOnly Property FieldAlias09 As String = "FieldAlias09"
+        Friend Shared ReadOnly Property FieldAlias10 As String = "FieldAlias10"
+        Friend Shared ReadOnly Property FieldAlias11 As String = "FieldAlias11"
+        Friend Shared ReadOnly Property FieldAlias12 As String = "FieldAlias12"
+        Friend Shared ReadOnly Property FieldElementName As String = "FieldElementName"
+        Friend Shared ReadOnly Property FieldLoadContext As String = "FieldLoadContext"
+        Friend Shared ReadOnly Property FieldMethodElementName As String = "FieldMethodElementName"
+        Friend Shared ReadOnly Property FieldNameAttributeText As String = "FieldNameAttributeText"
+        Friend Shared ReadOnly Property FieldNameLogSource As String = "FieldNameLogSource"
+        Friend Shared ReadOnly Property FieldRefStartTag As String = "FieldRefStartTag"
+        Friend Shared ReadOnly Property FieldTarget12 As String = "FieldTarget12"
+        Friend Shared ReadOnly Property FieldsElementName As String = "FieldsElementName"
+        Friend Shared ReadOnly Property FieldsLogText As String = "FieldsLogText"
+        Friend Shared ReadOnly Property FieldsParam As String = "FieldsParam"
+        Friend Shared ReadOnly Property FieldsTag As String = "FieldsTag"
+        Friend Shared ReadOnly Property FileDirRefField As String = "FileDirRefField"
+        Friend Shared ReadOnly Property FileExtensionKey As String = "FileExtensionKey"
+        Friend Shared ReadOnly Property FileKeyPrefix As String = "FileKeyPrefix"
+        Friend Shared ReadOnly Property FileOptionName As String = "FileOptionName"
+        Friend Shared ReadOnly Property FileOptionsTemplate As String = "FileOptionsTemplate"
+        Friend Shared ReadOnly Property FileRefText As String = "FileRefText"
+        Friend Shared ReadOnly Property FileRequestTemplate As String = "FileRequestTemplate"
+        Friend Shared ReadOnly Property FileTypeSuffixText As String = "FileTypeSuffixText"
+        Friend Shared ReadOnly Property FileUrlKey As String = "FileUrlKey"
+        Friend Shared ReadOnly Property FindAreaTitle As String = "FindAreaTitle"
+        Friend Shared ReadOnly Property FindMissingContext As String = "FindMissingContext"
+        Friend Shared ReadOnly Property FindMissingFailed As String = "FindMissingFailed"
+        Friend Shared ReadOnly Property FindViewFailed As String = "FindViewFailed"
+        Friend Shared ReadOnly Property FlagParamName As String = "FlagParamName"
+        Friend Shared ReadOnly Property FlagParamValue As String = "FlagParamValue"
+        Friend Shared ReadOnly Property FlatBaseViewPrefix As String = "FlatBaseViewPrefix"
+        Friend Shared ReadOnly Property FlushPendingContext As String = "FlushPendingContext"
+        Friend Shared ReadOnly Property FolderAttribute As String = "FolderAttribute"
+        Friend Shared ReadOnly Property FolderAttributeText As String = "FolderAttributeText"
+        Friend Shared ReadOnly Property FolderMarker As String = "FolderMarker"
+        Friend Shared ReadOnly Property FolderSeparator As String = "FolderSeparator"
+        Friend Shared ReadOnly Property FolderTagEnd As String = "FolderTagEnd"
+        Friend Shared ReadOnly Property FolderTagStart As String = "FolderTagStart"
+        Friend Shared ReadOnly Property FolderTypeSuffix As String = "FolderTypeSuffix"
+        Friend Shared ReadOnly Property FolderTypeText As String = "FolderTypeText"
+        Friend Shared ReadOnly Property FormFieldEnd As String = "FormFieldEnd"
+        Friend Shared ReadOnly Property FormFieldSeparator As String = "FormFieldSeparator"
+        Friend Shared ReadOnly Property FormFieldStart As String = "FormFieldStart"
+        Friend Shared ReadOnly Property FormPostMethod As String = "FormPostMethod"
+        Friend Shared ReadOnly Property FormValueEnd As String = "FormValueEnd"
+        Friend Shared ReadOnly Property FormValueStart As String = "FormValueStart"
+        Friend Shared ReadOnly Property FormatParamName As String = "FormatParamName"
+        Friend Shared ReadOnly Property FormatParamValue As String = "FormatParamValue"
+        Friend Shared ReadOnly Property ForwardSlashText As String = "ForwardSlashText"
+        Friend Shared ReadOnly Property GetListByUrlPauseText As String = "GetListByUrlPauseText"
+        Friend Shared ReadOnly Property GetListByUrlRetriedText As String = "GetListByUrlRetriedText"
+        Friend Shared ReadOnly Property GetListByUrlRetryText As String = "GetListByUrlRetryText"
+        Friend Shared ReadOnly Property GetListContext As String = "GetListContext"
+        Friend Shared ReadOnly Property GetListFailedText As String = "GetListFailedText"
+        Friend Shared ReadOnly Property GetListItemsErrorMessage As String = "GetListItemsErrorMessage"
+        Friend Shared ReadOnly Property GetListItemsFaultText As String = "GetListItemsFaultText"
+        Friend Shared ReadOnly Property GetListItemsPrefix As String = "GetListItemsPrefix"
+        Friend Shared ReadOnly Property GetListPauseText As String = "GetListPauseText"
+        Friend Shared ReadOnly Property GetListRetriedText As String = "GetListRetriedText"
+        Friend Shared ReadOnly Property GetListRetryText As String = "GetListRetryText"
+        Friend Shared ReadOnly Property GetUrlSegmentsContext As String = "GetUrlSegmentsContext"
+        Friend Shared ReadOnly Property GetUrlSegmentsFailedText As String = "GetUrlSegmentsFailedText"
+        Friend Shared ReadOnly Property GetVersionsContext As String = "GetVersionsContext"
+        Friend Shared ReadOnly Property GetVersionsFailedText As String = "GetVersionsFailedText"
+        Friend Shared ReadOnly Property GetVersionsFaultText As String = "GetVersionsFaultText"
+        Friend Shared ReadOnly Property GetVersionsWithMetadataFaultText As String = "GetVersionsWithMetadataFaultText"
+        Friend Shared ReadOnly Property GetViewContext As String = "GetViewContext"
+        Friend Shared ReadOnly Property GetViewFailedText As String = "GetViewFailedText"
+        Friend Shared ReadOnly Property HandlerErrorText As String = "HandlerErrorText"
+        Friend Shared ReadOnly Property HashParamPrefix As String = "HashParamPrefix"
+        Friend Shared ReadOnly Property HashSeparator As String = "HashSeparator"
+        Friend Shared ReadOnly Property HashSuffix As String = "HashSuffix"
+        Friend Shared ReadOnly Property HiddenAttribute As String = "HiddenAttribute"
+        Friend Shared ReadOnly Property IdAttribute As String = "IdAttribute"
+        Friend Shared ReadOnly Property IdAttributeName As String = "IdAttributeName"
+        Friend Shared ReadOnly Property IdField As String = "IdField"
+        Friend Shared ReadOnly Property IdFieldName As String = "IdFieldName"
+        Friend Shared ReadOnly Property IncludeContentTypeIdText As String = "IncludeContentTypeIdText"
+        Friend Shared ReadOnly Property InnerErrorText As String = "InnerErrorText"
+        Friend Shared ReadOnly Property InnerSoapFaultText As String = "InnerSoapFaultText"
+        Friend Shared ReadOnly Property InputSuffix As String = "InputSuffix"
+        Friend Shared ReadOnly Property InsertText As String = "InsertText"
+        Friend Shared ReadOnly Property InvalidAttachmentText As String = "InvalidAttachmentText"
+        Friend Shared ReadOnly Property InvalidInputUrlText As String = "InvalidInputUrlText"
+        Friend Shared ReadOnly Property ItemCountSuffix As String = "ItemCountSuffix"
+        Friend Shared ReadOnly Property ItemError As String = "ItemError"
+        Friend Shared ReadOnly Property ItemErrorText As String = "ItemErrorText"
+        Friend Shared ReadOnly Property ItemIdKey As String = "ItemIdKey"
+        Friend Shared ReadOnly Property ItemNameAttributeText As String = "ItemNameAttributeText"
+        Friend Shared ReadOnly Property ItemTypeText As String = "ItemTypeText"
+        Friend Shared ReadOnly Property ItemUrlSuffix As String = "ItemUrlSuffix"
+        Friend Shared ReadOnly Property ItemsCompletedMethodText As String = "ItemsCompletedMethodText"
+        Friend Shared ReadOnly Property LabelKeyText As String = "LabelKeyText"
+        Friend Shared ReadOnly Property LeafAttributeText As String = "LeafAttributeText"
+        Friend Shared ReadOnly Property LinkExtensionText As String = "LinkExtensionText"
+        Friend Shared ReadOnly Property LinkFallbackAttributeText As String = "LinkFallbackAttributeText"
+        Friend Shared ReadOnly Property LinkPrefixText As String = "LinkPrefixText"
+        Friend Shared ReadOnly Property LinkSuffixText As String = "LinkSuffixText"
+        Friend Shared ReadOnly Property ListCommandMethod As String = "ListCommandMethod"
+        Friend Shared ReadOnly Property ListDataCommand As String = "ListDataCommand"
+        Friend Shared ReadOnly Property ListDataLogSource As String = "ListDataLogSource"
+        Friend Shared ReadOnly Property ListDataUrlTemplate As String = "ListDataUrlTemplate"
+        Friend Shared ReadOnly Property ListEntryLabel As String = "ListEntryLabel"
+        Friend Shared ReadOnly Property ListItemsEventId As String = "ListItemsEventId"
+        Friend Shared ReadOnly Property ListMetadataIssueText As String = "ListMetadataIssueText"
+        Friend Shared ReadOnly Property ListParamPrefix As String = "ListParamPrefix"
+        Friend Shared ReadOnly Property ListQueryMethod As String = "ListQueryMethod"
+        Friend Shared ReadOnly Property ListQueryTemplate As String = "ListQueryTemplate"
+        Friend Shared ReadOnly Property ListUrlAttributeName As String = "ListUrlAttributeName"
+        Friend Shared ReadOnly Property ListsEventId As String = "ListsEventId"
+        Friend Shared ReadOnly Property LoadAttachmentsContext As String = "LoadAttachmentsContext"
+        Friend Shared ReadOnly Property LoadFailedText As String = "LoadFailedText"
+        Friend Shared ReadOnly Property LoadPermissionsContext As String = "LoadPermissionsContext"
+        Friend Shared ReadOnly Property LoadRecordsLogSource As String = "LoadRecordsLogSource"
+        Friend Shared ReadOnly Property LoadRolesContext As String = "LoadRolesContext"
+        Friend Shared ReadOnly Property LoadXmlLogSource As String = "LoadXmlLogSource"
+        Friend Shared ReadOnly Property LogCategory As String = "LogCategory"
+        Friend Shared ReadOnly Property LogCategoryError As String = "LogCategoryError"
+        Friend Shared ReadOnly Property LogCategoryFailure As String = "LogCategoryFailure"
+        Friend Shared ReadOnly Property LogCategoryRequest As String = "LogCategoryRequest"
+        Friend Shared ReadOnly Property LogCategoryWarning As String = "LogCategoryWarning"
+        Friend Shared ReadOnly Property LogClassName As String = "LogClassName"
+        Friend Shared ReadOnly Property LogCollectListItems As String = "LogCollectListItems"
+        Friend Shared ReadOnly Property LogCollectLists As String = "LogCollectLists"
+        Friend Shared ReadOnly Property LogCollectSubAreas As String = "LogCollectSubAreas"
+        Friend Shared ReadOnly Property LogCollectSystemLists As String = "LogCollectSystemLists"
+        Friend Shared ReadOnly Property LogCollectViews As String = "LogCollectViews"
+        Friend Shared ReadOnly Property LogCollectWebEntry As String = "LogCollectWebEntry"
+        Friend Shared ReadOnly Property LogCollectWebs As String = "LogCollectWebs"
+        Friend Shared ReadOnly Property LogFailureText As String = "LogFailureText"
+        Friend Shared ReadOnly Property LogGetListElement As String = "LogGetListElement"
+        Friend Shared ReadOnly Property LogGetWebMetadata As String = "LogGetWebMetadata"
+        Friend Shared ReadOnly Property LogListCollection As String = "LogListCollection"
+        Friend Shared ReadOnly Property LogMessage1 As String = "LogMessage1"
+        Friend Shared ReadOnly Property LogMessage10 As String = "LogMessage10"
+        Friend Shared ReadOnly Property LogMessage11 As String = "LogMessage11"
+        Friend Shared ReadOnly Property LogMessage12 As String = "LogMessage12"
+        Friend Shared ReadOnly Property LogMessage2 As String = "LogMessage2"
+        Friend Shared ReadOnly Property LogMessage3 As String = "LogMessage3"
+        Friend Shared ReadOnly Property LogMessage4 As String = "LogMessage4"
+        Friend Shared ReadOnly Property LogMessage5 As String = "LogMessage5"
+        Friend Shared ReadOnly Property LogMessage6 As String = "LogMessage6"
+        Friend Shared ReadOnly Property LogMessage7 As String = "LogMessage7"
+        Friend Shared ReadOnly Property LogMessage8 As String = "LogMessage8"
+        Friend Shared ReadOnly Property LogMessage9 As String = "LogMessage9"
+        Friend Shared ReadOnly Property LogSeparator As String = "LogSeparator"
+        Friend Shared ReadOnly Property LogSource As String = "LogSource"
+        Friend Shared ReadOnly Property LogSourceText As String = "LogSourceText"
+        Friend Shared ReadOnly Property LogStartCollection As String = "LogStartCollection"
+        Friend Shared ReadOnly Property LoggedInnerErrorText As String = "LoggedInnerErrorText"
+        Friend Shared ReadOnly Property LoggedInnerSoapFaultText As String = "LoggedInnerSoapFaultText"
+        Friend Shared ReadOnly Property LoggedNoInnerErrorText As String = "LoggedNoInnerErrorText"
+        Friend Shared ReadOnly Property LookupDelimiter As String = "LookupDelimiter"
+        Friend Shared ReadOnly Property LookupTypeText As String = "LookupTypeText"
+        Friend Shared ReadOnly Property MessagePrefixText As String = "MessagePrefixText"
+        Friend Shared ReadOnly Property MessageSeparator As String = "MessageSeparator"
+        Friend Shared ReadOnly Property MethodElementName As String = "MethodElementName"
+        Friend Shared ReadOnly Property MissingValueText As String = "MissingValueText"
+        Friend Shared ReadOnly Property ModifiedDateError As String = "ModifiedDateError"
+        Friend Shared ReadOnly Property ModifiedKey As String = "ModifiedKey"
+        Friend Shared ReadOnly Property ModifiedSplitError As String = "ModifiedSplitError"
+        Friend Shared ReadOnly Property NameAttribute As String = "NameAttribute"
+        Friend Shared ReadOnly Property NameAttributeName As String = "NameAttributeName"
+        Friend Shared ReadOnly Property NextPageAttribute As String = "NextPageAttribute"
+        Friend Shared ReadOnly Property NoInnerErrorText As String = "NoInnerErrorText"
+        Friend Shared ReadOnly Property NodeValueStart As String = "NodeValueStart"
+        Friend Shared ReadOnly Property NotificationMethod As String = "NotificationMethod"
+        Friend Shared ReadOnly Property NotificationTemplate As String = "NotificationTemplate"
+        Friend Shared ReadOnly Property ObjectTypeAttribute As String = "ObjectTypeAttribute"
+        Friend Shared ReadOnly Property ObjectTypeAttributeText As String = "ObjectTypeAttributeText"
+        Friend Shared ReadOnly Property OptionParam1 As String = "OptionParam1"
+        Friend Shared ReadOnly Property OptionParam2 As String = "OptionParam2"
+        Friend Shared ReadOnly Property OrdinalAttributeName As String = "OrdinalAttributeName"
+        Friend Shared ReadOnly Property OtherInformationMessage As String = "OtherInformationMessage"
+        Friend Shared ReadOnly Property PagedAttribute As String = "PagedAttribute"
+        Friend Shared ReadOnly Property PagedQueryParam As String = "PagedQueryParam"
+        Friend Shared ReadOnly Property PagingAttributeText As String = "PagingAttributeText"
+        Friend Shared ReadOnly Property PagingErrorMethodText As String = "PagingErrorMethodText"
+        Friend Shared ReadOnly Property PagingParamPrefix As String = "PagingParamPrefix"
+        Friend Shared ReadOnly Property PagingPrefixText As String = "PagingPrefixText"
+        Friend Shared ReadOnly Property PagingSuffixText As String = "PagingSuffixText"
+        Friend Shared ReadOnly Property PagingTagEnd As String = "PagingTagEnd"
+        Friend Shared ReadOnly Property PagingTagStart As String = "PagingTagStart"
+        Friend Shared ReadOnly Property PagingWebErrorMethodText As String = "PagingWebErrorMethodText"
+        Friend Shared ReadOnly Property PairMethod As String = "PairMethod"
+        Friend Shared ReadOnly Property PairTemplate As String = "PairTemplate"
+        Friend Shared ReadOnly Property ParamXmlEnd As String = "ParamXmlEnd"
+        Friend Shared ReadOnly Property ParamXmlLogSource As String = "ParamXmlLogSource"
+        Friend Shared ReadOnly Property ParamXmlStart As String = "ParamXmlStart"
+        Friend Shared ReadOnly Property ParentTypeName As String = "ParentTypeName"
+        Friend Shared ReadOnly Property ParseRecordLogSource As String = "ParseRecordLogSource"
+        Friend Shared ReadOnly Property PathSeparator As String = "PathSeparator"
+        Friend Shared ReadOnly Property PermissionMaskAttributeName As String = "PermissionMaskAttributeName"
+        Friend Shared ReadOnly Property PermissionObjectType As String = "PermissionObjectType"
+        Friend Shared ReadOnly Property PostMethod As String = "PostMethod"
+        Friend Shared ReadOnly Property ProcessResultLogSource As String = "ProcessResultLogSource"
+        Friend Shared ReadOnly Property ProcessResultSource As String = "ProcessResultSource"
+        Friend Shared ReadOnly Property PropertyLoadError As String = "PropertyLoadError"
+        Friend Shared ReadOnly Property QueryConstructionIssueText As String = "QueryConstructionIssueText"
+        Friend Shared ReadOnly Property QueryElementName As String = "QueryElementName"
+        Friend Shared ReadOnly Property QueryJoinText As String = "QueryJoinText"
+        Friend Shared ReadOnly Property QueryLogCategory As String = "QueryLogCategory"
+        Friend Shared ReadOnly Property QueryNodeName As String = "QueryNodeName"
+        Friend Shared ReadOnly Property QueryOptionsElementName As String = "QueryOptionsElementName"
+        Friend Shared ReadOnly Property QueryOptionsPrefix As String = "QueryOptionsPrefix"
+        Friend Shared ReadOnly Property QueryOptionsSuffix As String = "QueryOptionsSuffix"
+        Friend Shared ReadOnly Property QueryPagePath As String = "QueryPagePath"
+        Friend Shared ReadOnly Property QueryPrefixText As String = "QueryPrefixText"
+        Friend Shared ReadOnly Property QueryRequestLogSource As String = "QueryRequestLogSource"
+        Friend Shared ReadOnly Property QueryStringFirstTemplate As String = "QueryStringFirstTemplate"
+        Friend Shared ReadOnly Property QueryStringLogSource As String = "QueryStringLogSource"
+        Friend Shared ReadOnly Property QueryStringNextTemplate As String = "QueryStringNextTemplate"
+        Friend Shared ReadOnly Property QuerySuffixText As String = "QuerySuffixText"
+        Friend Shared ReadOnly Property QueryWhereStartText As String = "QueryWhereStartText"
+        Friend Shared ReadOnly Property QueryXmlLogSource As String = "QueryXmlLogSource"
+        Friend Shared ReadOnly Property QueryXmlPageLogSource As String = "QueryXmlPageLogSource"
+        Friend Shared ReadOnly Property RawResponseMethod As String = "RawResponseMethod"
+        Friend Shared ReadOnly Property ReadFieldMethodText As String = "ReadFieldMethodText"
+        Friend Shared ReadOnly Property ReadFieldsMethodText As String = "ReadFieldsMethodText"
+        Friend Shared ReadOnly Property ReadItemsMethodText As String = "ReadItemsMethodText"
+        Friend Shared ReadOnly Property ReadRowsLogSource As String = "ReadRowsLogSource"
+        Friend Shared ReadOnly Property RecordDictionaryLogSource As String = "RecordDictionaryLogSource"
+        Friend Shared ReadOnly Property RecordsTableName As String = "RecordsTableName"
+        Friend Shared ReadOnly Property RecursiveAllAttributeText As String = "RecursiveAllAttributeText"
+        Friend Shared ReadOnly Property RefAttributeText As String = "RefAttributeText"
+        Friend Shared ReadOnly Property RegisterEntryContext As String = "RegisterEntryContext"
+        Friend Shared ReadOnly Property ReleaseEntryContext As String = "ReleaseEntryContext"
+        Friend Shared ReadOnly Property RequestBodyStart As String = "RequestBodyStart"
+        Friend Shared ReadOnly Property RequestCancelledText As String = "RequestCancelledText"
+        Friend Shared ReadOnly Property RequestContentType As String = "RequestContentType"
+        Friend Shared ReadOnly Property RequestEnvelopeEnd As String = "RequestEnvelopeEnd"
+        Friend Shared ReadOnly Property RequestEnvelopeTemplate As String = "RequestEnvelopeTemplate"
+        Friend Shared ReadOnly Property ResponseHeaderEnd As String = "ResponseHeaderEnd"
+        Friend Shared ReadOnly Property ResultDocumentXml As String = "ResultDocumentXml"
+        Friend Shared ReadOnly Property ResultLogCategory As String = "ResultLogCategory"
+        Friend Shared ReadOnly Property ResultRootName As String = "ResultRootName"
+        Friend Shared ReadOnly Property ResultSetLogSource As String = "ResultSetLogSource"
+        Friend Shared ReadOnly Property ResultStartTag As String = "ResultStartTag"
+        Friend Shared ReadOnly Property RetryFailedText As String = "RetryFailedText"
+        Friend Shared ReadOnly Property RetryMarker As String = "RetryMarker"
+        Friend Shared ReadOnly Property RetryRequestText As String = "RetryRequestText"
+        Friend Shared ReadOnly Property RoleIdAttributeName As String = "RoleIdAttributeName"
+        Friend Shared ReadOnly Property RootPathText As String = "RootPathText"
+        Friend Shared ReadOnly Property RowClose As String = "RowClose"
+        Friend Shared ReadOnly Property RowElementName As String = "RowElementName"
+        Friend Shared ReadOnly Property RowLimitElementName As String = "RowLimitElementName"
+        Friend Shared ReadOnly Property RowTag As String = "RowTag"
+        Friend Shared ReadOnly Property RowTagText As String = "RowTagText"
+        Friend Shared ReadOnly Property RowsNodeText As String = "RowsNodeText"
+        Friend Shared ReadOnly Property RowsTag As String = "RowsTag"
+        Friend Shared ReadOnly Property SchemaNameColumn As String = "SchemaNameColumn"
+        Friend Shared ReadOnly Property SchemaTableName As String = "SchemaTableName"
+        Friend Shared ReadOnly Property ScopeText As String = "ScopeText"
+        Friend Shared ReadOnly Property SearchCategoryText As String = "SearchCategoryText"
+        Friend Shared ReadOnly Property SeekText As String = "SeekText"
+        Friend Shared ReadOnly Property SendRequestLogSource As String = "SendRequestLogSource"
+        Friend Shared ReadOnly Property ServerUrlAttributeText As String = "ServerUrlAttributeText"
+        Friend Shared ReadOnly Property ServicePath As String = "ServicePath"
+        Friend Shared ReadOnly Property SiteRequestLogSource As String = "SiteRequestLogSource"
+        Friend Shared ReadOnly Property SiteServicePath As String = "SiteServicePath"
+        Friend Shared ReadOnly Property SlashText As String = "SlashText"
+        Friend Shared ReadOnly Property SoapActionHeader As String = "SoapActionHeader"
+        Friend Shared ReadOnly Property SoapActionValue As String = "SoapActionValue"
+        Friend Shared ReadOnly Property SoapFaultText As String = "SoapFaultText"
+        Friend Shared ReadOnly Property SoapStackTraceText As String = "SoapStackTraceText"
+        Friend Shared ReadOnly Property SpecialTypeText As String = "SpecialTypeText"
+        Friend Shared ReadOnly Property StandardCompletedSource As String = "StandardCompletedSource"
+        Friend Shared ReadOnly Property StandardQuerySource As String = "StandardQuerySource"
+        Friend Shared ReadOnly Property StartParamName As String = "StartParamName"
+        Friend Shared ReadOnly Property StartQuerySource As String = "StartQuerySource"
+        Friend Shared ReadOnly Property StopMarker As String = "StopMarker"
+        Friend Shared ReadOnly Property StoppedMessage As String = "StoppedMessage"
+        Friend Shared ReadOnly Property SubAreaErrorText As String = "SubAreaErrorText"
+        Friend Shared ReadOnly Property SubAreasEventId As String = "SubAreasEventId"
+        Friend Shared ReadOnly Property SubCustomNodeFormat As String = "SubCustomNodeFormat"
+        Friend Shared ReadOnly Property SubCustomNodeText As String = "SubCustomNodeText"
+        Friend Shared ReadOnly Property TagCloseText As String = "TagCloseText"
+        Friend Shared ReadOnly Property TimestampInvariantLogSource As String = "TimestampInvariantLogSource"
+        Friend Shared ReadOnly Property TimestampLogSource As String = "TimestampLogSource"
+        Friend Shared ReadOnly Property TitleAttribute As String = "TitleAttribute"
+        Friend Shared ReadOnly Property TitleField As String = "TitleField"
+        Friend Shared ReadOnly Property TotalCountError As String = "TotalCountError"
+        Friend Shared ReadOnly Property TrackerCategoryText As String = "TrackerCategoryText"
+        Friend Shared ReadOnly Property TrueText As String = "TrueText"
+        Friend Shared ReadOnly Property TypeAttributeName As String = "TypeAttributeName"
+        Friend Shared ReadOnly Property TypeAttributeText As String = "TypeAttributeText"
+        Friend Shared ReadOnly Property TypeSeparator As String = "TypeSeparator"
+        Friend Shared ReadOnly Property UpdateCommand As String = "UpdateCommand"
+        Friend Shared ReadOnly Property UpdateListElementName As String = "UpdateListElementName"
+        Friend Shared ReadOnly Property UpdateViewFailed As String = "UpdateViewFailed"
+        Friend Shared ReadOnly Property UploadListTemplate As String = "UploadListTemplate"
+        Friend Shared ReadOnly Property UploadMethod As String = "UploadMethod"
+        Friend Shared ReadOnly Property UploadMethodName As String = "UploadMethodName"
+        Friend Shared ReadOnly Property UploadTemplate As String = "UploadTemplate"
+        Friend Shared ReadOnly Property UrlAttribute As String = "UrlAttribute"
+        Friend Shared ReadOnly Property UrlAttributeText As String = "UrlAttributeText"
+        Friend Shared ReadOnly Property UrlConstructionIssueText As String = "UrlConstructionIssueText"
+        Friend Shared ReadOnly Property UrlLookupMethod As String = "UrlLookupMethod"
+        Friend Shared ReadOnly Property UrlLookupTemplate As String = "UrlLookupTemplate"
+        Friend Shared ReadOnly Property UserFieldType As String = "UserFieldType"
+        Friend Shared ReadOnly Property UserLookupMethod As String = "UserLookupMethod"
+        Friend Shared ReadOnly Property UserLookupTemplate As String = "UserLookupTemplate"
+        Friend Shared ReadOnly Property UserNameSeparator As String = "UserNameSeparator"
+        Friend Shared ReadOnly Property UserParamPrefix As String = "UserParamPrefix"
+        Friend Shared ReadOnly Property UserParamXmlLogSource As String = "UserParamXmlLogSource"
+        Friend Shared ReadOnly Property UserResultLogSource As String = "UserResultLogSource"
+        Friend Shared ReadOnly Property UserResultStartTag As String = "UserResultStartTag"
+        Friend Shared ReadOnly Property ValueDelimiter As String = "ValueDelimiter"
+        Friend Shared ReadOnly Property ValuePrefix As String = "ValuePrefix"
+        Friend Shared ReadOnly Property ValueSeparatorText As String = "ValueSeparatorText"
+        Friend Shared ReadOnly Property VersionFlagKey As String = "VersionFlagKey"
+        Friend Shared ReadOnly Property VersionFormat As String = "VersionFormat"
+        Friend Shared ReadOnly Property VersionLogSource As String = "VersionLogSource"
+        Friend Shared ReadOnly Property VersionMethod As String = "VersionMethod"
+        Friend Shared ReadOnly Property VersionNode1 As String = "VersionNode1"
+        Friend Shared ReadOnly Property VersionNode2 As String = "VersionNode2"
+        Friend Shared ReadOnly Property VersionNode3 As String = "VersionNode3"
+        Friend Shared ReadOnly Property VersionNode4 As String = "VersionNode4"
+        Friend Shared ReadOnly Property ViewCollectionSource As String = "ViewCollectionSource"
+        Friend Shared ReadOnly Property ViewEntryLabel As String = "ViewEntryLabel"
+        Friend Shared ReadOnly Property ViewFieldsElementName As String = "ViewFieldsElementName"
+        Friend Shared ReadOnly Property ViewFieldsIssueText As String = "ViewFieldsIssueText"
+        Friend Shared ReadOnly Property ViewFieldsMismatchText As String = "ViewFieldsMismatchText"
+        Friend Shared ReadOnly Property ViewInfoSource As String = "ViewInfoSource"
+        Friend Shared ReadOnly Property ViewNameAttribute As String = "ViewNameAttribute"
+        Friend Shared ReadOnly Property ViewParamName As String = "ViewParamName"
+        Friend Shared ReadOnly Property ViewParamPrefix As String = "ViewParamPrefix"
+        Friend Shared ReadOnly Property ViewsEventId As String = "ViewsEventId"
+        Friend Shared ReadOnly Property WebIdNode As String = "WebIdNode"
+        Friend Shared ReadOnly Property WebUrlNode As String = "WebUrlNode"
+        Friend Shared ReadOnly Property WebsEventId As String = "WebsEventId"
+        Friend Shared ReadOnly Property buv As String = "buv"
+        Friend Shared ReadOnly Property buw As String = "buw"
+        Friend Shared ReadOnly Property bux As String = "bux"
+        Friend Shared ReadOnly Property bvb As String = "bvb"
+        Friend Shared ReadOnly Property cbb As String = "cbb"
+        Friend Shared ReadOnly Property cbc As String = "cbc"
+        Friend Shared ReadOnly Property cbd As String = "cbd"
+        Friend Shared ReadOnly Property cbe As String = "cbe"
+        Friend Shared ReadOnly Property cbf As String = "cbf"
+        Friend Shared ReadOnly Property cbg As String = "cbg"
+        Friend Shared ReadOnly Property cbh As String = "cbh"
+        Friend Shared ReadOnly Property cbi As String = "cbi"
+        Friend Shared ReadOnly Property cbj As String = "cbj"
+        Friend Shared ReadOnly Property cbk As String = "cbk"
+        Friend Shared ReadOnly Property cbl As String = "cbl"
+        Friend Shared ReadOnly Property cbm As String = "cbm"
+        Friend Shared ReadOnly Property cbn As String = "cbn"
+        Friend Shared ReadOnly Property cbo As String = "cbo"
+        Friend Shared ReadOnly Property cbp As String = "cbp"
+        Friend Shared ReadOnly Property cbq As String = "cbq"
+        Friend Shared ReadOnly Property cbr As String = "cbr"
+        Friend Shared ReadOnly Property cbs As String = "cbs"
+        Friend Shared ReadOnly Property cbt As String = "cbt"
+        Friend Shared ReadOnly Property cbu As String = "cbu"
+        Friend Shared ReadOnly Property cbv As String = "cbv"
+        Friend Shared ReadOnly Property cbw As String = "cbw"
     End Class
 End Namespace
