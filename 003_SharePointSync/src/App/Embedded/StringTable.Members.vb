@@ -1,4 +1,4 @@
-' The hidden strings of the library: one member a string. Protocol and format names hold the value
+﻿' The hidden strings of the library: one member a string. Protocol and format names hold the value
 ' their callers need; every other member returns its own name (see CONVENTIONS.md, Hidden strings).
 Namespace App.Embedded
     Partial Friend NotInheritable Class StringTable
@@ -755,5 +755,27 @@ Namespace App.Embedded
         Friend Shared ReadOnly Property cbu As String = "cbu"
         Friend Shared ReadOnly Property cbv As String = "cbv"
         Friend Shared ReadOnly Property cbw As String = "cbw"
+        Friend Shared ReadOnly Property ΐ As String = "ΐ"
+        Friend Shared ReadOnly Property Φ As String = "Φ"
+        Friend Shared ReadOnly Property Ϊ As String = "Ϊ"
+        Friend Shared ReadOnly Property Ϋ As String = "Ϋ"
+        Friend Shared ReadOnly Property ά As String = "ά"
+        Friend Shared ReadOnly Property ί As String = "ί"
+        Friend Shared ReadOnly Property ν As String = "ν"
+        Friend Shared ReadOnly Property ο As String = "ο"
+        Friend Shared ReadOnly Property σ As String = "σ"
+        Friend Shared ReadOnly Property ό As String = "ό"
+        Friend Shared ReadOnly Property ύ As String = "ύ"
+        Friend Shared ReadOnly Property ώ As String = "ώ"
+        Friend Shared ReadOnly Property Ё As String = "Ё"
+        Friend Shared ReadOnly Property Ђ As String = "Ђ"
+        Friend Shared ReadOnly Property Е As String = "Е"
+        Friend Shared ReadOnly Property Й As String = "Й"
+        Friend Shared ReadOnly Property О As String = "О"
+        Friend Shared ReadOnly Property Ц As String = "Ц"
+        Friend Shared ReadOnly Property Ш As String = "Ш"
+        Friend Shared ReadOnly Property к As String = "к"
+        Friend Shared ReadOnly Property п As String = "п"
+        Friend Shared ReadOnly Property ў As String = "ў"
     End Class
 End Namespace
