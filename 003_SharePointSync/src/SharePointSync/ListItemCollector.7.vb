@@ -572,6 +572,7 @@ Namespace SharePointSync
 
             Public Sub New(ByVal client As SharePointRequestClient, ByVal searchRequest As ISearchRequest, Optional ByVal allowCache As Boolean = False)
                 _client = client
+                _context = client
                 _searchRequest = searchRequest
                 _allowCache = allowCache
                 _fieldValues = New Dictionary(Of String, String)

@@ -458,7 +458,8 @@ Namespace SharePointSync
       Catch exp As Exception
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.bvb(), StringTable.п(), location, exp.Message)
       Finally
-        If Not webURL Is Nothing Then
+        ' The web is released only when nothing is returned; a returned object keeps using it.
+        If Not webURL Is Nothing AndAlso type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown Then
           webURL.CloseConnection()
           webURL.Dispose()
           webURL = Nothing
@@ -551,7 +552,7 @@ Namespace SharePointSync
       Dim areaPath As String = String.Empty
 
       Try
-        webRelativeUrl = AreaUrlHelper.GetWebRelativeUrl(location, _context)
+        webRelativeUrl = AreaUrlHelper.GetWebBaseUrl(location, _context)
         webUrl = AreaUrlHelper.GetWebUrl(location, _context)
         If webUrl.Length > webRelativeUrl.Length Then
           areaPath = webUrl.Substring(webRelativeUrl.Length)

@@ -192,8 +192,7 @@ Namespace SharePointSync
                 ConnectionString.Add(StringTable.DecodeText604x8(), listName)
                 ConnectionString.Add(StringTable.StartParamName(), startPosition)
                 ConnectionString.Add(StringTable.FlagParamName(), StringTable.FlagParamValue())
-                ' The page size is _rowLimit, which stays 0 until GetRecordTablePaged sets it.
-                ConnectionString.Add(StringTable.ViewParamName(), CStr(_rowLimit))
+                ConnectionString.Add(StringTable.ViewParamName(), CStr(rowLimit))
                 ConnectionString.Add(StringTable.ExtraParamName(), StringTable.FormatParamValue())
                 ConnectionString.Add(StringTable.DecodeText7966x20(), StringTable.DecodeText10508x2())
                 ConnectionString.Add(StringTable.FormatParamName(), StringTable.FormatParamValue())
@@ -215,7 +214,7 @@ Namespace SharePointSync
         ''' <summary>
         ''' These command methods return True or throw; the reply text itself is not parsed.
         ''' </summary>
-        Friend Function InvokeListMethod(ByVal siteUrl As String, ByVal listName As String) As Boolean
+        Friend Function CheckOut(ByVal siteUrl As String, ByVal listName As String) As Boolean
 
             Dim sb As New StringBuilder()
             sb.AppendFormat(StringTable.ListQueryTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
@@ -461,7 +460,7 @@ Namespace SharePointSync
 
         End Function
 
-        Friend Function SendNotification(ByVal siteUrl As String, ByVal listName As String) As Boolean
+        Friend Function ResetItem(ByVal siteUrl As String, ByVal listName As String) As Boolean
             Dim sb As New StringBuilder()
             sb.AppendFormat(StringTable.NotificationTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
 

@@ -203,7 +203,7 @@ Namespace App.SharePointFiles
                                 strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateWebContentType(Me.Context.WebUrl, objContentType.Name, objContentTypeDescriptor)
 
                             Else
-                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateListContentType(Me.Context.WebUrl, m_objWeb.Id.ToString(), objContentType.Name, True, objContentTypeDescriptor)
+                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateListContentType(Me.Context.WebUrl, m_objWeb.ListGuid.ToString(), objContentType.Name, True, objContentTypeDescriptor)
                             End If
 
                             ' Empty scripts are dropped. Each remaining script goes on its own
@@ -248,7 +248,7 @@ Namespace App.SharePointFiles
                     ' Credentials and the forms cookie are copied from the connection's request
                     ' client, so the proxy authenticates the same way the connection does.
                     Me.Context.RequestManager.ApplyFormsCookie(objLists)
-                    objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objWeb.Id.ToString(), StringTable.DecodeText15106x6())
+                    objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objWeb.ListGuid.ToString(), StringTable.DecodeText15106x6())
                     Dim iRetrySendingRequest As Integer = 0
                     For Each objContentTypeElem As Xml.XmlElement In objContentTypeFromListServices
                         Dim contentTypeId As String = objContentTypeElem.Attributes.Item(StringTable.DecodeTextIdAttribute()).Value
@@ -256,7 +256,7 @@ Namespace App.SharePointFiles
                         Try
                             ' The detail is fetched by name, while the ID kept is the one from the
                             ' summary listing.
-                            Dim objContentType As Xml.XmlElement = objLists.GetListContentType(Me.m_objWeb.Id.ToString(), strContentTypeName)
+                            Dim objContentType As Xml.XmlElement = objLists.GetListContentType(Me.m_objWeb.ListGuid.ToString(), strContentTypeName)
                             MyBase.InnerList.Add(New ContentTypeInfo(contentTypeId, strContentTypeName, objContentType))
                         Catch ex As Exception
                             LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText19372x46(), StringTable.DecodeText14966x58(), ex.Message)

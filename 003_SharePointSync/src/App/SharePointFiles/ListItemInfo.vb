@@ -682,7 +682,7 @@ Namespace App.SharePointFiles
                         p_Status = RemoteObjectStatus.Error
                     End If
                 ElseIf Site.VersionInfo.VersionFamily >= SPVersionFamily.SharePoint2003 Then
-                    If Site.RequestManager.Authenticator.GetRecordTablePaged(Site.WebUrl, relativeUrl, p_ServerValues, List.Id.ToString(), rowId) Then
+                    If Site.RequestManager.Authenticator.GetRecordTablePaged(Site.WebUrl, relativeUrl, p_ServerValues, List.ListGuid.ToString(), rowId) Then
                         p_Status = RemoteObjectStatus.Verified
                     Else
                         p_Status = RemoteObjectStatus.Error
@@ -1181,7 +1181,7 @@ Namespace App.SharePointFiles
 
             Public ReadOnly Property ListGuid() As Guid Implements ICollectTarget.ListGuid
                 Get
-                    Return p_Owner.List.Id
+                    Return p_Owner.List.ListGuid
                 End Get
             End Property
 

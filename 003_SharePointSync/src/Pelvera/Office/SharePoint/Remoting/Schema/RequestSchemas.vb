@@ -77,7 +77,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
     Public Class XBatchListItem
         <XmlAttribute()> Public ListVersion As String
         <XmlAttribute()> Public RootFolder As String
-        <XmlElement("Method")> Public Method As XMethodListItem
+        <XmlElement("Method")> Public Property Method() As XMethodListItem
     End Class
 
     ''' <summary>Several methods in one batch.</summary>

@@ -8,4 +8,6 @@ Namespace Pelvera.Office.SharePoint.Remoting.StandardSearchManagement
         End Sub
     End Class
 
+    Public Delegate Sub QueryCompletedEventHandler(ByVal sender As Object, ByVal e As QueryCompletedEventArgs)
+
 End Namespace
