@@ -11,7 +11,7 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Values are stored unchecked, so a Nothing helper only fails when SubAreas is first read.
         ''' </summary>
-        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal areaId As Guid, ByVal areaName As String, ByVal areaUrl As String)
+        Public Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal areaId As Guid, ByVal areaName As String, ByVal areaUrl As String)
             Me._webServiceHelper = helper
             Me._web = web
             Me._areaGuid = areaId
@@ -21,7 +21,7 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Id, Title and Url are copied from the reference, and a Nothing area throws here.
         ''' </summary>
-        Friend Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal area As SharePointSync.ItemReference)
+        Public Sub New(ByVal helper As SharePointSync.SharePointRequestClient, ByVal web As ServerConnection, ByVal area As SharePointSync.ItemReference)
             Me._webServiceHelper = helper
             Me._web = web
             Me._areaGuid = area.Id

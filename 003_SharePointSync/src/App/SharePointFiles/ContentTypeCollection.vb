@@ -25,7 +25,7 @@ Namespace App.SharePointFiles
         ''' Constructor, initializes the Web object
         ''' </summary>
         ''' <param name="objWeb">The Web object</param>
-        Friend Sub New(ByVal objWeb As ListContext)
+        Public Sub New(ByVal objWeb As ListContext)
             Me.m_objWeb = objWeb
             Me.m_objSite = objWeb.Connection
             ' The collection name is the site URL, even for a list collection.
@@ -34,7 +34,7 @@ Namespace App.SharePointFiles
         End Sub
 
 
-        Friend Sub New(ByVal objSite As ServerConnection)
+        Public Sub New(ByVal objSite As ServerConnection)
             Me.m_objSite = objSite
             Me.m_strName = objSite.WebUrl
             Me.m_objWeb = Nothing
@@ -225,7 +225,7 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Populates the ContentType collection object model
         ''' </summary>
-        Friend Sub Load()
+        Public Sub Load()
             If m_blnIsRootWeb Then
                 LoadRootWebContentTypes()
             Else

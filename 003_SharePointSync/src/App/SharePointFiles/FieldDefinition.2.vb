@@ -64,8 +64,7 @@ Namespace App.SharePointFiles
             Me.m_WebId = GetAttributeValue("ShowField", source)
             Me.m_LookupList = Me.m_ListId
             Me.m_RelationshipDeleteBehavior = GetAttributeValue("RelationshipDeleteBehavior", source)
-            Dim id As String = GetAttributeValue("ID", source)
-            If id <> String.Empty Then Me.m_ListGuid = New Guid(id)
+            Guid.TryParse(GetAttributeValue("ID", source), Me.m_ListGuid)
 
             Dim defaultValue As XmlNodeList = source.GetElementsByTagName("Default")
             If defaultValue.Count > 0 Then Me.m_DefaultValue = defaultValue(0).InnerText

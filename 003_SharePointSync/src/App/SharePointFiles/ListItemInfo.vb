@@ -53,7 +53,7 @@ Namespace App.SharePointFiles
 
 #Region " Constructors "
 
-        Friend Sub New(ByVal itemName As String, ByVal path As String, ByVal parentFolder As RemoteItem, ByVal parentList As ListContext)
+        Public Sub New(ByVal itemName As String, ByVal path As String, ByVal parentFolder As RemoteItem, ByVal parentList As ListContext)
             p_Name = itemName
             p_ItemPath = path
             p_Folder = parentFolder

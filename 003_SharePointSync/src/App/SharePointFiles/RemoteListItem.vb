@@ -54,7 +54,7 @@ Namespace App.SharePointFiles
     Private mIsDisposed As Boolean = False
 
 #Region "Constructor"
-    Friend Sub New(ByVal itemName As String, ByVal itemUrl As String, ByVal pFolder As RemoteItem, ByVal pLibrary As ListContext)
+    Public Sub New(ByVal itemName As String, ByVal itemUrl As String, ByVal pFolder As RemoteItem, ByVal pLibrary As ListContext)
       Me.mName = itemName
       Me.mUrl = itemUrl
       Me.mParentFolder = pFolder

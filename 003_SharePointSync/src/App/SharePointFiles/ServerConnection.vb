@@ -93,14 +93,6 @@ Namespace App.SharePointFiles
             End Get
         End Property
 
-        ''' <summary>The sub-webs of this web.</summary>
-        Public ReadOnly Property Webs() As EntryCollection
-            Get
-                Dim result As New EntryCollection(Me)
-                _client.ExecuteRequest(RequestType.CollectWebs, result, False)
-                Return result
-            End Get
-        End Property
 #End Region
 
 #Region " Users "
