@@ -156,6 +156,20 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
         <XmlAttribute()> Public Type As String
         <XmlAttribute()> Public MakeViewDefault As Boolean
         <XmlIgnore()> Public Query As String
+
+        ''' <summary>The query as the Query element it is sent in (its CAML as inner XML, not as text).</summary>
+        <XmlAnyElement("Query")> _
+        Public Property QueryElement() As Xml.XmlElement
+            Get
+                If String.IsNullOrEmpty(Query) Then Return Nothing
+                Dim element As Xml.XmlElement = New Xml.XmlDocument().CreateElement("Query")
+                element.InnerXml = Query
+                Return element
+            End Get
+            Set(ByVal value As Xml.XmlElement)
+                Query = If(value Is Nothing, Nothing, value.InnerXml)
+            End Set
+        End Property
     End Class
 
 #End Region
