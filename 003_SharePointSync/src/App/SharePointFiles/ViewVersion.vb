@@ -24,7 +24,7 @@ Public Class SiteInfo
 	''' <param name="minor">The minor version number.</param>
 	''' <param name="build">The build version number.</param>
 	''' <param name="revision">The revision number.</param>
-	Friend Sub New(ByVal major As Integer, ByVal minor As Integer, ByVal build As Integer, ByVal revision As Integer)
+	Public Sub New(ByVal major As Integer, ByVal minor As Integer, ByVal build As Integer, ByVal revision As Integer)
 		_Major = major
 		_Minor = minor
 		_build = build
