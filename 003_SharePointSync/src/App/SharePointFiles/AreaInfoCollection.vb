@@ -40,7 +40,7 @@ Namespace App.SharePointFiles
 
         ''' <summary>
         ''' Each call adds one child, and a non-ItemReference result throws InvalidCastException.
-        ''' The child gets its own SiteContext by its Url but shares the parent's client.
+        ''' The child gets its own web by its Url but shares the parent's client.
         ''' </summary>
         Public Sub OnCollect(ByVal result As SharePointSync.ResultBase) Implements SharePointSync.ICollect.OnCollect
             Dim areaResult As SharePointSync.ItemReference = DirectCast(result, SharePointSync.ItemReference)

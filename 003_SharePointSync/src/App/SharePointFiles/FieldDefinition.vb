@@ -689,7 +689,7 @@ Partial Public Class FieldDefinition
 
                         ' Site.BaseType = 1 uses SharePointRequestClient.FormatDateValue. Every other
                         ' value formats with DecodeText10x2 and appends DecodeText6948x2. The same
-                        ' ctz test picks File over ListItem in the query methods.
+                        ' BaseType test picks File over ListItem in the query methods.
                         If (Me.Site.BaseType = 1) Then
                             value = SharePointRequestClient.FormatDateValue(dateval)
                         Else
@@ -700,7 +700,7 @@ Partial Public Class FieldDefinition
 
                         ' On a parse failure the value is cleared, so the fallback value applies
                         ' after the Select. The message carries the exception text and the value
-                        ' passed through Hashing.__n96f397fa6b31703baea07a75.
+                        ' passed through Hashing.Encode.
                         message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText49360x36(), ex.Message, StringTable.DecodeText14x2(), Hashing.Encode(value))
 
                         value = String.Empty
@@ -726,7 +726,7 @@ Partial Public Class FieldDefinition
                 markerval = "S"c
 
                 ' For a single choice, a value wrapped in StringTable.Й() at both ends is decoded
-                ' by KeyHasher.disuv and must hold exactly one entry. A DecodedText341 anywhere
+                ' by KeyHasher.SplitValues and must hold exactly one entry. A DecodedText341 anywhere
                 ' after the first character counts as several values. Both cases leave value empty
                 ' and set a message.
                 If Not (String.IsNullOrEmpty(value)) Then
@@ -972,7 +972,7 @@ Partial Public Class FieldDefinition
                 Dim multivaluedoutvalue As String = String.Empty
                 Dim multichoice_vals() As String = Nothing
 
-                ' Parts come from KeyHasher.disuv when the value is wrapped in StringTable.Й(),
+                ' Parts come from KeyHasher.SplitValues when the value is wrapped in StringTable.Й(),
                 ' and otherwise from splitting on DecodedText341 with empty entries removed.
                 ' Whitespace-only parts survive the split and take the Site.cuj branch.
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
@@ -1476,7 +1476,7 @@ Partial Public Class FieldDefinition
     End Sub
 
     ''' <summary>
-    ''' Each collector is first unregistered through w4GEl with its CollectionId, then its writers
+    ''' Each collector is first unregistered through ReleaseEntry with its CollectionId, then its writers
     ''' are closed and the reference dropped. Afterwards ResolveUserValue and QueryListItems go to
     ''' the web service, and GetFieldValueOrError reports an error. The cache files stay on disk.
     ''' </summary>
@@ -3818,7 +3818,7 @@ Partial Public Class FieldDefinition
 
                     ' This is checked only while the request client is not tracking, so only the
                     ' first match is recorded. BeginTracking returns the id that is later passed
-                    ' to EndTracking and w4GEl.
+                    ' to EndTracking and ReleaseEntry.
                     If (Not (Me.m_Collector.m_RequestClient.IsTracking) AndAlso _
                         String.Compare(fieldvalue, Me.m_Collector.m_FilterValue, True, Globalization.CultureInfo.InvariantCulture) = 0) Then
                         'value is found for this list item

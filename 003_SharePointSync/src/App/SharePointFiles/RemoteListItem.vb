@@ -368,7 +368,7 @@ Namespace App.SharePointFiles
       Get
         ' An empty string means "not read yet", so an empty or failed result is read again on the
         ' next call. Values that already contain StringTable.DecodedText378() are kept; others are
-        ' resolved through LookupUser as a display name.
+        ' resolved through ResolveUserName as a display name.
         If Me.mCreatedBy = String.Empty Then
           Dim attrib As Hashtable = Nothing
 
@@ -1182,7 +1182,7 @@ Namespace App.SharePointFiles
       Dim _individual As String = String.Empty
 
       ' With no delimiter the prefix and suffix are both the whole value, so the whole value is
-      ' sent to LookupUser.
+      ' sent to ResolveUserName.
       _toLookup = RemoteListItem.GetPrefix(strOriginalValue)
       _individual = RemoteListItem.GetSuffix(strOriginalValue)
 
