@@ -93,16 +93,19 @@ Public Class TaskRunner
     ''' </summary>
     Private Function CollectWebs(ByVal settings As Pelvera.XPlica.Exporting.Model.TaskSettings) As List(Of String)
         Dim webs As New List(Of String) From {settings.SiteUrl.TrimEnd("/"c)}
-        If settings.TaskType = "SiteCollBulk" Then
-            Using service As New WebManagement.Webs()
-                Prepare(service, settings.SiteUrl, SharePointSync.SharePointRequestClient.ManagementType.Web)
-                For Each web As XmlElement In service.GetAllSubWebCollection().SelectNodes("//*[local-name()='Web']")
-                    webs.Add(web.GetAttribute("Url").TrimEnd("/"c))
-                Next
-            End Using
-        End If
+        If settings.TaskType = "SiteCollBulk" Then AddSubWebs(webs(0), webs)
         Return webs
     End Function
+
+    Private Sub AddSubWebs(ByVal webUrl As String, ByVal webs As List(Of String))
+        Using service As New WebManagement.Webs()
+            Prepare(service, webUrl, SharePointSync.SharePointRequestClient.ManagementType.Web)
+            For Each web As XmlElement In service.GetWebCollection().SelectNodes("//*[local-name()='Web']")
+                webs.Add(web.GetAttribute("Url").TrimEnd("/"c))
+                AddSubWebs(webs(webs.Count - 1), webs)
+            Next
+        End Using
+    End Sub
 
     ''' <summary>
     ''' The visible document libraries of a site.

@@ -8,14 +8,6 @@ Imports Xunit
 ''' <summary>What a run does behind the licence check: credentials, history and the cancelled run.</summary>
 Public Class RunTests
 
-    Private Shared Sub StartRun(ByVal taskName As String)
-        ExportRunner.TaskName = taskName
-        ExportRunner.TaskId = Guid.NewGuid().ToString()
-        ExportRunner.StartTime = DateTime.Now
-        ExportRunner.OutputFolder = String.Format(StringResources.TaskRunFolderFormat(), Support.AppSettings.TaskLogRoot(), taskName, ExportRunner.StartTime)
-        ExportRunner.ReportSummary = String.Format(StringResources.TaskSummaryFormat(), taskName, ExportRunner.StartTime)
-    End Sub
-
     <Fact>
     Public Sub StoredKeyAndUserSidesGiveTheirCredentials()
         StoredCredential.StoreFile = Path.Combine(NewDataFolder(), "Credentials.txt")

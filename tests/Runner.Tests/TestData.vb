@@ -16,6 +16,15 @@ Friend Module TestData
         Return folder
     End Function
 
+    ''' <summary>Sets the module's run fields as Main does behind the licence check.</summary>
+    Friend Sub StartRun(ByVal taskName As String)
+        App.Resources.ExportRunner.TaskName = taskName
+        App.Resources.ExportRunner.TaskId = Guid.NewGuid().ToString()
+        App.Resources.ExportRunner.StartTime = DateTime.Now
+        App.Resources.ExportRunner.OutputFolder = String.Format(App.Resources.StringResources.TaskRunFolderFormat(), Support.AppSettings.TaskLogRoot(), taskName, App.Resources.ExportRunner.StartTime)
+        App.Resources.ExportRunner.ReportSummary = String.Format(App.Resources.StringResources.TaskSummaryFormat(), taskName, App.Resources.ExportRunner.StartTime)
+    End Sub
+
     Friend Sub WriteTask(ByVal name As String, ByVal siteUrl As String, ByVal listName As String)
         Dim task As New Pelvera.XPlica.Exporting.Model.TaskSettings With {.Name = name, .TaskType = "ListBulk", .SiteUrl = siteUrl, .ListName = listName}
         task.Save()
@@ -31,6 +40,26 @@ Friend Module TestData
             Assert.True(runner.WaitForExit(60000))
         End Using
         Return File.ReadAllText(Path.Combine(dataFolder, "AppResources.log"))
+    End Function
+
+    ''' <summary>Starts the SharePoint stand-in on a free loopback port with the data file; returns the process and its port.</summary>
+    Friend Function StartStandIn(ByVal dataFile As String, ByRef port As Integer) As Process
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim standIn As Process = Process.Start(New ProcessStartInfo("mono", "SharePointStub.exe " & port & " " & Path.Combine(bin, dataFile)) With {.WorkingDirectory = bin, .UseShellExecute = False})
+        For attempt As Integer = 1 To 100
+            Try
+                Using client As New Net.Sockets.TcpClient("127.0.0.1", port)
+                    Return standIn
+                End Using
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Return standIn
     End Function
 
 End Module
