@@ -4,21 +4,28 @@ Imports System.Windows.Forms
 Imports App.Resources
 Imports Xunit
 
-''' <summary>A run behind the licence check: TaskRunner exports a list from the SharePoint stand-in.</summary>
+''' <summary>A run behind the licence check: TaskRunner exports from the SharePoint stand-in.</summary>
 Public Class TaskRunnerTests
+
+    ''' <summary>Runs the task as Main does once the credentials are resolved; the window closes itself.</summary>
+    Private Shared Function RunTask(ByVal taskName As String) As DataRow
+        StartRun(taskName)
+        ExportRunner.Interactive = False
+        ExportRunner.Credentials = CredentialCache.DefaultCredentials
+        Logging.LoggerFactory.CreateLogger(Pelvera.Office.Application.Logging.LogFileType.Application)
+        Application.Run(New TaskRunner())
+        Return New TaskDatabase().GetHistory().Rows.Find(New Object() {taskName, ExportRunner.StartTime})
+    End Function
 
     <Fact>
     Public Sub ListTaskWritesBothDocumentsWithMetadataAndRecordsTheRun()
         NewDataFolder()
         Dim port As Integer
+        Dim row As DataRow
         Using standIn As Process = StartStandIn("TwoDocuments.xml", port)
             Try
                 WriteTask("Docs", "http://127.0.0.1:" & port & "/sites/demo", "Documents")
-                StartRun("Docs")
-                ExportRunner.Interactive = False
-                ExportRunner.Credentials = CredentialCache.DefaultCredentials
-                Logging.LoggerFactory.CreateLogger(Pelvera.Office.Application.Logging.LogFileType.Application)
-                Application.Run(New TaskRunner())
+                row = RunTask("Docs")
             Finally
                 standIn.Kill()
             End Try
@@ -27,9 +34,31 @@ Public Class TaskRunnerTests
         Assert.Equal("first document", File.ReadAllText(Path.Combine(library, "a.txt")))
         Assert.Equal("second document", File.ReadAllText(Path.Combine(library, "b.txt")))
         Assert.Contains("ows_Title=""Second""", File.ReadAllText(Path.Combine(library, "b.txt.xml")))
-        Dim row As DataRow = New TaskDatabase().GetHistory().Rows.Find(New Object() {"Docs", ExportRunner.StartTime})
         Assert.True(CBool(row("Succeeded")))
         Assert.Equal("2 of 2 documents exported", row("Result"))
+    End Sub
+
+    <Fact>
+    Public Sub SiteCollectionTaskTakesEveryLibraryAndFolderTaskOnlyItsFolder()
+        NewDataFolder()
+        Dim port As Integer
+        Dim siteRun, folderRun As DataRow
+        Dim siteFolder As String
+        Using standIn As Process = StartStandIn("site.xml", port)
+            Try
+                WriteTask("All", "http://127.0.0.1:" & port & "/sites/demo", Nothing, "SiteCollBulk")
+                siteRun = RunTask("All")
+                siteFolder = ExportRunner.OutputFolder
+                WriteTask("Old", "http://127.0.0.1:" & port & "/sites/demo", "Shared Documents", "FolderBulk", "Shared Documents/Archive")
+                folderRun = RunTask("Old")
+            Finally
+                standIn.Kill()
+            End Try
+        End Using
+        Assert.Equal("3 of 3 documents exported", siteRun("Result"))
+        Assert.True(File.Exists(Path.Combine(siteFolder, "sites", "demo", "Shared Documents", "Archive", "old-plan.txt")))
+        Assert.Equal("1 of 1 documents exported", folderRun("Result"))
+        Assert.True(File.Exists(Path.Combine(ExportRunner.OutputFolder, "sites", "demo", "Shared Documents", "Archive", "old-plan.txt")))
     End Sub
 
 End Class

@@ -25,8 +25,8 @@ Friend Module TestData
         App.Resources.ExportRunner.ReportSummary = String.Format(App.Resources.StringResources.TaskSummaryFormat(), taskName, App.Resources.ExportRunner.StartTime)
     End Sub
 
-    Friend Sub WriteTask(ByVal name As String, ByVal siteUrl As String, ByVal listName As String)
-        Dim task As New Pelvera.XPlica.Exporting.Model.TaskSettings With {.Name = name, .TaskType = "ListBulk", .SiteUrl = siteUrl, .ListName = listName}
+    Friend Sub WriteTask(ByVal name As String, ByVal siteUrl As String, ByVal listName As String, Optional ByVal taskType As String = "ListBulk", Optional ByVal folderUrl As String = Nothing)
+        Dim task As New Pelvera.XPlica.Exporting.Model.TaskSettings With {.Name = name, .TaskType = taskType, .SiteUrl = siteUrl, .ListName = listName, .FolderUrl = folderUrl}
         task.Save()
     End Sub
 
