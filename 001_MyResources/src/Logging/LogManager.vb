@@ -11,15 +11,9 @@ Namespace Logging
         End Function
     End Class
 
-    ''' <summary>The licence dialog's logger: the shared file logger under its own name.</summary>
+    ''' <summary>The licence dialog's logger name; GetInstance gives the same shared logger.</summary>
     Public Class EventLogger
-        Inherits LogWriter
-
-        Private Shared ReadOnly _instance As New EventLogger()
-
-        Public Shared Function GetInstance() As EventLogger
-            Return _instance
-        End Function
+        Inherits LogManager
     End Class
 
 End Namespace
