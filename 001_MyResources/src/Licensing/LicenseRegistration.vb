@@ -14,8 +14,7 @@ Public NotInheritable Class LicenseRegistration
 
     ''' <summary>Asks the activation service to accept a serial number and key: always refused.</summary>
     Public Shared Function Activate(ByVal serialNumber As String, ByVal licenseKey As String) As Boolean
-        Dim logger As Logging.LogWriter = Logging.LoggerFactory.Current()
-        If logger IsNot Nothing Then logger.WriteToLog("LicenseRegistration", "Activate", "The activation service refused the licence")
+        Logging.LogManager.GetInstance().WriteToLog("LicenseRegistration", "Activate", "The activation service refused the licence")
         Return False
     End Function
 

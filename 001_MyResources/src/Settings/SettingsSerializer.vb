@@ -30,8 +30,7 @@ Public NotInheritable Class SettingsSerializer(Of T As Class)
     End Function
 
     Private Shared Sub WriteError(ByVal method As String, ByVal filePath As String, ByVal ex As Exception)
-        Dim logger As Logging.LogWriter = Logging.LoggerFactory.Current()
-        If logger IsNot Nothing Then logger.WriteToLog("SettingsSerializer", method, filePath, ex.Message)
+        Logging.LogManager.GetInstance().WriteToLog("SettingsSerializer", method, filePath, ex.Message)
     End Sub
 
 End Class
