@@ -6,7 +6,11 @@ Namespace Support
     ''' </summary>
     Public NotInheritable Class LicenseGate
 
-        Private Shared _refusal As String = "No licence file was read"
+        ''' <summary>The licence file's name in the settings folder, read there unless a program names another path.</summary>
+        Public Const LicenseFileName As String = "License.lic"
+
+        Private Shared _initialized As Boolean
+        Private Shared _refusal As String
 
         ''' <summary>The licence support is part of this library, so a program may always go on to the check.</summary>
         Public Shared Function CanStart() As Boolean
@@ -14,11 +18,18 @@ Namespace Support
         End Function
 
         Public Shared Sub Initialize(ByVal licenseFilePath As String)
+            _initialized = True
             _refusal = ProductInfo.Load(licenseFilePath)
+        End Sub
+
+        ''' <summary>Reads the licence file of the settings folder when no program named one.</summary>
+        Friend Shared Sub EnsureInitialized()
+            If Not _initialized Then Initialize(TaskDatabase.GetSettingsFolder() & LicenseFileName)
         End Sub
 
         ''' <summary>True only for an activated licence that has not expired; else logs why not.</summary>
         Public Shared Function IsLicensed() As Boolean
+            EnsureInitialized()
             Dim reason As String = _refusal
             If reason Is Nothing AndAlso String.IsNullOrEmpty(ProductInfo.LicenseType) Then reason = "The licence names no type"
             If reason Is Nothing AndAlso ProductInfo.IsExpired Then reason = "The licence has expired"

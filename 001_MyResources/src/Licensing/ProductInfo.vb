@@ -126,6 +126,7 @@ Namespace Support
 
         ''' <summary>A value of the licence read, or Nothing.</summary>
         Friend Shared Function LicenseValue(ByVal name As String) As String
+            LicenseGate.EnsureInitialized()
             Dim value As String = Nothing
             _license.TryGetValue(name, value)
             Return value
