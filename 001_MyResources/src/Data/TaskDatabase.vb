@@ -16,6 +16,7 @@ Public Class TaskDatabase
 #Region "Names"
     Public Const DataFolderSetting As String = "DataFolder"
     Public Const MachineAddressSetting As String = "MachineAddress"
+    Public Const RunnerPathSetting As String = "RunnerPath"
     Public Const HistoryDataSetName As String = "History"
     Public Const HistoryTableName As String = "TaskHistory"
     Public Const HistoryFileName As String = "History.xml"
@@ -68,6 +69,11 @@ Public Class TaskDatabase
     Public Shared Function GetMachineAddress() As String
         Dim setting As String = ConfigurationManager.AppSettings(MachineAddressSetting)
         Return If(String.IsNullOrEmpty(setting), "localhost", setting)
+    End Function
+    ''' <summary>The task runner program: the app setting <c>RunnerPath</c>, else AppResources.exe beside this program.</summary>
+    Public Shared Function GetRunnerPath() As String
+        Dim setting As String = ConfigurationManager.AppSettings(RunnerPathSetting)
+        Return If(String.IsNullOrEmpty(setting), Path.Combine(Application.StartupPath, "AppResources.exe"), setting)
     End Function
 #End Region
 

@@ -13,7 +13,6 @@ Namespace Proxy
     '''   The <c>MainForm</c> class is the main form of this application.
     ''' </summary>
     ''' -----------------------------------------------------------------------------
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class MainForm
         Inherits System.Windows.Forms.Form
         Implements IFormHost, IDocumentView, IFormLayout, IBusyAware, ITaskHost

@@ -1,5 +1,4 @@
 Namespace Proxy
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
 
@@ -56,7 +55,7 @@ Partial Class MainForm
     Friend WithEvents SmallImageList As System.Windows.Forms.ImageList
     Friend WithEvents FooterLabel As System.Windows.Forms.ToolStripLabel
     Friend WithEvents FooterButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents RecordsGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents RecordsGrid As Dialogs.HistoryGrid
     Friend WithEvents LeftPanel As System.Windows.Forms.Panel
     Friend WithEvents RightPanel As System.Windows.Forms.Panel
     Friend WithEvents PreviewBrowser As System.Windows.Forms.WebBrowser

@@ -7,7 +7,6 @@ Imports FormHostContracts
 Imports Gauges
 
 Namespace Proxy
-    <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class MainForm
         Inherits System.Windows.Forms.Form
         Implements IFormHost, IDocumentView, IFormLayout, IBusyAware, Observers.IRootView
