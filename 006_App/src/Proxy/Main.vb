@@ -518,6 +518,7 @@ Namespace Proxy
                 Dim rows As DataRow()
                 Dim row As DataRow
                 Dim recordId As String
+                isLoading = True
                 ' The child rows of the selected record are cleared first, so selecting the same
                 ' record again does not duplicate its history.
                 If historyGrid.GetSelectedRecord().GetRows().Count > 0 Then
@@ -584,7 +585,8 @@ Namespace Proxy
                     historyTable = Nothing
                 End If
                 historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(IntPtr.Zero)
+                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                isLoading = False
             End Try
         End Sub
 
@@ -681,7 +683,7 @@ Namespace Proxy
                     historyTable = Nothing
                 End If
                 historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(IntPtr.Zero)
+                GridNativeMethods.EndUpdate(historyGrid.Handle)
             End Try
             Return result
         End Function

@@ -99,20 +99,31 @@ Partial Public Class MainForm
 
 #Region "Commands"
     ''' <summary>
-    ''' Runs a command on the selected task: confirm runs it, open shows its runs, and the default
-    ''' command deletes it with its record files.
+    ''' Runs a command on the selected task: confirm runs it, open shows its runs (or, from the
+    ''' history grid, the selected run's record file), and the default command deletes it with its
+    ''' record files.
     ''' </summary>
     Private Sub ExecuteCommand(ByVal command As String, ByVal argument As String)
         Select Case command
             Case StringTable.ConfirmCommand()
                 StartTask(selectedTaskName)
             Case StringTable.LoadString026()
-                OpenSelectedTask()
+                If historyGrid.ContainsFocus Then
+                    ShowSelectedRecord()
+                Else
+                    OpenSelectedTask()
+                End If
             Case StringTable.LoadString023()
                 DeleteTask(selectedTaskName)
         End Select
         RefreshCommandState()
         UpdateToolbar()
+    End Sub
+
+    ''' <summary>Shows the record file of the selected run in the notes box.</summary>
+    Private Sub ShowSelectedRecord()
+        NotesTextBox.Clear()
+        If hasSelectedRecord AndAlso File.Exists(selectedFilePath) Then NotesTextBox.Text = File.ReadAllText(selectedFilePath)
     End Sub
 
     ''' <summary>
