@@ -13,7 +13,6 @@ Namespace Proxy
     '''   The <c>MainForm</c> class is the main form of this application.
     ''' </summary>
     ''' -----------------------------------------------------------------------------
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class MainForm
         Inherits System.Windows.Forms.Form
         Implements IFormHost, IDocumentView, IFormLayout, IBusyAware, ITaskHost
@@ -519,6 +518,7 @@ Namespace Proxy
                 Dim rows As DataRow()
                 Dim row As DataRow
                 Dim recordId As String
+                isLoading = True
                 ' The child rows of the selected record are cleared first, so selecting the same
                 ' record again does not duplicate its history.
                 If historyGrid.GetSelectedRecord().GetRows().Count > 0 Then
@@ -585,7 +585,8 @@ Namespace Proxy
                     historyTable = Nothing
                 End If
                 historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(IntPtr.Zero)
+                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                isLoading = False
             End Try
         End Sub
 
@@ -682,7 +683,7 @@ Namespace Proxy
                     historyTable = Nothing
                 End If
                 historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(IntPtr.Zero)
+                GridNativeMethods.EndUpdate(historyGrid.Handle)
             End Try
             Return result
         End Function
