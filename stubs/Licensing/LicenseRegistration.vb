@@ -1,5 +1,5 @@
-' Stand-in for the licence activation service, which cannot be reached here: every
-' activation is refused, so no serial number or key ever makes a licence stand.
+' Stand-in for the licence activation service, which cannot be reached here: every activation is
+' refused, so no serial number or key ever makes a licence stand. Compiled into the support library VssLic.
 
 ''' <summary>Registers the product through the activation service (a stand-in that always refuses).</summary>
 Public NotInheritable Class LicenseRegistration
