@@ -1,5 +1,3 @@
-Imports System.IO
-
 Namespace Global.Pelvera.XPlica.UIManagement
 
     ''' <summary>
