@@ -60,10 +60,11 @@ Friend Class OptionsPage
     Public Overrides Sub Save()
         Try
             ' The settings fields do not follow box order; keep each box paired with its field.
-            optionSettings.J9m6TZ = SecondOptionBox.Checked
-            optionSettings.ao = ThirdOptionBox.Checked
-            optionSettings.ap = FirstOptionBox.Checked
-            optionSettings.aq = FourthOptionBox.Checked
+            ' First (locks Second on) deletes the log files, which the work does only with Second's folders.
+            optionSettings.flongCleanUpActions = SecondOptionBox.Checked
+            optionSettings.flongDelFoldLog = ThirdOptionBox.Checked
+            optionSettings.fchkDeleteTemporaryFiles = FirstOptionBox.Checked
+            optionSettings.fscheduleTaskList = FourthOptionBox.Checked
         Catch ex As System.Exception
             LoggerHost.Logging.Instance().WriteToLog(Me.[Name], "Save", ex.Message)
         Finally

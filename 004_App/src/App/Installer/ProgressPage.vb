@@ -239,8 +239,8 @@ Friend Class ProgressPage
                     Dim o As String() = System.IO.Directory.GetDirectories(XPlicaTaskCleaner.RamDriveDriver)
                     Dim subString As String
                     For Each f As String In o
-                        ' The text after the last backslash, so "C:\x\Nightly" gives "Nightly".
-                        subString = f.Substring(f.LastIndexOf("\") + 1)
+                        ' The folder's own name, so "C:\x\Nightly" gives "Nightly".
+                        subString = Path.GetFileName(f)
                         strTaskName = subString
                         Try
                             ' Getting single task corresponding to XPlica
@@ -313,6 +313,7 @@ Friend Class ProgressPage
 
         ' Delete temporary files
         If controller.flongCleanUpActions = True Then
+            Dim previousDirectory As String = System.Environment.CurrentDirectory
             ' Failures here are only logged; no result is returned, and the first failure skips
             ' the deletions after it.
             Try
@@ -381,7 +382,7 @@ Friend Class ProgressPage
                 LoggerHost.XPlicaCleanerDiagnostics.Instance.WriteToLog(MBCleanerTaskLogDetails.MBCleanerCommon, MBCleanerTaskLogDetails.MBCleanerDeleteTempFile, ex.Message)
             Finally
                 ' The working directory is restored even when a step failed.
-                System.Environment.CurrentDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+                System.Environment.CurrentDirectory = previousDirectory
             End Try
         End If
 
