@@ -50,6 +50,10 @@ Friend Class CleanerWizard
     End Sub
 
     Private Sub InitializeComponent()
+        Me.SuspendLayout()
+        ' Scaled with the font like the pages, so they fit in their panel.
+        Me.AutoScaleDimensions = New SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = AutoScaleMode.Font
         Me.Text = "XPlicaTaskCleaner"
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
@@ -65,6 +69,7 @@ Friend Class CleanerWizard
             buttons(i).SetBounds(270 + i * 80, 312, 75, 25)
         Next
         Me.Controls.AddRange(New Control() {TitleLabel, DescriptionLabel, PagePanel, BackButton, NextButton, FinishButton, CloseButton})
+        Me.ResumeLayout(False)
     End Sub
 #End Region
 
