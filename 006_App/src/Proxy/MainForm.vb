@@ -123,6 +123,7 @@ Partial Public Class MainForm
     ''' <summary>Shows the record file of the selected run in the notes box.</summary>
     Private Sub ShowSelectedRecord()
         NotesTextBox.Clear()
+        If historyGrid.GetSelectedRecord() IsNot Nothing Then LoadSelectedRecord(historyGrid.GetSelectedRecord())
         If hasSelectedRecord AndAlso File.Exists(selectedFilePath) Then NotesTextBox.Text = File.ReadAllText(selectedFilePath)
     End Sub
 
