@@ -79,8 +79,11 @@ Partial Public Class MainForm
     ''' selecting it loads its runs.
     ''' </summary>
     Private Sub OpenSelectedTask()
-        If FileListView.SelectedItems.Count = 0 Then Return
-        selectedTaskName = CType(FileListView.SelectedItems(0).Tag, ListItemTag).itemName
+        If FileListView.SelectedItems.Count > 0 Then OpenTask(CType(FileListView.SelectedItems(0).Tag, ListItemTag).itemName)
+    End Sub
+
+    Private Sub OpenTask(ByVal taskName As String)
+        selectedTaskName = taskName
         isLoading = True
         Try
             ClearGrid()
@@ -88,10 +91,10 @@ Partial Public Class MainForm
             root.CreateCells(historyGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
             root.Tag = Pelvera.XPlica.TaskBase.GetTaskDirectory(selectedTaskName)
             AddRecordToCache(root)
+            historyGrid.CurrentCell = root.Cells(0)
         Finally
             isLoading = False
         End Try
-        historyGrid.CurrentCell = historyGrid.Rows(0).Cells(0)
         OnSelectionChanged(historyGrid, EventArgs.Empty)
         RefreshCommandState()
     End Sub
@@ -175,10 +178,7 @@ Partial Public Class MainForm
     Private Sub OnReportFinished(ByVal taskFile As String, ByVal process As Process)
         UntrackProcess(taskFile, process)
         If CBool(IsEmpty) Then ClearWorkDirectory()
-        If taskFile = selectedTaskName AndAlso historyGrid.GetRows().Count > 0 Then
-            historyGrid.CurrentCell = historyGrid.Rows(0).Cells(0)
-            OnSelectionChanged(historyGrid, EventArgs.Empty)
-        End If
+        If taskFile = selectedTaskName Then OpenTask(taskFile)
         RefreshCommandState()
         UpdateToolbar()
     End Sub
