@@ -227,7 +227,7 @@ Namespace SharePointSync
         ''' fault ends in AreaException after a further pause. Any other exception is logged and,
         ''' after a pause, whatever listElement holds at that point is returned, possibly Nothing.
         ''' </summary>
-        Friend Function GetListElement(ByVal sharepointSiteURL As String, ByVal listId As Guid) As XmlElement
+        Public Function GetListElement(ByVal sharepointSiteURL As String, ByVal listId As Guid) As XmlElement
             Dim listElement As XmlElement = Nothing
             Dim listManagement As Pelvera.Office.SharePoint.Remoting.ListManagement.Lists = Nothing
             Dim listSiteUrl As String
@@ -335,7 +335,7 @@ Namespace SharePointSync
         ''' returned. SOAP faults are rethrown as AreaException; other exceptions are logged and
         ''' give False.
         ''' </summary>
-        Friend Function TryGetUrlSegments(ByVal sharepointSiteURL As String, ByVal id As String, ByRef listSegment As String, ByRef itemSegment As String) As Boolean
+        Public Function TryGetUrlSegments(ByVal sharepointSiteURL As String, ByVal id As String, ByRef listSegment As String, ByRef itemSegment As String) As Boolean
 
             Dim bucketId As String = Nothing
             Dim webId As String = Nothing
@@ -380,7 +380,7 @@ Namespace SharePointSync
         ''' AreaException after a 10 second pause; other exceptions are logged and, after the same
         ''' pause, Nothing is returned.
         ''' </summary>
-        Friend Function GetVersions(ByVal sharepointSiteURL As String, ByVal listId As Guid, ByVal itemId As Integer, ByVal fieldName As String) As XmlElement
+        Public Function GetVersions(ByVal sharepointSiteURL As String, ByVal listId As Guid, ByVal itemId As Integer, ByVal fieldName As String) As XmlElement
 
             Dim listManagement As Pelvera.Office.SharePoint.Remoting.ListManagement.Lists = Nothing
             Dim result As XmlElement = Nothing

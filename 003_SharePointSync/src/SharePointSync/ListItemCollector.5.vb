@@ -59,7 +59,7 @@ Namespace SharePointSync
         ''' Returns the site's columns element. If a non-SOAP exception occurs, it is logged and the
         ''' method returns Nothing instead of throwing.
         ''' </summary>
-        Friend Function GetColumns(ByVal siteUrl As String) As Xml.XmlElement
+        Public Function GetColumns(ByVal siteUrl As String) As Xml.XmlElement
 
             Dim webService As Webs = Nothing
 
@@ -98,7 +98,7 @@ Namespace SharePointSync
         ''' SOAP faults are caught here, so any other exception reaches the caller without being
         ''' logged.
         ''' </summary>
-        Friend Function UpdateColumns(ByVal siteUrl As String, ByVal element As Schema.MethodDescriptor) As Xml.XmlElement
+        Public Function UpdateColumns(ByVal siteUrl As String, ByVal element As Schema.MethodDescriptor) As Xml.XmlElement
 
             Dim webService As Webs = Nothing
             Dim xElement As XmlElement = Nothing
@@ -133,7 +133,7 @@ Namespace SharePointSync
         ''' The descriptor goes in the third argument, where UpdateListFields uses the fourth.
         ''' Swapping the slots changes which kind of update the server applies.
         ''' </summary>
-        Friend Function UpdateListFromMethod(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.MethodDescriptor) As Schema.ListResultSchema
+        Public Function UpdateListFromMethod(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.MethodDescriptor) As Schema.ListResultSchema
 
             Dim listsElement As Lists = Nothing
             Dim rowElement As XmlElement = Nothing
@@ -166,7 +166,7 @@ Namespace SharePointSync
         ''' Same call as UpdateListFromMethod, except the field-update descriptor is serialized
         ''' under its own element name and sent in the fourth argument.
         ''' </summary>
-        Friend Function UpdateListFields(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.FieldUpdateMethodDescriptor) As Schema.ListResultSchema
+        Public Function UpdateListFields(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.FieldUpdateMethodDescriptor) As Schema.ListResultSchema
             Dim listsElement As Lists = Nothing
             Dim rowElement As XmlElement = Nothing
             Dim updateListsElement As XmlElement = Nothing
@@ -266,7 +266,7 @@ Namespace SharePointSync
         ''' Sends one list item method as a batch. Whatever Cmd the caller set is replaced before
         ''' sending. No RootFolder is set here, unlike ExecuteListBatch.
         ''' </summary>
-        Friend Function ExecuteListItemCommand(ByVal siteUrl As String, ByVal listId As String, ByVal version As String, ByVal element As Schema.XMethodListItem) As Object
+        Public Function ExecuteListItemCommand(ByVal siteUrl As String, ByVal listId As String, ByVal version As String, ByVal element As Schema.XMethodListItem) As Object
             Dim listsElement As Lists = Nothing
             Dim deletedRowElement As XmlElement = Nothing
             Dim batchElement As Schema.XBatchListItem = Nothing
@@ -437,7 +437,7 @@ Namespace SharePointSync
         ''' Creates a list from a template id. On success it returns the service's element
         ''' describing the new list.
         ''' </summary>
-        Friend Function AddList(ByVal siteUrl As String, ByVal listName As String, ByVal description As String, ByVal templateId As Integer) As XmlElement
+        Public Function AddList(ByVal siteUrl As String, ByVal listName As String, ByVal description As String, ByVal templateId As Integer) As XmlElement
             Dim listService As Lists = Nothing
             Dim newList As XmlElement = Nothing
             Try

@@ -21,7 +21,7 @@ Namespace SharePointSync
         ''' AreaException wrapping it; other exceptions pass through unlogged. The proxy is disposed
         ''' on every path.
         ''' </summary>
-        Friend Function UpdateList(ByVal listUrl As String, ByVal webServiceUrl As String, ByVal relativeUrl As String, _
+        Public Function UpdateList(ByVal listUrl As String, ByVal webServiceUrl As String, ByVal relativeUrl As String, _
                                    ByVal listDescriptor As ListUpdateDescriptor) As ListResultSchema
 
             Dim listsWebService As Lists = Nothing
@@ -58,7 +58,7 @@ Namespace SharePointSync
         ''' <summary>
         ''' Always returns String.Empty; success means only that no exception was thrown.
         ''' </summary>
-        Friend Function DeleteAttachment(ByVal strListUrl As String, ByVal listGuid As String, ByVal itemID As String, ByVal fileUrl As String) As String
+        Public Function DeleteAttachment(ByVal strListUrl As String, ByVal listGuid As String, ByVal itemID As String, ByVal fileUrl As String) As String
 
             Dim returnString As String = String.Empty
             Dim listsWebService As Lists = Nothing

@@ -155,7 +155,7 @@ Namespace SharePointSync
     ''' detail, while transport and other errors reach the caller unchanged. The role and group
     ''' methods below follow the same rule.
     ''' </summary>
-    Friend Sub AddRoleDefinition(ByVal web As String, ByVal roleDef As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
+    Public Sub AddRoleDefinition(ByVal web As String, ByVal roleDef As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
       Dim roleDefElement As XmlElement = Nothing
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
@@ -176,7 +176,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Friend Sub RemoveRoleFromGroup(ByVal web As String, ByVal roleDefinitionName As String)
+    Public Sub RemoveRoleFromGroup(ByVal web As String, ByVal roleDefinitionName As String)
       Dim roleDefElement As XmlElement = Nothing
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
@@ -197,7 +197,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Friend Sub UpdateRoleDefinition(ByVal web As String, ByVal roleDef As String, ByVal roleDefinition As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
+    Public Sub UpdateRoleDefinition(ByVal web As String, ByVal roleDef As String, ByVal roleDefinition As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
       Dim roleDefElement As XmlElement = Nothing
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
@@ -220,7 +220,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Friend Sub AddUsersToGroup(ByVal web As String, ByVal roleDef As String, ByVal strObjType As DefinitionType, ByVal users As Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor)
+    Public Sub AddUsersToGroup(ByVal web As String, ByVal roleDef As String, ByVal strObjType As DefinitionType, ByVal users As Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor)
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
@@ -248,7 +248,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Friend Sub CreateGroup(ByVal web As String, ByVal group As Pelvera.Office.SharePoint.Remoting.Schema.XGroupAdd)
+    Public Sub CreateGroup(ByVal web As String, ByVal group As Pelvera.Office.SharePoint.Remoting.Schema.XGroupAdd)
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
 
@@ -271,7 +271,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Friend Sub AssignGroupToRole(ByVal web As String, ByVal roleDef As String, ByVal group As String)
+    Public Sub AssignGroupToRole(ByVal web As String, ByVal roleDef As String, ByVal group As String)
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
         userGroupManagement = New Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup()
