@@ -101,7 +101,8 @@ Namespace SharePointStub
                 Dim schema As String = writer.ToString()
                 Using diffgram As New StringWriter()
                     data.WriteXml(diffgram, XmlWriteMode.DiffGram)
-                    Return Regex.Replace(schema, "^<\?xml[^>]*\?>", "") & diffgram.ToString()
+                    ' The rows carry no namespace, while the reply wrapper sets a default one.
+                    Return Regex.Replace(schema, "^<\?xml[^>]*\?>", "") & diffgram.ToString().Replace("<Metadata>", "<Metadata xmlns="""">")
                 End Using
             End Using
         End Function

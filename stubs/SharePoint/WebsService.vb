@@ -261,7 +261,17 @@ Namespace SharePointStub
         ''' <summary>SiteData.GetListItems: an ADO rowset string with the column schema and the first rows.</summary>
         Private Function SiteDataItems(ByVal soap As SoapCall) As String
             Dim list As XmlElement = ListParam(soap, "strListName")
+            Dim items As New List(Of XmlElement)
+            For Each item As XmlElement In list.SelectNodes("Item")
+                items.Add(item)
+            Next
             Dim limit As Integer = CInt(Val(If(soap.Text("uRowLimit"), "0")))
+            If limit > 0 AndAlso items.Count > limit Then items = items.GetRange(0, limit)
+            Return SiteStore.Escape(Rowset(list, items))
+        End Function
+
+        ''' <summary>An ADO rowset: the list's columns as s:AttributeType and the items as z:row.</summary>
+        Friend Function Rowset(ByVal list As XmlElement, ByVal items As List(Of XmlElement)) As String
             Dim sb As New StringBuilder("<xml xmlns:s=""uuid:BDC6E3F0-6DA3-11d1-A2A3-00AA00C14882"" xmlns:dt=""uuid:C2F41010-65B3-11d1-A29F-00AA00C14882"" xmlns:rs=""urn:schemas-microsoft-com:rowset"" xmlns:z=""#RowsetSchema"">")
             sb.Append("<s:Schema id=""RowsetSchema""><s:ElementType name=""row"" content=""eltOnly"" rs:CommandTimeout=""30"">")
             Dim number As Integer = 1
@@ -278,13 +288,11 @@ Namespace SharePointStub
                 number += 1
             Next
             sb.Append("</s:ElementType></s:Schema>")
-            Dim items As XmlNodeList = list.SelectNodes("Item")
-            Dim count As Integer = If(limit > 0, Math.Min(limit, items.Count), items.Count)
-            sb.Append("<rs:data ItemCount=""").Append(count).Append(""">")
-            For index As Integer = 0 To count - 1
-                sb.Append(Store.Row(list, DirectCast(items(index), XmlElement), Nothing))
+            sb.Append("<rs:data ItemCount=""").Append(items.Count).Append(""">")
+            For Each item As XmlElement In items
+                sb.Append(Store.Row(list, item, Nothing))
             Next
-            Return SiteStore.Escape(sb.Append("</rs:data></xml>").ToString())
+            Return sb.Append("</rs:data></xml>").ToString()
         End Function
 
 #End Region
