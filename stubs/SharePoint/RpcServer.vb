@@ -11,7 +11,8 @@ Namespace SharePointStub
     ''' <summary>RPC methods on documents (version, url lookup, meta data, get, put, move, remove, check in/out) and the list-data page.</summary>
     Friend Module RpcServer
 
-        Private Const Lf As String = ChrW(10)
+        ''' <summary>Lines of a reply packet end in CR LF; the packet itself ends in one LF before any file bytes.</summary>
+        Private Const Lf As String = vbCrLf
 
         Friend Sub Handle(ByVal context As HttpListenerContext, ByVal path As String, ByVal body As String)
             If context.Request.HttpMethod = "GET" Then
@@ -43,6 +44,7 @@ Namespace SharePointStub
                         For Each name As String In names
                             Dim list As XmlElement = Nothing
                             Dim item As XmlElement = Store.ItemAt(Absolute(site, name), list)
+                            If item Is Nothing AndAlso method = "getDocsMetaInfo" Then Continue For
                             If item Is Nothing Then Throw New ArgumentException("The file """ & name & """ does not exist.")
                             Select Case method
                                 Case "get document"
@@ -73,20 +75,20 @@ Namespace SharePointStub
                                 documents.Append(MetaBlock(list, item, item, Store.CurrentVersion(item)))
                             End If
                         Next
-                        reply.Append("<p>document_list=" & Lf & "<ul>" & Lf & documents.ToString() & "</ul>" & Lf)
+                        reply.Append(If(method = "list versions", "<p>versioning_enabled=1" & Lf & "<p>versions=", "<p>document_list=") & Lf & "<ul>" & Lf & documents.ToString() & "</ul>" & Lf)
                     Case "put document"
                         Dim document As String = Required(form, "document")
-                        Dim name As String = Between(document, "document_name=", ";")
+                        Dim name As String = Between(document, "document_name=", ";").TrimEnd("]"c)
                         Dim item As XmlElement = FileServer.Upload(Absolute(site, name), content)
                         If item Is Nothing Then Throw New ArgumentException("There is no document library for """ & name & """.")
                         For Each pair As KeyValuePair(Of String, String) In MetaValues(Between(document, "meta_info=[", "]"))
                             item.SetAttribute(pair.Key, pair.Value)
                         Next
                         Dim owner As XmlElement = DirectCast(item.ParentNode, XmlElement)
-                        reply.Append("<p>message=successfully put document '" & name & "' as '" & name & "'" & Lf & "<p>document=" & Lf & "<ul>" & Lf & MetaBlock(owner, item, item, Store.CurrentVersion(item)).Substring(("<ul>" & Lf).Length))
-                    Case "setDocsMetaInfo"
+                        reply.Append("<p>message=successfully put document '" & name & "' as '" & name & "'" & Lf & "<p>document=" & Lf & MetaBlock(owner, item, item, Store.CurrentVersion(item)) & Lf)
+                    Case "set document meta-info", "setDocsMetaInfo"
                         Dim list As XmlElement = Nothing
-                        Dim name As String = SplitList(Required(form, "url_list"))(0)
+                        Dim name As String = If(form("url_list") Is Nothing, Required(form, "document_name"), SplitList(form("url_list"))(0))
                         Dim item As XmlElement = Store.ItemAt(Absolute(site, name), list)
                         If item Is Nothing Then Throw New ArgumentException("The file """ & name & """ does not exist.")
                         For Each pair As KeyValuePair(Of String, String) In MetaValues(Between(Required(form, "meta_info"), "[", "]"))
@@ -113,7 +115,7 @@ Namespace SharePointStub
                 reply.Append("<html><head><title>vermeer RPC packet</title></head>" & Lf & "<body>" & Lf & "<p>method=" & method & Lf & "<p>status=" & Lf & "<ul>" & Lf & "<li>status=589826" & Lf & "<li>osstatus=0" & Lf & "<li>msg=" & HttpUtility.HtmlEncode(ex.Message) & Lf & "<li>osmsg=" & Lf & "</ul>" & Lf)
                 file = Nothing
             End Try
-            reply.Append("</body>" & Lf & "</html>" & Lf)
+            reply.Append("</body>" & Lf & "</html>" & ChrW(10))
             Dim head As Byte() = Encoding.UTF8.GetBytes(reply.ToString())
             If file Is Nothing Then
                 Send(context, 200, "application/x-vermeer-rpc", head)
@@ -147,7 +149,8 @@ Namespace SharePointStub
             For Each pair As String() In values
                 If pair(1).Length > 3 OrElse pair(0) = "vti_sourcecontrolcheckedoutby" Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
             Next
-            Return sb.Append("</ul>" & Lf & "</ul>" & Lf).ToString()
+            ' Only the list of values closes on a new line: the reader takes the last CR LF "</ul>" of a reply as the end of the values.
+            Return sb.Append("</ul></ul>").ToString()
         End Function
 
         ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's items.</summary>
@@ -197,6 +200,7 @@ Namespace SharePointStub
             For index As Integer = 0 To parts.Length - 2 Step 2
                 Dim value As String = parts(index + 1)
                 If value.Length > 2 AndAlso value(2) = "|"c Then value = value.Substring(3)
+                If parts(index) = "vti_title" Then result.Add(New KeyValuePair(Of String, String)("Title", value))
                 If Not parts(index).StartsWith("vti_") Then result.Add(New KeyValuePair(Of String, String)(parts(index), value))
             Next
             Return result
