@@ -24,9 +24,9 @@ Friend NotInheritable Class StringResources
     Friend Shared ReadOnly Property StringAt1948Len14 As String = "Job.xml"
     Friend Shared ReadOnly Property StringAt2152Len52 As String = "StringAt2152Len52"
     Friend Shared ReadOnly Property InstanceLockName As String = "InstanceLockName"
-    Friend Shared ReadOnly Property LicenseFileName As String = "\LicenseFileName"
+    Friend Shared ReadOnly Property LicenseFileName As String = "\License.lic"
     Friend Shared ReadOnly Property TaskRunFolderFormat As String = "{0}{1}\{2:yyyyMMdd-HHmmss}\"
-    Friend Shared ReadOnly Property TaskSummaryFormat As String = "{0}\{1:yyyyMMdd-HHmmss}"
+    Friend Shared ReadOnly Property TaskSummaryFormat As String = "{0}\{1:yyyyMMdd-HHmmss}\TaskLogFileName.log"
     Friend Shared ReadOnly Property TaskLogFileName As String = "TaskLogFileName.log"
     Friend Shared ReadOnly Property SchedulerSettingsFile As String = "\XPlicaCleaner.xml"
 #End Region

@@ -33,7 +33,7 @@ Public Class RunTests
     End Sub
 
     <Fact>
-    Public Sub RecordingAgainUpdatesTheRunRowWhichTheMainWindowReads()
+    Public Sub RecordingAgainUpdatesTheRunRowWhoseFileIsTheRunLog()
         NewDataFolder()
         StartRun("Docs")
         ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
@@ -42,7 +42,10 @@ Public Class RunTests
         Assert.Single(rows)
         Assert.Equal("failed", rows(0)("Result"))
         Assert.False(CBool(rows(0)("Succeeded")))
-        Assert.Equal(ExportRunner.ReportSummary, rows(0)("File"))
+        ' The main window opens a run's File under the records folder: it is the run's log.
+        Directory.CreateDirectory(ExportRunner.OutputFolder)
+        File.WriteAllText(ExportRunner.OutputFolder & StringResources.TaskLogFileName(), "log")
+        Assert.True(File.Exists(Path.Combine(TaskDatabase.GetRecordsDirectory(), CStr(rows(0)("File")))))
     End Sub
 
     <Fact>
