@@ -46,7 +46,9 @@ Public Class TaskRunner
         Dim statusText As String
         If e.Error IsNot Nothing Then
             m_failed = True
-            statusText = e.Error.Message
+            ' A SOAP fault of the server carries its reason in the detail.
+            Dim fault As System.Web.Services.Protocols.SoapException = TryCast(e.Error, System.Web.Services.Protocols.SoapException)
+            statusText = If(fault IsNot Nothing AndAlso fault.Detail IsNot Nothing, fault.Detail.InnerText, e.Error.Message)
             Logging.LoggerFactory.Current().WriteToLog(LogSource, "ExportTask", e.Error)
         Else
             statusText = CStr(e.Result)
@@ -80,9 +82,9 @@ Public Class TaskRunner
         Next
 
         Dim exported As Integer = 0
-        For Each document As KeyValuePair(Of String, XmlElement) In documents
-            If WriteDocument(document.Key, document.Value) Then exported += 1
-            Worker.ReportProgress(CInt(exported * 100 / documents.Count), StripLookupId(document.Value.GetAttribute("ows_FileLeafRef")))
+        For index As Integer = 0 To documents.Count - 1
+            If WriteDocument(documents(index).Key, documents(index).Value) Then exported += 1
+            Worker.ReportProgress(CInt((index + 1) * 100 / documents.Count), StripLookupId(documents(index).Value.GetAttribute("ows_FileLeafRef")))
         Next
         m_failed = exported < documents.Count
         Return String.Format("{0} of {1} documents exported", exported, documents.Count)

@@ -61,4 +61,21 @@ Public Class TaskRunnerTests
         Assert.True(File.Exists(Path.Combine(ExportRunner.OutputFolder, "sites", "demo", "Shared Documents", "Archive", "old-plan.txt")))
     End Sub
 
+    <Fact>
+    Public Sub ServerFaultFailsTheRunWithItsMessage()
+        NewDataFolder()
+        Dim port As Integer
+        Dim row As DataRow
+        Using standIn As Process = StartStandIn("site.xml", port)
+            Try
+                WriteTask("Gone", "http://127.0.0.1:" & port & "/sites/demo", "Removed Library")
+                row = RunTask("Gone")
+            Finally
+                standIn.Kill()
+            End Try
+        End Using
+        Assert.False(CBool(row("Succeeded")))
+        Assert.Contains("List does not exist", CStr(row("Result")))
+    End Sub
+
 End Class
