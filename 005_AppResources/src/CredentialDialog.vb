@@ -64,7 +64,7 @@ Public Class CredentialDialog
         SecondaryKeyBox.Enabled = Not SecondaryUserOption.Checked
     End Sub
 
-    Private Sub OnLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub OnDialogLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' The key lists offer every key the credential store holds.
         For Each key As String In Pelvera.Office.Application.WindowsManagement.StoredCredential.EnumScheduleTasksCredential()
             PrimaryKeyBox.Items.Add(key)

@@ -19,12 +19,12 @@ Public Class TaskRunner
 #End Region
 
 #Region "Window"
-    Private Sub OnShown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
+    Private Sub OnRunnerShown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
         Me.Text = TaskName
         Worker.RunWorkerAsync()
     End Sub
 
-    Private Sub OnClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub OnRunnerClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         ' The run ends with its history row, so the window stays until the export is done.
         e.Cancel = Worker.IsBusy
     End Sub
