@@ -50,6 +50,8 @@ Namespace App.SharePointFiles
 
                 Dim name As String = path.Substring(path.LastIndexOf("/"c) + 1)
                 Dim item As New RemoteListItem(name, _location, Nothing, _list)
+                ' The item's row is read first: its type comes from the row.
+                If item.FieldValues Is Nothing Then Return
                 _objectType = item.ObjectType
                 Select Case _objectType
                     Case RemoteObjectType.Folder
