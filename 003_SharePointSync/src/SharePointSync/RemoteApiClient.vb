@@ -30,7 +30,6 @@ Namespace SharePointSync
         ''' merged into results.
         ''' </summary>
         Private _mergeKey As String = StringTable.DecodedText383()
-        Private _rowLimit As Integer = 0
         Private _booleanFields As New List(Of String)()
         ''' <summary>
         ''' Holds the last buffered reply. Loading it before any request has run fails with an
@@ -2395,9 +2394,6 @@ Namespace SharePointSync
 
         Public Function GetRecordTablePaged(ByVal siteUrl As String, ByVal listName As String, ByRef records As Hashtable, ByVal pageListName As String, ByVal rowLimit As Integer) As Boolean
             Dim oPaging As New Hashtable()
-            ' The value is stored for later QueryXmlPageCurrent calls; QueryXmlPage below uses its
-            ' own argument.
-            _rowLimit = rowLimit
             ' The result of the paging query is not checked. A failure leaves oPaging empty, and
             ' records is then returned without the merge value.
             QueryXmlPage(siteUrl, pageListName, rowLimit, oPaging, _mergeKey)
