@@ -18,7 +18,7 @@ Public Class StandInFixture
     Public ReadOnly HostUrl As String
 
     Public Sub New()
-        Dim folder As String = Path.GetDirectoryName(GetType(StandInFixture).Assembly.Location)
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
