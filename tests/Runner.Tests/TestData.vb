@@ -49,16 +49,9 @@ Friend Module TestData
         port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
         probe.Stop()
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim standIn As Process = Process.Start(New ProcessStartInfo("mono", "SharePointStub.exe " & port & " " & Path.Combine(bin, dataFile)) With {.WorkingDirectory = bin, .UseShellExecute = False})
-        For attempt As Integer = 1 To 100
-            Try
-                Using client As New Net.Sockets.TcpClient("127.0.0.1", port)
-                    Return standIn
-                End Using
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        Dim standIn As Process = Process.Start(New ProcessStartInfo("mono", "SharePointStub.exe " & port & " " & Path.Combine(bin, dataFile)) With {.WorkingDirectory = bin, .UseShellExecute = False, .RedirectStandardOutput = True})
+        ' The stand-in writes one line once it listens.
+        standIn.StandardOutput.ReadLine()
         Return standIn
     End Function
 
