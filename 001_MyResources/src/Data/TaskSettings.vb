@@ -30,6 +30,13 @@ Namespace Pelvera.XPlica.Exporting.Model
         Public Property Name As String
         ''' <summary>The type picked in the task-type chooser.</summary>
         Public Property TaskType As String
+        ''' <summary>
+        ''' What the runner exports: the site of the task, and for a list or folder task the list (its
+        ''' title) and the folder within it (its server-relative URL).
+        ''' </summary>
+        Public Property SiteUrl As String
+        Public Property ListName As String
+        Public Property FolderUrl As String
 
         ''' <summary>Reads the task file <paramref name="fileName"/> of the task folder <paramref name="taskName"/>.</summary>
         Public Shared Function CreateInstance(ByVal taskName As String, ByVal fileName As String) As TaskSettings
