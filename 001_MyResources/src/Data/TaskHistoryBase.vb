@@ -8,15 +8,8 @@ Namespace Pelvera.XPlica
         Inherits TaskDatabase
         Implements IDisposable
 
-        Public ReadOnly Property TaskName As String
-        Public ReadOnly Property TaskId As String
-        ''' <summary>The run's own history file in its run folder.</summary>
-        Public ReadOnly Property RunFilePath As String
-
+        ''' <summary>The run's rows carry its task and id themselves and go to the shared store, not to a file of the run.</summary>
         Public Sub New(ByVal taskName As String, ByVal taskId As String, ByVal runFilePath As String)
-            Me.TaskName = taskName
-            Me.TaskId = taskId
-            Me.RunFilePath = runFilePath
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

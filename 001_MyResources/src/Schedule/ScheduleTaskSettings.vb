@@ -14,10 +14,6 @@ Namespace Pelvera.Office.Application.Schedule
         Private Const TaskElement As String = "Task"
         Private Shared ReadOnly _sync As New Object()
         Private Shared _serverName As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XPlicaCleaner.xml")
-        Private Shared _userName As String = String.Empty
-        Private Shared _password As String = String.Empty
-        Private Shared _databasePath As String = String.Empty
-        Private Shared _databaseOptions As Object
 #End Region
 
         Protected Sub New()
@@ -37,19 +33,15 @@ Namespace Pelvera.Office.Application.Schedule
         End Property
 
         ''' <summary>
-        ''' The identity the scheduler is reached with; the settings file needs no sign-in, so it is only kept.
+        ''' The identity the scheduler is reached with; the settings file needs no sign-in, so it is not kept.
         ''' </summary>
         Public Shared Sub SetTaskIdentity(userName As String, password As String)
-            _userName = userName
-            _password = password
         End Sub
 
         ''' <summary>
-        ''' Keeps the application database the runner works with; the tasks themselves stay in the settings file.
+        ''' The application database the runner works with; the tasks stay in the settings file, so it is not kept.
         ''' </summary>
         Public Shared Sub Initialize(databasePath As String, options As Object)
-            _databasePath = databasePath
-            _databaseOptions = options
         End Sub
 
         ''' <summary>

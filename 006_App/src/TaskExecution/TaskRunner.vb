@@ -10,12 +10,11 @@ Namespace Global.TaskExecution
         Sub SetExportData(ByVal table As DataTable)
     End Interface
 
-    ''' <summary>A status the runner reports; a handler may ask to cancel.</summary>
+    ''' <summary>A status the runner reports.</summary>
     Public Class StatusChangedEventArgs
         Inherits EventArgs
 
         Private ReadOnly _status As String
-        Private _cancel As Boolean
 
         Public Sub New(ByVal status As String)
             _status = status
@@ -25,29 +24,21 @@ Namespace Global.TaskExecution
             Return _status
         End Function
 
+        ''' <summary>A handler's wish to cancel; no command of the runner can be cancelled, so it is not kept.</summary>
         Public Sub SetCancel(ByVal cancel As Boolean)
-            _cancel = cancel
         End Sub
-
-        Public Function GetCancel() As Boolean
-            Return _cancel
-        End Function
     End Class
 
     ''' <summary>
-    ''' Runs the window's commands and reports their busy state, progress and status through
+    ''' Runs the window's commands and reports their progress and status through
     ''' <see cref="StatusChanged"/>. It shows nothing itself.
     ''' </summary>
     Public Class TaskRunner
 
         Public Event StatusChanged(ByVal sender As Object, ByVal e As StatusChangedEventArgs)
 
-        Public ReadOnly Property IsBusy As Boolean
-        Public ReadOnly Property Percent As Integer
-
-        ''' <summary>Marks the runner busy; leaving the busy state reports the stopped status.</summary>
+        ''' <summary>Leaving the busy state reports the stopped status.</summary>
         Public Sub SetBusy(ByVal busy As Boolean)
-            _IsBusy = busy
             If Not busy Then ReportProgress(StringTable.StoppedStatus())
         End Sub
 
@@ -56,7 +47,6 @@ Namespace Global.TaskExecution
         End Sub
 
         Public Sub ReportProgress(ByVal status As String, ByVal percent As Integer)
-            _Percent = percent
             RaiseEvent StatusChanged(Me, New StatusChangedEventArgs(status))
         End Sub
 
