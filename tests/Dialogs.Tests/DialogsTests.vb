@@ -94,7 +94,7 @@ Public Class LicenseDialogTests
 
     <Fact>
     Public Sub AgreementOpensWhenItsFileIsBesideTheProgram()
-        Dim agreementPath As String = Licensing.AgreementForm.GetAgreementPath()
+        Dim agreementPath As String = Path.Combine(Application.StartupPath, StringTable.LoadString550())
         File.WriteAllText(agreementPath, "{\rtf1 Agreement for a test\par}")
         Try
             Using window As MainForm = DialogDriver.OpenMainWindow()

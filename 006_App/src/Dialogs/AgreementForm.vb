@@ -14,14 +14,9 @@ Namespace Global.Licensing
             Dialogs.DialogLayout.Apply(Me, "Licence agreement", New Size(560, 390))
         End Sub
 
-        ''' <summary>The agreement file: its name from the string table, in the program's folder.</summary>
-        Public Shared Function GetAgreementPath() As String
-            Return Path.Combine(Application.StartupPath, App.Proxy.StringTable.LoadString550())
-        End Function
-
-        ''' <summary>Loads the agreement file (rich text) into the dialog.</summary>
+        ''' <summary>Loads the agreement file (rich text, its name from the string table) from the program's folder.</summary>
         Public Sub LoadAgreement()
-            AgreementTextBox.LoadFile(GetAgreementPath(), RichTextBoxStreamType.RichText)
+            AgreementTextBox.LoadFile(Path.Combine(Application.StartupPath, App.Proxy.StringTable.LoadString550()), RichTextBoxStreamType.RichText)
         End Sub
 
     End Class
