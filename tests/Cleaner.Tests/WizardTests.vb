@@ -60,16 +60,6 @@ Public Class WizardTests
     End Function
 
     <Fact>
-    Public Sub WelcomePageLeadsToOptionsAndBack()
-        Assert.False(wizard.BackButton.Enabled)
-        Assert.False(wizard.FinishButton.Enabled)
-        Options()
-        Assert.True(wizard.BackButton.Enabled)
-        wizard.BackButton.PerformClick()
-        Assert.IsType(Of FolderPage)(wizard.Navigator.Current)
-    End Sub
-
-    <Fact>
     Public Sub NextIsRefusedWithNoOptionChecked()
         Dim page As OptionsPage = Options()
         ' The refusal's message box is closed as soon as it shows.

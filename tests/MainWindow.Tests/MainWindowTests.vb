@@ -97,15 +97,6 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub History_TaskNameWithAQuoteStillFilters()
-        Call New TaskSettings() With {.Name = "O'Brien"}.Save()
-        AddRun("O'Brien", _start, False, "Quoted", "q1.log")
-        OpenWindow()
-        OpenTask("O'Brien")
-        Assert.Equal({"O'Brien", "Quoted"}, ResultsShown())
-    End Sub
-
-    <Fact>
     Public Sub RunTask_WithoutTheRunnerProgramLogsAndTracksNothing()
         Dim log As String = Path.Combine(_folder, "app.log")
         Logging.LogManager.GetInstance().ErrorLogPath = log

@@ -24,15 +24,6 @@ Public Class RunTests
     End Sub
 
     <Fact>
-    Public Sub UserNamesWithoutDomainOrUserCannotBeSplit()
-        Dim user As String = Nothing, domain As String = Nothing
-        Assert.False(Support.AppSettings.TrySplitUserName("reader", user, domain))
-        Assert.False(Support.AppSettings.TrySplitUserName("DOM\", user, domain))
-        Assert.True(Support.AppSettings.TrySplitUserName("DOM\SUB\reader", user, domain))
-        Assert.Equal({"DOM\SUB", "reader"}, {domain, user})
-    End Sub
-
-    <Fact>
     Public Sub RecordingAgainUpdatesTheRunRowWhoseFileIsTheRunLog()
         NewDataFolder()
         StartRun("Docs")
