@@ -65,7 +65,7 @@ Public Class CredentialDialog
     End Sub
 
     Private Sub OnDialogLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        ' The key lists offer every key the credential store holds.
+        ' The key lists offer the keys of the credentials stored for scheduled tasks.
         For Each key As String In Pelvera.Office.Application.WindowsManagement.StoredCredential.EnumScheduleTasksCredential()
             PrimaryKeyBox.Items.Add(key)
             SecondaryKeyBox.Items.Add(key)
