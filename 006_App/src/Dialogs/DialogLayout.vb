@@ -7,7 +7,7 @@ Namespace Global.Dialogs
         ''' Sets the dialog frame and adds the buttons at the bottom right: <paramref name="okButton"/>
         ''' (when given) beside a Cancel button, else a single Close button.
         ''' </summary>
-        Public Shared Function Apply(ByVal form As Form, ByVal title As String, ByVal size As Size, Optional ByVal okButton As Button = Nothing) As Button
+        Public Shared Sub Apply(ByVal form As Form, ByVal title As String, ByVal size As Size, Optional ByVal okButton As Button = Nothing)
             form.ClientSize = size
             Dim closeButton As New Button With {.Text = If(okButton Is Nothing, "Close", "Cancel"), .DialogResult = DialogResult.Cancel,
                                                 .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right, .Location = New Point(size.Width - 87, size.Height - 35)}
@@ -27,8 +27,7 @@ Namespace Global.Dialogs
             form.ShowInTaskbar = False
             form.StartPosition = FormStartPosition.CenterParent
             form.Text = title
-            Return closeButton
-        End Function
+        End Sub
 
     End Class
 

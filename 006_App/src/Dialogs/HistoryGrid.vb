@@ -121,11 +121,6 @@ Namespace Global.Dialogs
                 RemoveItem(i)
             Next
         End Sub
-
-        Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As RecordRow)
-            RemoveItem(index)
-            InsertItem(index, item)
-        End Sub
     End Class
 
     ''' <summary>Holds and resumes the layout of a control while it is filled.</summary>
