@@ -10,7 +10,6 @@ Namespace Pelvera.Office.Application.WindowsManagement
     ''' <summary>The kinds of stored credential.</summary>
     Public Enum StoredCredentialType
         Generic = 1
-        DomainPassword = 2
     End Enum
 
     ''' <summary>
