@@ -12,6 +12,8 @@ Public Class ItemSink
     Public ReadOnly Ends As New List(Of ListItemCollectState)()
     ''' <summary>Called after each item, e.g. to suspend the run.</summary>
     Public OnItem As Action(Of SchemaInfo)
+    ''' <summary>The folder to read, relative to the web; empty for the list's root.</summary>
+    Public Folder As String = String.Empty
 
     Private ReadOnly _url As String
     Private ReadOnly _list As Guid
@@ -46,7 +48,7 @@ Public Class ItemSink
 
     Public ReadOnly Property RelativeUrl() As String Implements ICollectTarget.RelativeUrl
         Get
-            Return String.Empty
+            Return Folder
         End Get
     End Property
 

@@ -81,7 +81,7 @@ Public Class SiteJobTests
 
     ''' <summary>
     ''' Job 3: the 120 items of Readings come in pages of 50; the run suspends after its first page, resumes and
-    ''' ends complete, and its kept entry is released. An unknown list ends the run in error.
+    ''' ends complete, and its kept entry is released. A folder of another list ends the run in error.
     ''' </summary>
     <Fact>
     Public Sub CollectsItemsPagedWithSuspendResumeAndRelease()
@@ -98,9 +98,10 @@ Public Class SiteJobTests
         Assert.Equal(Enumerable.Range(1, 120).Select(Function(n) "Reading " & n), sink.Values.Select(Function(row) CStr(row("Title"))))
         _client.RequestCollector.ReleaseEntry(kept)
 
-        Dim unknown As New ItemSink(_site.SiteUrl, Guid.NewGuid(), ReadingsView)
-        _client.ExecuteRequest(RequestType.CollectFolderContent, unknown, False)
-        Assert.Empty(unknown.Items)
+        Dim elsewhere As New ItemSink(_site.SiteUrl, Readings, ReadingsView) With {.Folder = "Shared Documents/Archive"}
+        _client.ExecuteRequest(RequestType.CollectFolderContent, elsewhere, False)
+        Assert.Empty(elsewhere.Items)
+        Assert.Equal(New ListItemCollectState() {ListItemCollectState.EndByError}, elsewhere.Ends.ToArray())
     End Sub
 
 End Class
