@@ -247,9 +247,8 @@ Namespace SharePointStub
             Dim field As String = soap.Required("strFieldName")
             Dim sb As New StringBuilder("<Versions xmlns=""" & ListsNs & """>")
             sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, item, field)), item.GetAttribute("Modified"), SiteStore.Escape(item.GetAttribute("Editor")))
-            Dim versions As XmlNodeList = item.SelectNodes("Version")
-            For index As Integer = versions.Count - 1 To 0 Step -1
-                Dim version As XmlElement = DirectCast(versions(index), XmlElement)
+            ' Stored versions are kept newest first.
+            For Each version As XmlElement In item.SelectNodes("Version")
                 sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(If(version.HasAttribute(field), version.GetAttribute(field), Store.FieldValue(list, item, field))), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
             Next
             Return sb.Append("</Versions>").ToString()

@@ -153,7 +153,7 @@ Namespace SharePointStub
             Return sb.Append("</ul></ul>").ToString()
         End Function
 
-        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's items.</summary>
+        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n][&amp;IncludeVersions=TRUE]&amp;XMLDATA=TRUE, a rowset of the list's items (and their versions).</summary>
         Private Sub ListData(ByVal context As HttpListenerContext, ByVal path As String)
             Dim query As NameValueCollection = HttpUtility.ParseQueryString(context.Request.Url.Query)
             Dim web As XmlElement = Store.WebAt(path.Substring(0, Math.Max(0, path.IndexOf("/_vti_bin", StringComparison.OrdinalIgnoreCase))))
@@ -165,8 +165,19 @@ Namespace SharePointStub
             Dim items As New List(Of XmlElement)
             Dim id As String = query("ID")
             Dim view As XmlElement = WebsService.FindView(list, query("View"))
+            Dim versions As Boolean = String.Equals(query("IncludeVersions"), "TRUE", StringComparison.OrdinalIgnoreCase)
             For Each item As XmlElement In list.SelectNodes("Item")
-                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then items.Add(item)
+                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then
+                    items.Add(item)
+                    ' With IncludeVersions each stored version follows as a row of its own.
+                    For Each version As XmlElement In If(versions, item.SelectNodes("Version"), New XmlDocument().ChildNodes)
+                        Dim row As XmlElement = DirectCast(item.CloneNode(False), XmlElement)
+                        For Each attribute As XmlAttribute In version.Attributes
+                            row.SetAttribute(attribute.Name, attribute.Value)
+                        Next
+                        items.Add(row)
+                    Next
+                End If
             Next
             Send(context, 200, "text/xml; charset=utf-8", WebsService.Rowset(list, items))
         End Sub

@@ -1,0 +1,41 @@
+Imports App.SharePointFiles
+Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
+Imports SharePointSync
+
+''' <summary>
+''' The document and item jobs run against the stand-in's site.xml: report.txt (version 2.0 over 1.0) and
+''' notes.txt in Shared Documents, and the Tasks items with their versions and attachments.
+''' </summary>
+<Collection("StandIn")>
+Public Class DocumentJobTests
+
+    Private ReadOnly _site As StandInFixture
+    Private ReadOnly _client As SharePointRequestClient
+
+    Public Sub New(ByVal site As StandInFixture)
+        _site = site
+        _client = New SharePointRequestClient(site.SiteUrl, Nothing)
+    End Sub
+
+    Private Shared ReadOnly Tasks As New Guid("3C1E8F7A-2B6D-4E0C-9F15-7A2D4B8C6E01")
+
+    Private Function Resolve(Of T As IRemoteItem)(ByVal relativeUrl As String) As T
+        Dim type As RemoteObjectType
+        Return CType(_client.RequestCollector.ResolveObjectByUrl(_site.SiteUrl & "/" & relativeUrl, type), T)
+    End Function
+
+    ''' <summary>Job 4: the versions of a document and of a list item, newest first; an item the list lacks is refused.</summary>
+    <Fact>
+    Public Sub ReadsVersionHistory()
+        Dim report As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
+        Dim versions As FileVersionCollector = report.FileVersions
+        Assert.Equal(New Version() {New Version(2, 0), New Version(1, 0)}, Enumerable.Range(0, versions.Count).Select(Function(i) versions(i).FileVersion).ToArray())
+        Assert.Equal("Alice Admin", versions(1).Author)
+
+        Dim history As XmlElement = _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 1, "Title")
+        Assert.Equal(New String() {"Plan the launch", "Plan launch", "Launch"}, history.ChildNodes.Cast(Of XmlElement)().Select(Function(v) v.GetAttribute("Title")).ToArray())
+        ' An item the list does not hold is refused by the service (after the collector's 10 s pause).
+        Assert.Throws(Of AreaException)(Function() _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 99, "Title"))
+    End Sub
+
+End Class
