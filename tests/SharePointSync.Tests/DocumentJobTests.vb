@@ -38,4 +38,17 @@ Public Class DocumentJobTests
         Assert.Throws(Of AreaException)(Function() _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 99, "Title"))
     End Sub
 
+    ''' <summary>Job 5: the attachments of a task are listed and one is deleted; deleting it twice is refused.</summary>
+    <Fact>
+    Public Sub ListsAndDeletesAttachments()
+        Dim task As RemoteListItem = Resolve(Of RemoteListItem)("Lists/Tasks/1_.000")
+        Dim attachments As AttachmentCollector = task.Attachments
+        Dim urls As String() = Enumerable.Range(0, attachments.Count).Select(Function(i) attachments(i)).ToArray()
+        Assert.Equal(New String() {_site.SiteUrl & "/Lists/Tasks/Attachments/1/agenda.txt", _site.SiteUrl & "/Lists/Tasks/Attachments/1/budget.csv"}, urls)
+
+        _client.RequestCollector.DeleteAttachment(_site.SiteUrl, Tasks.ToString(), "1", urls(0))
+        Assert.Equal(1, Resolve(Of RemoteListItem)("Lists/Tasks/1_.000").Attachments.Count)
+        Assert.Throws(Of AreaException)(Function() _client.RequestCollector.DeleteAttachment(_site.SiteUrl, Tasks.ToString(), "1", urls(0)))
+    End Sub
+
 End Class
