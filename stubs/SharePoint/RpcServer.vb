@@ -11,8 +11,8 @@ Namespace SharePointStub
     ''' <summary>RPC methods on documents (version, url lookup, meta data, get, put, move, remove, check in/out) and the list-data page.</summary>
     Friend Module RpcServer
 
-        ''' <summary>Lines of a reply packet end in CR LF; the packet itself ends in one LF before any file bytes.</summary>
-        Private Const Lf As String = vbCrLf
+        ''' <summary>Lines of a reply packet end in LF, as the RPC protocol writes them (the client reads them as CR LF).</summary>
+        Private Const Lf As String = vbLf
 
         Friend Sub Handle(ByVal context As HttpListenerContext, ByVal path As String, ByVal body As String)
             If context.Request.HttpMethod = "GET" Then
@@ -115,7 +115,7 @@ Namespace SharePointStub
                 reply.Append("<html><head><title>vermeer RPC packet</title></head>" & Lf & "<body>" & Lf & "<p>method=" & method & Lf & "<p>status=" & Lf & "<ul>" & Lf & "<li>status=589826" & Lf & "<li>osstatus=0" & Lf & "<li>msg=" & HttpUtility.HtmlEncode(ex.Message) & Lf & "<li>osmsg=" & Lf & "</ul>" & Lf)
                 file = Nothing
             End Try
-            reply.Append("</body>" & Lf & "</html>" & ChrW(10))
+            reply.Append("</body>" & Lf & "</html>" & Lf)
             Dim head As Byte() = Encoding.UTF8.GetBytes(reply.ToString())
             If file Is Nothing Then
                 Send(context, 200, "application/x-vermeer-rpc", head)
@@ -147,9 +147,9 @@ Namespace SharePointStub
                 If Array.IndexOf(New String() {"ID", "Title", "Modified", "Created", "Author", "Editor", "CheckoutUser", "CheckinComment", "Version", "Folder", "FileLeafRef", "FSObjType"}, attribute.Name) < 0 Then values.Add(New String() {attribute.Name, "SW|" & attribute.Value})
             Next
             For Each pair As String() In values
-                If pair(1).Length > 3 OrElse pair(0) = "vti_sourcecontrolcheckedoutby" Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
+                If pair(1).Length > 3 Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
             Next
-            ' Only the list of values closes on a new line: the reader takes the last CR LF "</ul>" of a reply as the end of the values.
+            ' Only the list of values closes on a new line: the reader takes the last line break and "</ul>" of a reply as the end of the values.
             Return sb.Append("</ul></ul>").ToString()
         End Function
 

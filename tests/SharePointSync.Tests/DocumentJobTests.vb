@@ -51,4 +51,42 @@ Public Class DocumentJobTests
         Assert.Throws(Of AreaException)(Function() _client.RequestCollector.DeleteAttachment(_site.SiteUrl, Tasks.ToString(), "1", urls(0)))
     End Sub
 
+    Private Shared Function ReadAll(ByVal content As IO.Stream) As String
+        Return New IO.StreamReader(content).ReadToEnd()
+    End Function
+
+    ''' <summary>
+    ''' Job 6: documents through the RPC client: metadata, download, check-out, check-in, undo check-out, save
+    ''' metadata, upload, move, rename and delete. Checking in a document nobody checked out is refused.
+    ''' </summary>
+    <Fact(Skip:="waits for the RPC method names of check-out and download (StringTable.ListCommandMethod, DecodedTextSha)")>
+    Public Sub HandlesDocumentsThroughRpc()
+        Dim notes As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/notes.txt")
+        Assert.True(notes.Exists)
+        Assert.Equal(New Version(1, 0), notes.Version)
+        Assert.Equal(29L, notes.Size)
+
+        Assert.Throws(Of Exception)(Function() notes.CheckIn("nothing to check in"))
+        Assert.True(notes.Attributes.CheckOut())
+        Assert.True(notes.DiscardCheckOut())
+        Assert.True(notes.Attributes.CheckOut())
+        Assert.True(notes.CheckIn("reviewed"))
+        Assert.Equal(New Version(2, 0), Resolve(Of ListItemInfo)("Shared Documents/notes.txt").Version)
+
+        notes.SetProperty("Region", "SW|North")
+        Assert.True(notes.Save())
+
+        Dim upload As ListItemInfo = New ListItemInfo("plan.txt", "Shared Documents/plan.txt", notes.Folder, notes.List)
+        Assert.True(upload.Upload(New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes("A new plan")), "plan.txt", True))
+        Assert.Equal("A new plan", ReadAll(Resolve(Of ListItemInfo)("Shared Documents/plan.txt").OpenStream()))
+
+        Assert.True(upload.MoveTo("Shared Documents/Archive/plan.txt"))
+        Dim moved As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/Archive/plan.txt")
+        Assert.True(moved.Rename("plan-2008.txt"))
+        Dim renamed As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/Archive/plan-2008.txt")
+        Assert.Equal("Notes of the kick-off meeting", ReadAll(notes.OpenStream()))
+        Assert.True(renamed.Delete())
+        Assert.Null(Resolve(Of ListItemInfo)("Shared Documents/Archive/plan-2008.txt"))
+    End Sub
+
 End Class
