@@ -247,9 +247,10 @@ Namespace SharePointStub
             Dim field As String = soap.Required("strFieldName")
             Dim sb As New StringBuilder("<Versions xmlns=""" & ListsNs & """>")
             sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, item, field)), item.GetAttribute("Modified"), SiteStore.Escape(item.GetAttribute("Editor")))
-            ' Stored versions are kept newest first.
+            ' Stored versions are kept newest first; each is read as the item with the version's values.
             For Each version As XmlElement In item.SelectNodes("Version")
-                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(If(version.HasAttribute(field), version.GetAttribute(field), Store.FieldValue(list, item, field))), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
+                Dim row As XmlElement = Store.VersionRow(item, version)
+                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, row, field)), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
             Next
             Return sb.Append("</Versions>").ToString()
         End Function

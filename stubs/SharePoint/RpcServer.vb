@@ -171,11 +171,7 @@ Namespace SharePointStub
                     items.Add(item)
                     ' With IncludeVersions each stored version follows as a row of its own.
                     For Each version As XmlElement In If(versions, item.SelectNodes("Version"), New XmlDocument().ChildNodes)
-                        Dim row As XmlElement = DirectCast(item.CloneNode(False), XmlElement)
-                        For Each attribute As XmlAttribute In version.Attributes
-                            row.SetAttribute(attribute.Name, attribute.Value)
-                        Next
-                        items.Add(row)
+                        items.Add(Store.VersionRow(item, version))
                     Next
                 End If
             Next

@@ -174,6 +174,15 @@ Namespace SharePointStub
             Return item.GetAttribute(name)
         End Function
 
+        ''' <summary>A stored version read as an item: the item's attributes overlaid with the version's.</summary>
+        Friend Function VersionRow(ByVal item As XmlElement, ByVal version As XmlElement) As XmlElement
+            Dim row As XmlElement = DirectCast(item.CloneNode(False), XmlElement)
+            For Each attribute As XmlAttribute In version.Attributes
+                row.SetAttribute(attribute.Name, attribute.Value)
+            Next
+            Return row
+        End Function
+
         Friend Function CurrentVersion(ByVal item As XmlElement) As String
             Return If(item.GetAttribute("Version") = "", "1.0", item.GetAttribute("Version"))
         End Function

@@ -45,6 +45,8 @@ Namespace App.SharePointFiles
 
         Public Overrides ReadOnly Property ItemID() As Integer
             Get
+                ' The item's id comes with its row, which Values reads on first use.
+                If _owner.Values Is Nothing Then Return 0
                 Return _owner.Id
             End Get
         End Property
