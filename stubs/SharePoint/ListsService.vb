@@ -293,6 +293,8 @@ Namespace SharePointStub
                 Dim message As String = Nothing
                 Dim id As String = Nothing
                 values.TryGetValue("ID", id)
+                Dim unknown As String = values.Keys.FirstOrDefault(Function(name) list.SelectSingleNode("Fields/Field[@Name='" & name.Replace("'", "") & "']") Is Nothing)
+                If unknown IsNot Nothing AndAlso command <> "Delete" Then command = "Unknown field " & unknown
                 Select Case command
                     Case "New"
                         item = Store.Doc.CreateElement("Item")
@@ -306,7 +308,8 @@ Namespace SharePointStub
                         item = Store.FindItem(list, If(id, "0"))
                         If item Is Nothing Then code = "0x81020016" : message = "Item does not exist. It may have been deleted by another user."
                     Case Else
-                        code = "0x80070057" : message = "The command " & command & " is not known."
+                        code = If(unknown Is Nothing, "0x80070057", "0x81020014")
+                        message = If(unknown Is Nothing, "The command " & command & " is not known.", "One or more field types are not installed properly. Go to the list settings page to delete these fields.")
                 End Select
                 If item IsNot Nothing Then
                     If command = "Delete" Then
@@ -319,7 +322,7 @@ Namespace SharePointStub
                         item.SetAttribute("Modified", SiteStore.Iso(DateTime.UtcNow))
                     End If
                 End If
-                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & command)).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
+                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & method.GetAttribute("Cmd"))).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
                 If message IsNot Nothing Then sb.Append("<ErrorText>").Append(SiteStore.Escape(message)).Append("</ErrorText>")
                 If item IsNot Nothing AndAlso command <> "Delete" Then sb.Append(Store.Row(list, item, Nothing).Replace("<z:row", "<z:row xmlns:z=""#RowsetSchema"""))
                 sb.Append("</Result>")

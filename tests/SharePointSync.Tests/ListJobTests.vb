@@ -1,0 +1,46 @@
+Imports App.SharePointFiles
+Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
+Imports SharePointSync
+
+''' <summary>
+''' The list jobs (item batches, content types, fields, views) run against the stand-in's site.xml; each test
+''' changes only what it reads back.
+''' </summary>
+<Collection("StandIn")>
+Public Class ListJobTests
+
+    Private Shared ReadOnly Tasks As New Guid("3C1E8F7A-2B6D-4E0C-9F15-7A2D4B8C6E01")
+    Private Shared ReadOnly Projects As New Guid("5E2F9A8B-3C7D-4F1E-8A26-8B3E5C9D7F02")
+
+    Private ReadOnly _site As StandInFixture
+    Private ReadOnly _client As SharePointRequestClient
+    Private ReadOnly _web As ServerConnection
+
+    Public Sub New(ByVal site As StandInFixture)
+        _site = site
+        _client = New SharePointRequestClient(site.SiteUrl, Nothing)
+        _web = _client.RequestCollector.GetWeb(site.SiteUrl)
+    End Sub
+
+    Private Function Item(ByVal relativeUrl As String) As RemoteListItem
+        Dim type As RemoteObjectType
+        Return CType(_client.RequestCollector.ResolveObjectByUrl(_site.SiteUrl & "/" & relativeUrl, type), RemoteListItem)
+    End Function
+
+    ''' <summary>Job 7: an item's fields are updated through a batch and read back; a field the list lacks is refused.</summary>
+    <Fact>
+    Public Sub UpdatesItemsThroughBatches()
+        Dim task As RemoteListItem = Item("Lists/Tasks/4_.000")
+        task.SetParameter("Priority", "(1) High")
+        task.SetParameter("PercentComplete", "0.75")
+        Assert.True(task.UpdateFields())
+
+        Dim again As RemoteListItem = Item("Lists/Tasks/4_.000")
+        Assert.Equal("(1) High", again("Priority"))
+        Assert.Equal("0.75", again("PercentComplete"))
+
+        again.SetParameter("Colour", "red")
+        Assert.Throws(Of AreaException)(Function() again.UpdateFields())
+    End Sub
+
+End Class
