@@ -43,4 +43,29 @@ Public Class ListJobTests
         Assert.Throws(Of AreaException)(Function() again.UpdateFields())
     End Sub
 
+    ''' <summary>
+    ''' Job 8: the root web's content types are loaded, compared with those of the Projects web, and the missing
+    ''' ones are created there; creating them a second time is refused and adds nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub CopiesContentTypesToAnotherWeb()
+        Dim source As New ContentTypeCollection(_web)
+        source.Load()
+        Assert.Equal(New String() {"Item", "Document", "Task"}, source.Cast(Of ContentTypeInfo)().Select(Function(t) t.Name).ToArray())
+        Assert.Equal(New String() {"Title", "StartDate"}, source("Task").LinkFieldNames.ToArray())
+
+        Dim projects As ServerConnection = _client.RequestCollector.GetWeb(_site.SiteUrl & "/projects")
+        Dim target As New ContentTypeCollection(projects)
+        target.Load()
+        Dim missing As List(Of ContentTypeInfo) = ContentTypeCollection.FindMissing(source, target)
+        Assert.Equal(3, missing.Count)
+        Assert.Equal(3, target.BuildUpdateCommands(missing).Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Length)
+
+        Dim copied As New ContentTypeCollection(projects)
+        copied.Load()
+        Assert.Empty(ContentTypeCollection.FindMissing(source, copied))
+        Assert.StartsWith("0x0100", copied("Task").Id)
+        Assert.Equal(String.Empty, target.BuildUpdateCommands(missing))
+    End Sub
+
 End Class

@@ -251,8 +251,8 @@ Namespace App.SharePointFiles
                     objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objWeb.ListGuid.ToString(), StringTable.DecodeText15106x6())
                     Dim iRetrySendingRequest As Integer = 0
                     For Each objContentTypeElem As Xml.XmlElement In objContentTypeFromListServices
-                        Dim contentTypeId As String = objContentTypeElem.Attributes.Item(StringTable.DecodeTextIdAttribute()).Value
-                        Dim strContentTypeName As String = objContentTypeElem.Attributes.Item(StringTable.DecodeTextNameAttribute()).Value
+                        Dim contentTypeId As String = objContentTypeElem.Attributes.ItemOf(StringTable.DecodeTextIdAttribute()).Value
+                        Dim strContentTypeName As String = objContentTypeElem.Attributes.ItemOf(StringTable.DecodeTextNameAttribute()).Value
                         Try
                             ' The detail is fetched by name, while the ID kept is the one from the
                             ' summary listing.
@@ -296,8 +296,8 @@ Namespace App.SharePointFiles
                     Me.Context.RequestManager.ApplyFormsCookie(objWebService)
                     objContentTypeCollectionFromWebService = objWebService.GetContentTypes()
                     For Each objContentTypeItemElem As Xml.XmlElement In objContentTypeCollectionFromWebService
-                        Dim strContentTypeId As String = objContentTypeItemElem.Attributes.Item(StringTable.DecodeTextIdAttribute()).Value
-                        Dim strContentTypeName As String = objContentTypeItemElem.Attributes.Item(StringTable.DecodeTextNameAttribute()).Value
+                        Dim strContentTypeId As String = objContentTypeItemElem.Attributes.ItemOf(StringTable.DecodeTextIdAttribute()).Value
+                        Dim strContentTypeName As String = objContentTypeItemElem.Attributes.ItemOf(StringTable.DecodeTextNameAttribute()).Value
                         Try
                             Dim objContentTypeElem As Xml.XmlElement = objWebService.GetContentType(strContentTypeName)
                             MyBase.InnerList.Add(New ContentTypeInfo(strContentTypeId, strContentTypeName, objContentTypeElem))
