@@ -11,6 +11,7 @@ Public Class ListJobTests
 
     Private Shared ReadOnly Tasks As New Guid("3C1E8F7A-2B6D-4E0C-9F15-7A2D4B8C6E01")
     Private Shared ReadOnly Projects As New Guid("5E2F9A8B-3C7D-4F1E-8A26-8B3E5C9D7F02")
+    Private Shared ReadOnly Readings As New Guid("4D6E8FA0-1B2C-4D3E-8F40-5A6B7C8D9E07")
 
     Private ReadOnly _site As StandInFixture
     Private ReadOnly _client As SharePointRequestClient
@@ -66,6 +67,34 @@ Public Class ListJobTests
         Assert.Empty(ContentTypeCollection.FindMissing(source, copied))
         Assert.StartsWith("0x0100", copied("Task").Id)
         Assert.Equal(String.Empty, target.BuildUpdateCommands(missing))
+    End Sub
+
+    ''' <summary>
+    ''' Job 9: the Tasks fields give their schema for a copy, convert and check import values (numbers, a
+    ''' choice, a user and a lookup resolved against the site's users and the Projects list); text that is no
+    ''' number is refused with a message.
+    ''' </summary>
+    <Fact>
+    Public Sub ConvertsAndResolvesFieldValues()
+        Dim taskList As ListContext = _web.Lists(Tasks)
+        Dim priority As FieldDefinition = taskList.Fields("Priority")
+        Assert.Equal(New String() {"(1) High", "(2) Normal", "(3) Low"}, priority.Choices.Cast(Of String)().ToArray())
+        Assert.Contains("Priority", priority.GetCreateSchema().ToString() & priority.CreateSchemaXml)
+
+        Dim converted As String = Nothing
+        Dim target As String = Nothing
+        Dim percent As FieldDefinition = taskList.Fields("PercentComplete")
+        Assert.Equal(String.Empty, percent.BuildFieldValue("0.25", converted, target))
+        Assert.Equal("0.25", converted)
+        Dim reading As FieldDefinition = _web.Lists(Readings).Fields("Value")
+        Assert.Equal(String.Empty, reading.BuildFieldValue("007", converted, target))
+        Assert.Equal("7", converted)
+        Assert.NotEqual(String.Empty, reading.BuildFieldValue("seven", converted, target))
+
+        taskList.Fields("AssignedTo").BuildFieldValue("DEMO\bob", converted, target)
+        Assert.Equal("2", converted)
+        taskList.Fields("Project").BuildFieldValue("Launch", converted, target)
+        Assert.Equal("1", converted)
     End Sub
 
 End Class
