@@ -97,4 +97,40 @@ Public Class ListJobTests
         Assert.Equal("1", converted)
     End Sub
 
+    Private Function Views(ByVal list As ListContext) As ViewInfoCollection
+        Dim result As New ViewInfoCollection(_site.SiteUrl, list)
+        _client.ExecuteRequest(RequestType.CollectViews, result, False)
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Job 10: the views of Tasks are read with their fields, compared with those of Projects, the missing ones
+    ''' created there and one updated; creating a view whose name is taken is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub CopiesAndUpdatesViews()
+        Dim source As ViewInfoCollection = Views(_web.Lists(Tasks))
+        Dim highPriority As ViewInfo = source("High Priority")
+        Assert.Equal(New String() {"Title", "Priority"}, highPriority.Fields.Cast(Of FieldDefinition)().Select(Function(f) f.Name).ToArray())
+        Assert.Equal(30, highPriority.RowLimit)
+
+        Dim projectList As ListContext = _web.Lists(Projects)
+        Dim target As ViewInfoCollection = Views(projectList)
+        Dim missing As List(Of ViewInfo) = ViewInfoCollection.FindMissing(source, target)
+        Assert.Equal(New String() {"All Tasks", "High Priority"}, missing.Select(Function(v) v.Name).ToArray())
+        target.CreateViews(missing)
+
+        Dim copied As ViewInfoCollection = Views(projectList)
+        Assert.Empty(ViewInfoCollection.FindMissing(source, copied))
+        Assert.Equal("All Tasks", copied.DefaultView.Name)
+
+        copied("High Priority").UpdateRemote(source("All Tasks"))
+        ' The view now names the four fields of All Tasks; Projects itself defines only Title of them.
+        Dim updated As ViewInfo = Views(projectList)("High Priority")
+        Assert.Contains("<FieldRef Name=""AssignedTo"" />", updated.ViewXml)
+        Assert.Equal(New String() {"Title"}, updated.Fields.Cast(Of FieldDefinition)().Select(Function(f) f.Name).ToArray())
+
+        Assert.Throws(Of AreaException)(Function() copied.CreateView(highPriority))
+    End Sub
+
 End Class

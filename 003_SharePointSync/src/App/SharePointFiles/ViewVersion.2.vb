@@ -8,8 +8,9 @@ Namespace App.SharePointFiles
         ''' A view known only by the summary a view collection carries: its display name, its id,
         ''' and whether it is paged and the default view. Its other details load on first read.
         ''' </summary>
-        Friend Sub New(ByVal name As String, ByVal id As String, ByVal isPaged As Boolean, ByVal isDefault As Boolean)
+        Friend Sub New(ByVal name As String, ByVal id As String, ByVal isPaged As Boolean, ByVal isDefault As Boolean, ByVal listinfo As ListContext)
             InitializeProperties()
+            _listinfo = listinfo
             _ViewName = name
             _ViewGuid = New Guid(id)
             _IsPaged = isPaged

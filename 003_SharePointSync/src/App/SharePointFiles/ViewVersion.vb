@@ -458,7 +458,7 @@ Public Class ViewInfoCollection
 		Dim listData As ListXml
 		If TypeOf result Is WebInfo Then
 			web = CType(result, WebInfo)
-			newView = New ViewInfo(web.Url, web.WebId.ToString(), web.IsRoot, web.IsHidden)
+			newView = New ViewInfo(web.Url, web.WebId.ToString(), web.IsRoot, web.IsHidden, _listobject)
 		ElseIf TypeOf result Is ListXml Then
 			listData = CType(result, ListXml)
 			newView = New ViewInfo(listData.Element, _listobject)
