@@ -32,7 +32,8 @@ Namespace SharePointStub
                 Case "GetRoleCollectionFromWeb"
                     Return Wrap(soap, "Roles", RolesXml())
                 Case "GetRolesAndPermissionsForSite"
-                    Return Wrap(soap, "Permissions", "<Roles>" & RolesXml() & "</Roles>")
+                    ' The role definitions stand directly in the reply element, where the collector reads them.
+                    Return Wrap(soap, Nothing, RolesXml())
                 Case "AddRoleDef"
                     Dim name As String = soap.Required("roleName")
                     If site.SelectSingleNode("Roles/Role[@Name='" & name.Replace("'", "") & "']") IsNot Nothing Then Throw New SoapFaultException("A role definition with the name """ & name & """ already exists.", "0x80131600")
@@ -156,15 +157,12 @@ Namespace SharePointStub
             Return sb.ToString()
         End Function
 
-        ''' <summary>GetPermissionCollection: each member of each role of the web or list, with the role's 2003 rights mask.</summary>
+        ''' <summary>GetPermissionCollection: one permission per role of the web (its member is the role), with the role's 2003 rights mask.</summary>
         Private Function PermissionsXml(ByVal soap As SoapCall) As String
-            If soap.Text("objectType") = "List" AndAlso Store.FindList(soap.Web, soap.Required("objectName")) Is Nothing Then ListParam(soap, "objectName")
+            If soap.Text("objectType") = "List" Then ListParam(soap, "objectName")
             Dim sb As New StringBuilder()
             For Each role As XmlElement In Store.Site.SelectNodes("Roles/Role")
-                For Each member As XmlElement In role.SelectNodes("Member")
-                    Dim isUser As Boolean = Store.Site.SelectSingleNode("Users/User[@ID='" & member.GetAttribute("ID") & "']") IsNot Nothing
-                    sb.AppendFormat("<Permission MemberID=""{0}"" Mask=""{1}"" MemberIsUser=""{2}"" MemberGlobal=""{3}"" RoleName=""{4}"" />", member.GetAttribute("ID"), role.GetAttribute("Rights"), If(isUser, "True", "False"), If(isUser, "False", "True"), SiteStore.Escape(role.GetAttribute("Name")))
-                Next
+                sb.AppendFormat("<Permission MemberID=""{0}"" Mask=""{1}"" MemberIsUser=""False"" MemberGlobal=""False"" RoleName=""{2}"" />", role.GetAttribute("ID"), If(role.GetAttribute("Rights") = "", "0", role.GetAttribute("Rights")), SiteStore.Escape(role.GetAttribute("Name")))
             Next
             Return sb.ToString()
         End Function

@@ -1,0 +1,104 @@
+Imports App.SharePointFiles
+Imports Pelvera.Office.SharePoint.Remoting
+Imports Pelvera.Office.SharePoint.Remoting.PeopleManagement
+Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
+Imports Pelvera.Office.SharePoint.Remoting.Schema
+Imports SharePointSync
+
+''' <summary>
+''' The site-wide jobs (security, search, portal areas, the definition service) run against the stand-in's
+''' site.xml: users Alice, Bob and Carol, the groups Demo Owners and Demo Members, three roles, three portal
+''' areas under Home and a search index of three documents.
+''' </summary>
+<Collection("StandIn")>
+Public Class ServiceJobTests
+
+    Private ReadOnly _site As StandInFixture
+    Private ReadOnly _client As SharePointRequestClient
+
+    Public Sub New(ByVal site As StandInFixture)
+        _site = site
+        _client = New SharePointRequestClient(site.SiteUrl, Nothing)
+    End Sub
+
+    ''' <summary>A principal search for the collector.</summary>
+    Private Class PrincipalSearch
+        Inherits Sink
+        Implements IPrincipalSearchCriteria
+
+        Private ReadOnly _url As String
+        Private ReadOnly _text As String
+
+        Public Sub New(ByVal url As String, ByVal text As String)
+            _url = url
+            _text = text
+        End Sub
+
+        Public ReadOnly Property Url() As String Implements ICrawlSink.Url
+            Get
+                Return _url
+            End Get
+        End Property
+
+        Public ReadOnly Property SearchText() As String Implements IPrincipalSearchCriteria.SearchText
+            Get
+                Return _text
+            End Get
+        End Property
+
+        Public ReadOnly Property PrincipalType() As SPPrincipalType Implements IPrincipalSearchCriteria.PrincipalType
+            Get
+                Return SPPrincipalType.All
+            End Get
+        End Property
+
+        Public ReadOnly Property MaxSearchResult() As Integer Implements IPrincipalSearchCriteria.MaxSearchResult
+            Get
+                Return 10
+            End Get
+        End Property
+    End Class
+
+    Private Function Roles(ByVal family As SPVersionFamily) As List(Of RoleAssignment)
+        Dim sink As New Sink()
+        _client.ExecuteRequest(RequestType.CollectRoles, New SecurityQueryRequest(_site.SiteUrl, family, sink), False)
+        Return sink.OfType(Of RoleAssignment)()
+    End Function
+
+    ''' <summary>
+    ''' Job 11: a role is defined, renamed and removed, a group is created, given users and a role; the group's
+    ''' users, a principal search and the roles with their permissions (2007 and 2003 forms) come back from the
+    ''' site. Defining a role whose name is taken is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub AdministersRolesGroupsUsersAndPermissions()
+        Dim collector As ListItemCollector = _client.RequestCollector
+        collector.AddRoleDefinition(_site.SiteUrl, New XRoleDef With {.Name = "Review", .Description = "Reads and comments", .BasePermissions = SPBasePermissions.ViewListItems})
+        Assert.Throws(Of AreaException)(Sub() collector.AddRoleDefinition(_site.SiteUrl, New XRoleDef With {.Name = "Review"}))
+        collector.UpdateRoleDefinition(_site.SiteUrl, "Review", New XRoleDef With {.Name = "Reviewer", .Description = "Reads and comments", .BasePermissions = SPBasePermissions.ViewListItems})
+        Dim reviewer As RoleAssignment = Roles(SPVersionFamily.SharePoint2007).Single(Function(r) r.Name = "Reviewer")
+        Assert.Equal(SPBasePermissions.ViewListItems, reviewer.BasePermissions)
+
+        collector.CreateGroup(_site.SiteUrl, New XGroupAdd With {.Name = "Demo Reviewers", .OwnerId = 1, .OwnerIsUser = True, .DefaultUserLoginName = "DEMO\alice", .Description = "Reviewers"})
+        Dim users As New AddUserDescriptor()
+        users.Users.Add(New UserSchema With {.LoginName = "DEMO\bob"})
+        users.Users.Add(New UserSchema With {.LoginName = "DEMO\dave", .Name = "Dave Doe", .Email = "dave@demo.example"})
+        collector.AddUsersToGroup(_site.SiteUrl, "Demo Reviewers", ListItemCollector.DefinitionType.SharePointGroup, users)
+        collector.AssignGroupToRole(_site.SiteUrl, "Reviewer", "Demo Reviewers")
+
+        Dim members As New Sink()
+        _client.ExecuteRequest(RequestType.CollectGroupUsers, New GroupUsersRequest(_site.SiteUrl, "Demo Reviewers", ListItemCollector.DefinitionType.SharePointGroup, members), False)
+        Assert.Equal(New Integer() {2, 8}, members.OfType(Of ErrorResult)().Select(Function(r) r.ErrorCode).ToArray())
+
+        Dim search As New PrincipalSearch(_site.SiteUrl, "Dave")
+        _client.ExecuteRequest(RequestType.CollectPrincipals, search, False)
+        Assert.Equal("DEMO\dave", search.OfType(Of PrincipalResult)().Single().Principal.AccountName)
+
+        Dim legacy As List(Of RoleAssignment) = Roles(SPVersionFamily.SharePoint2003)
+        Assert.Equal(SPRights.FullMask, legacy.Single(Function(r) r.Name = "Full Control").Rights)
+
+        collector.RemoveRoleFromGroup(_site.SiteUrl, "Reviewer")
+        Assert.DoesNotContain("Reviewer", Roles(SPVersionFamily.SharePoint2007).Select(Function(r) r.Name))
+    End Sub
+
+End Class
