@@ -107,7 +107,7 @@ Namespace SharePointStub
             End Using
         End Function
 
-        ''' <summary>Query: the documents of the search index whose text holds every term of the query, as a ResponsePacket.</summary>
+        ''' <summary>Query: the documents of the search index whose text holds every term of the query, as a ResponsePacket (TotalRows, and per document an element of Name/Type/Value properties).</summary>
         Private Function Query(ByVal queryXml As String) As String
             Dim packet As New XmlDocument()
             packet.LoadXml(queryXml)
@@ -132,13 +132,25 @@ Namespace SharePointStub
             Next
             Dim sb As New StringBuilder("<ResponsePacket xmlns=""urn:Microsoft.Search.Response""><Response><Range>")
             Dim page As List(Of XmlElement) = hits.GetRange(Math.Min(startAt - 1, hits.Count), Math.Max(0, Math.Min(count, hits.Count - startAt + 1)))
-            sb.AppendFormat("<StartAt>{0}</StartAt><Count>{1}</Count><TotalAvailable>{2}</TotalAvailable><Results>", startAt, page.Count, hits.Count)
+            sb.AppendFormat("<StartAt>{0}</StartAt><Count>{1}</Count><TotalRows>{2}</TotalRows><Results>", startAt, page.Count, hits.Count)
             For Each document As XmlElement In page
-                sb.AppendFormat("<Document relevance=""1000"" xmlns=""urn:Microsoft.Search.Response.Document""><Title>{0}</Title><Action><LinkUrl>{1}</LinkUrl></Action><Properties xmlns=""urn:Microsoft.Search.Response.Document.Document"">", SiteStore.Escape(document.GetAttribute("Title")), SiteStore.Escape(Store.HostUrl & document.GetAttribute("Url")))
-                For Each attribute As XmlAttribute In document.Attributes
-                    If attribute.Name <> "Keywords" Then sb.AppendFormat("<Property><Name>{0}</Name><Type>{1}</Type><Value>{2}</Value></Property>", attribute.Name.ToUpperInvariant(), If(attribute.Name = "Created" OrElse attribute.Name = "Modified", "DateTime", "String"), SiteStore.Escape(If(attribute.Name = "Url", Store.HostUrl & attribute.Value, attribute.Value)))
+                Dim list As XmlElement = Nothing
+                Dim item As XmlElement = Store.ItemAt(document.GetAttribute("Url"), list)
+                Dim url As String = document.GetAttribute("Url")
+                ' Each document's properties are Name, Type, Value triples in one element.
+                Dim properties As New List(Of String()) From {
+                    New String() {"PATH", "String", Store.HostUrl & url},
+                    New String() {"TITLE", "String", document.GetAttribute("Title")},
+                    New String() {"AUTHOR", "String", document.GetAttribute("Author")},
+                    New String() {"CREATED", "DateTime", document.GetAttribute("Created")},
+                    New String() {"WRITE", "DateTime", document.GetAttribute("Modified")},
+                    New String() {"FILEEXTENSION", "String", If(url.Contains("."), url.Substring(url.LastIndexOf("."c) + 1), "")},
+                    New String() {"LISTITEMID", "String", If(item Is Nothing, "", item.GetAttribute("ID"))}}
+                sb.AppendFormat("<Document relevance=""1000""><Title>{0}</Title><Action><LinkUrl>{1}</LinkUrl></Action><element>", SiteStore.Escape(document.GetAttribute("Title")), SiteStore.Escape(Store.HostUrl & url))
+                For Each triple As String() In properties
+                    sb.AppendFormat("<Property><Name>{0}</Name><Type>{1}</Type><Value>{2}</Value></Property>", triple(0), triple(1), SiteStore.Escape(triple(2)))
                 Next
-                sb.Append("</Properties></Document>")
+                sb.Append("</element></Document>")
             Next
             Return sb.Append("</Results></Range><Status>SUCCESS</Status></Response></ResponsePacket>").ToString()
         End Function

@@ -101,4 +101,64 @@ Public Class ServiceJobTests
         Assert.DoesNotContain("Reviewer", Roles(SPVersionFamily.SharePoint2007).Select(Function(r) r.Name))
     End Sub
 
+    ''' <summary>A search of the site for the collector.</summary>
+    Private Class SiteSearch
+        Inherits Sink
+        Implements Global.Search.ISearchRequest
+
+        Private ReadOnly _url As String
+        Private ReadOnly _query As QueryExpression
+
+        Public Sub New(ByVal url As String, ByVal text As String)
+            _url = url
+            _query = New QueryExpression(text)
+        End Sub
+
+        Public ReadOnly Property Url() As String Implements ICrawlSink.Url
+            Get
+                Return _url
+            End Get
+        End Property
+
+        Public ReadOnly Property SearchQuery() As QueryExpression Implements Global.Search.ISearchRequest.SearchQuery
+            Get
+                Return _query
+            End Get
+        End Property
+
+        Public ReadOnly Property SearchServiceType() As Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType Implements Global.Search.ISearchRequest.SearchServiceType
+            Get
+                Return Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' Job 12: the search service is online, its managed properties and scopes are listed, and a query returns
+    ''' the two documents of the index about reports; a query that matches nothing returns none.
+    ''' </summary>
+    <Fact>
+    Public Sub SearchesTheSite()
+        Dim service As SearchServiceInfo = _client.GetSearchServiceInfo(_site.SiteUrl)
+        Assert.True(service.IsOnline)
+        Assert.Equal(Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch, service.ServiceType)
+
+        Dim properties As New Sink()
+        _client.ExecuteRequest(RequestType.CollectSearchProperties, New MetadataRequest(_site.SiteUrl, properties), False)
+        Assert.Equal(New String() {"Title", "Author", "Path", "Write"}, properties.Results.Cast(Of Global.Search.SearchMetadataRow)().Select(Function(p) p.Name).ToArray())
+        Dim scopes As New Sink()
+        _client.ExecuteRequest(RequestType.CollectSearchScopes, New ScopeRequest(_site.SiteUrl, scopes), False)
+        Assert.Equal(New String() {"All Sites", "People"}, scopes.Results.Cast(Of Global.Search.SearchScopeRow)().Select(Function(s) s.Name).ToArray())
+
+        Dim reports As New SiteSearch(_site.SiteUrl, "report")
+        _client.ExecuteRequest(RequestType.Search, reports, False)
+        Dim found As List(Of Global.Search.SearchResult) = reports.OfType(Of Global.Search.SearchResult)()
+        Assert.Equal(New String() {_site.SiteUrl & "/Shared Documents/report.txt", _site.SiteUrl & "/Shared Documents/Archive/old-plan.txt"}, found.Select(Function(r) r.Value1).ToArray())
+        Assert.Equal("1", found(0).Value3)
+
+        Dim unmatched As New SiteSearch(_site.SiteUrl, "invoice")
+        _client.ExecuteRequest(RequestType.Search, unmatched, False)
+        Assert.Empty(unmatched.Results)
+    End Sub
+
 End Class
