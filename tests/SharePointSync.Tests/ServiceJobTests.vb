@@ -161,4 +161,29 @@ Public Class ServiceJobTests
         Assert.Empty(unmatched.Results)
     End Sub
 
+    Private Shared ReadOnly HomeArea As New Guid("B1C2D3E4-F506-4172-8394-A5B6C7D8E9F0")
+    Private Shared ReadOnly ProjectsArea As New Guid("C2D3E4F5-0617-4283-94A5-B6C7D8E9F0A1")
+
+    ''' <summary>
+    ''' Job 13: the portal's home area, its sub-areas two levels down with their webs, and the area of a URL;
+    ''' an area the portal does not hold is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub BrowsesPortalAreas()
+        Dim collector As ListItemCollector = _client.RequestCollector
+        Assert.Equal(HomeArea, collector.GetHomeAreaId(_site.SiteUrl))
+
+        Dim home As New AreaInfo(_client, collector.GetWeb(_site.SiteUrl), HomeArea, "Home", _site.SiteUrl)
+        Dim areas As AreaInfoCollection = home.SubAreas
+        Assert.Equal(New String() {"Projects", "Archive"}, areas.Cast(Of AreaInfo)().Select(Function(a) a.Name).ToArray())
+        Assert.Equal(_site.HostUrl & "/sites/demo/projects", areas(0).Url)
+        Assert.Equal("Projects Web", areas(0).SiteContext.Title)
+        Assert.Equal("Milestones", areas(0).SubAreas(0).Name)
+
+        Assert.Equal(ProjectsArea, collector.ResolveAreaId(_site.SiteUrl & "/projects/Lists/Milestones"))
+
+        Dim nowhere As New AreaInfo(_client, home.SiteContext, Guid.NewGuid(), "Nowhere", _site.SiteUrl)
+        Assert.Throws(Of AreaException)(Function() nowhere.SubAreas)
+    End Sub
+
 End Class
