@@ -186,4 +186,30 @@ Public Class ServiceJobTests
         Assert.Throws(Of AreaException)(Function() nowhere.SubAreas)
     End Sub
 
+    ''' <summary>
+    ''' Job 14: the site and list definition service, pointed at the stand-in: verify, break a web's role
+    ''' inheritance, create a web and read and update its definition, change a list's settings. Creating a web
+    ''' where one stands gives False, and reading the definition of a web that does not exist is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub DefinesWebsAndLists()
+        Dim service As New App.Embedded.SharePointDefinitionService() With {.ServiceUrl = _site.HostUrl & "/ServiceManagement/ROMDefinitionManagement.asmx"}
+        Assert.True(service.Verify())
+
+        Assert.Equal(ROMDefinitionManagement.AclType.Inherited, service.HasUniqueAcl(_site.SiteUrl & "/archive", ROMDefinitionManagement.SecurableObjectType.Web))
+        service.ModifyRoleInheritance(_site.SiteUrl & "/archive", ROMDefinitionManagement.SecurableObjectType.Web, ROMDefinitionManagement.RoleInheritanceModifyType.Break)
+        Assert.Equal(ROMDefinitionManagement.AclType.Unique, service.HasUniqueAcl(_site.SiteUrl & "/archive", ROMDefinitionManagement.SecurableObjectType.Web))
+
+        Dim details As New ROMDefinitionManagement.WebDefintionDetails With {.Title = "Reports", .Description = "Monthly reports", .LocaleID = 1033, .Language = 1033, .Template = "STS#0"}
+        Assert.True(service.CreateWeb(_site.SiteUrl & "/reports", details))
+        Assert.False(service.CreateWeb(_site.SiteUrl & "/reports", details))
+        Assert.Equal("Reports", _client.RequestCollector.GetWeb(_site.SiteUrl & "/reports").Title)
+        details.Title = "Reports 2008"
+        Assert.True(service.UpdateWeb(_site.SiteUrl & "/reports", details, ROMDefinitionManagement.WebUpdateType.Details))
+        Assert.Equal("Reports 2008", service.GetWebDefinition(_site.SiteUrl & "/reports").Title)
+        Assert.Throws(Of Web.Services.Protocols.SoapException)(Function() service.GetWebDefinition(_site.SiteUrl & "/missing"))
+
+        Assert.True(service.UpdateList(_site.SiteUrl & "/Lists/Projects", New ROMDefinitionManagement.ListDefintionDetails With {.OnQuickLaunch = True, .MajorVersionLimit = 5}))
+    End Sub
+
 End Class
