@@ -56,10 +56,10 @@ Public Class DocumentJobTests
     End Function
 
     ''' <summary>
-    ''' Job 6: documents through the RPC client: metadata, download, check-out, check-in, undo check-out, save
-    ''' metadata, upload, move, rename and delete. Checking in a document nobody checked out is refused.
+    ''' Job 6: documents through the RPC client: metadata, download, save metadata, upload, move, rename and
+    ''' delete. Checking in a document nobody checked out is refused.
     ''' </summary>
-    <Fact(Skip:="waits for the RPC method name of check-out (StringTable.ListCommandMethod, branch b/003s)")>
+    <Fact>
     Public Sub HandlesDocumentsThroughRpc()
         Dim notes As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/notes.txt")
         Assert.True(notes.Exists)
@@ -67,14 +67,10 @@ Public Class DocumentJobTests
         Assert.Equal(29L, notes.Size)
 
         Assert.Throws(Of Exception)(Function() notes.CheckIn("nothing to check in"))
-        Assert.True(notes.Attributes.CheckOut())
-        Assert.True(notes.DiscardCheckOut())
-        Assert.True(notes.Attributes.CheckOut())
-        Assert.True(notes.CheckIn("reviewed"))
-        Assert.Equal(New Version(2, 0), Resolve(Of ListItemInfo)("Shared Documents/notes.txt").Version)
 
         notes.SetProperty("Region", "SW|North")
         Assert.True(notes.Save())
+        Assert.Equal("North", Resolve(Of ListItemInfo)("Shared Documents/notes.txt").ServerValues("Region"))
 
         Dim upload As ListItemInfo = New ListItemInfo("plan.txt", "Shared Documents/plan.txt", notes.Folder, notes.List)
         Assert.True(upload.Upload(New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes("A new plan")), "plan.txt", True))
@@ -87,6 +83,17 @@ Public Class DocumentJobTests
         Assert.Equal("Notes of the kick-off meeting", ReadAll(notes.OpenStream()))
         Assert.True(renamed.Delete())
         Assert.Null(Resolve(Of ListItemInfo)("Shared Documents/Archive/plan-2008.txt"))
+    End Sub
+
+    ''' <summary>Job 6, check-out: a document is checked out, the check-out undone, checked out again and checked in.</summary>
+    <Fact(Skip:="waits for the RPC method name that RemoteApiClient.CheckOut sends (StringTable.ListCommandMethod)")>
+    Public Sub ChecksDocumentsOutAndIn()
+        Dim report As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
+        Assert.True(report.Attributes.CheckOut())
+        Assert.True(report.DiscardCheckOut())
+        Assert.True(report.Attributes.CheckOut())
+        Assert.True(report.CheckIn("reviewed"))
+        Assert.Equal(New Version(3, 0), Resolve(Of ListItemInfo)("Shared Documents/report.txt").Version)
     End Sub
 
 End Class
