@@ -81,7 +81,7 @@ Namespace SharePointStub
             Dim sb As New StringBuilder("<List")
             sb.AppendFormat(" DocTemplateUrl="""" DefaultViewUrl=""{0}"" ID=""{1}"" Title=""{2}"" Description=""{3}"" Name=""{1}""", SiteStore.Escape(DefaultViewUrl(list)), id, SiteStore.Escape(list.GetAttribute("Title")), SiteStore.Escape(list.GetAttribute("Description")))
             sb.AppendFormat(" BaseType=""{0}"" ServerTemplate=""{1}"" Created=""{2}"" Modified=""{2}"" ItemCount=""{3}"" Hidden=""{4}""", list.GetAttribute("BaseType"), list.GetAttribute("ServerTemplate"), If(list.GetAttribute("Created"), ""), list.SelectNodes("Item").Count, If(list.GetAttribute("Hidden") = "", "False", list.GetAttribute("Hidden")))
-            sb.AppendFormat(" RootFolder=""{0}"" WebFullUrl=""{1}"" WebId=""{2}"" EnableVersioning=""{3}"" Version=""{4}"" AllowMultiResponses=""False"" Direction=""none"" Flags=""0"">", SiteStore.Escape(Store.ListPath(list)), SiteStore.Escape(Store.WebPath(web)), web.GetAttribute("ID"), If(list.GetAttribute("EnableVersioning") = "", "False", list.GetAttribute("EnableVersioning")), If(list.GetAttribute("Version") = "", "1", list.GetAttribute("Version")))
+            sb.AppendFormat(" RootFolder=""{0}"" WebFullUrl=""{1}"" WebId=""{2}"" EnableVersioning=""{3}"" Version=""{4}"" EnableAttachments=""{5}"" AllowMultiResponses=""False"" Direction=""none"" Flags=""0"">", SiteStore.Escape(Store.ListPath(list)), SiteStore.Escape(Store.WebPath(web)), web.GetAttribute("ID"), If(list.GetAttribute("EnableVersioning") = "", "False", list.GetAttribute("EnableVersioning")), If(list.GetAttribute("Version") = "", "1", list.GetAttribute("Version")), If(list.HasAttribute("EnableAttachments"), list.GetAttribute("EnableAttachments"), If(Store.IsLibrary(list), "False", "True")))
             If full Then
                 Dim fields As XmlNode = list.SelectSingleNode("Fields")
                 sb.Append("<Fields>").Append(If(fields Is Nothing, "", fields.InnerXml)).Append("</Fields>")
@@ -247,10 +247,10 @@ Namespace SharePointStub
             Dim field As String = soap.Required("strFieldName")
             Dim sb As New StringBuilder("<Versions xmlns=""" & ListsNs & """>")
             sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, item, field)), item.GetAttribute("Modified"), SiteStore.Escape(item.GetAttribute("Editor")))
-            Dim versions As XmlNodeList = item.SelectNodes("Version")
-            For index As Integer = versions.Count - 1 To 0 Step -1
-                Dim version As XmlElement = DirectCast(versions(index), XmlElement)
-                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(If(version.HasAttribute(field), version.GetAttribute(field), Store.FieldValue(list, item, field))), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
+            ' Stored versions are kept newest first; each is read as the item with the version's values.
+            For Each version As XmlElement In item.SelectNodes("Version")
+                Dim row As XmlElement = Store.VersionRow(item, version)
+                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, row, field)), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
             Next
             Return sb.Append("</Versions>").ToString()
         End Function
@@ -293,6 +293,8 @@ Namespace SharePointStub
                 Dim message As String = Nothing
                 Dim id As String = Nothing
                 values.TryGetValue("ID", id)
+                Dim unknown As String = values.Keys.FirstOrDefault(Function(name) list.SelectSingleNode("Fields/Field[@Name='" & name.Replace("'", "") & "']") Is Nothing)
+                If unknown IsNot Nothing AndAlso command <> "Delete" Then command = "Unknown field " & unknown
                 Select Case command
                     Case "New"
                         item = Store.Doc.CreateElement("Item")
@@ -306,7 +308,8 @@ Namespace SharePointStub
                         item = Store.FindItem(list, If(id, "0"))
                         If item Is Nothing Then code = "0x81020016" : message = "Item does not exist. It may have been deleted by another user."
                     Case Else
-                        code = "0x80070057" : message = "The command " & command & " is not known."
+                        code = If(unknown Is Nothing, "0x80070057", "0x81020014")
+                        message = If(unknown Is Nothing, "The command " & command & " is not known.", "One or more field types are not installed properly. Go to the list settings page to delete these fields.")
                 End Select
                 If item IsNot Nothing Then
                     If command = "Delete" Then
@@ -319,7 +322,7 @@ Namespace SharePointStub
                         item.SetAttribute("Modified", SiteStore.Iso(DateTime.UtcNow))
                     End If
                 End If
-                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & command)).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
+                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & method.GetAttribute("Cmd"))).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
                 If message IsNot Nothing Then sb.Append("<ErrorText>").Append(SiteStore.Escape(message)).Append("</ErrorText>")
                 If item IsNot Nothing AndAlso command <> "Delete" Then sb.Append(Store.Row(list, item, Nothing).Replace("<z:row", "<z:row xmlns:z=""#RowsetSchema"""))
                 sb.Append("</Result>")

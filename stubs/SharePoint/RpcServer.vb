@@ -11,8 +11,8 @@ Namespace SharePointStub
     ''' <summary>RPC methods on documents (version, url lookup, meta data, get, put, move, remove, check in/out) and the list-data page.</summary>
     Friend Module RpcServer
 
-        ''' <summary>Lines of a reply packet end in CR LF; the packet itself ends in one LF before any file bytes.</summary>
-        Private Const Lf As String = vbCrLf
+        ''' <summary>Lines of a reply packet end in LF, as the RPC protocol writes them (the client reads them as CR LF).</summary>
+        Private Const Lf As String = vbLf
 
         Friend Sub Handle(ByVal context As HttpListenerContext, ByVal path As String, ByVal body As String)
             If context.Request.HttpMethod = "GET" Then
@@ -115,7 +115,7 @@ Namespace SharePointStub
                 reply.Append("<html><head><title>vermeer RPC packet</title></head>" & Lf & "<body>" & Lf & "<p>method=" & method & Lf & "<p>status=" & Lf & "<ul>" & Lf & "<li>status=589826" & Lf & "<li>osstatus=0" & Lf & "<li>msg=" & HttpUtility.HtmlEncode(ex.Message) & Lf & "<li>osmsg=" & Lf & "</ul>" & Lf)
                 file = Nothing
             End Try
-            reply.Append("</body>" & Lf & "</html>" & ChrW(10))
+            reply.Append("</body>" & Lf & "</html>" & Lf)
             Dim head As Byte() = Encoding.UTF8.GetBytes(reply.ToString())
             If file Is Nothing Then
                 Send(context, 200, "application/x-vermeer-rpc", head)
@@ -147,13 +147,13 @@ Namespace SharePointStub
                 If Array.IndexOf(New String() {"ID", "Title", "Modified", "Created", "Author", "Editor", "CheckoutUser", "CheckinComment", "Version", "Folder", "FileLeafRef", "FSObjType"}, attribute.Name) < 0 Then values.Add(New String() {attribute.Name, "SW|" & attribute.Value})
             Next
             For Each pair As String() In values
-                If pair(1).Length > 3 OrElse pair(0) = "vti_sourcecontrolcheckedoutby" Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
+                If pair(1).Length > 3 Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
             Next
-            ' Only the list of values closes on a new line: the reader takes the last CR LF "</ul>" of a reply as the end of the values.
+            ' Only the list of values closes on a new line: the reader takes the last line break and "</ul>" of a reply as the end of the values.
             Return sb.Append("</ul></ul>").ToString()
         End Function
 
-        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's items.</summary>
+        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n][&amp;IncludeVersions=TRUE]&amp;XMLDATA=TRUE, a rowset of the list's items (and their versions).</summary>
         Private Sub ListData(ByVal context As HttpListenerContext, ByVal path As String)
             Dim query As NameValueCollection = HttpUtility.ParseQueryString(context.Request.Url.Query)
             Dim web As XmlElement = Store.WebAt(path.Substring(0, Math.Max(0, path.IndexOf("/_vti_bin", StringComparison.OrdinalIgnoreCase))))
@@ -165,8 +165,15 @@ Namespace SharePointStub
             Dim items As New List(Of XmlElement)
             Dim id As String = query("ID")
             Dim view As XmlElement = WebsService.FindView(list, query("View"))
+            Dim versions As Boolean = String.Equals(query("IncludeVersions"), "TRUE", StringComparison.OrdinalIgnoreCase)
             For Each item As XmlElement In list.SelectNodes("Item")
-                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then items.Add(item)
+                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then
+                    items.Add(item)
+                    ' With IncludeVersions each stored version follows as a row of its own.
+                    For Each version As XmlElement In If(versions, item.SelectNodes("Version"), New XmlDocument().ChildNodes)
+                        items.Add(Store.VersionRow(item, version))
+                    Next
+                End If
             Next
             Send(context, 200, "text/xml; charset=utf-8", WebsService.Rowset(list, items))
         End Sub
