@@ -1,5 +1,5 @@
 ' Stand-in for a SharePoint server (stubs/SharePoint): plain file GETs (documents, attachments, old versions)
-' and PUT uploads, read from and written to the store.
+' read from the store, and the upload that the RPC endpoint writes into it.
 Imports System.Net
 Imports System.Text
 
@@ -9,11 +9,6 @@ Namespace SharePointStub
     Friend Module FileServer
 
         Friend Sub Handle(ByVal context As HttpListenerContext, ByVal path As String, ByVal body As String)
-            If context.Request.HttpMethod = "PUT" Then
-                Dim written As XmlElement = Upload(path, body)
-                Send(context, If(written Is Nothing, 409, 201), "text/plain", If(written Is Nothing, "No document library at " & path, "Created"))
-                Return
-            End If
             Dim content As XmlNode = Find(path)
             If content Is Nothing Then
                 Send(context, 404, "text/html", "<html><body>404 NOT FOUND: " & SiteStore.Escape(path) & "</body></html>")

@@ -29,13 +29,6 @@ Namespace SharePointStub
                         sb.Append("<Attachment>").Append(SiteStore.Escape(AttachmentUrl(soap, item, attachment))).Append("</Attachment>")
                     Next
                     Return sb.Append("</Attachments>").ToString()
-                Case "AddAttachment"
-                    Dim item As XmlElement = ItemParam(soap, ListParam(soap, "listName"), "listItemID")
-                    Dim attachment As XmlElement = Store.Doc.CreateElement("Attachment")
-                    attachment.SetAttribute("Name", soap.Required("fileName"))
-                    attachment.InnerText = Encoding.UTF8.GetString(Convert.FromBase64String(soap.Text("attachment")))
-                    item.AppendChild(attachment)
-                    Return SiteStore.Escape(AttachmentUrl(soap, item, attachment))
                 Case "DeleteAttachment"
                     Dim item As XmlElement = ItemParam(soap, ListParam(soap, "listName"), "listItemID")
                     Dim url As String = soap.Required("url")
@@ -48,8 +41,8 @@ Namespace SharePointStub
                     Throw New SoapFaultException("The attachment " & url & " does not exist.", "0x81020030")
                 Case "GetVersionCollection"
                     Return VersionCollection(soap)
-                Case "CheckInFile", "CheckOutFile", "UndoCheckOut"
-                    Return CheckInOut(soap)
+                Case "CheckInFile"
+                    Return CheckIn(soap)
                 Case "UpdateList"
                     Return UpdateList(soap)
                 Case "UpdateListItems"
@@ -64,10 +57,6 @@ Namespace SharePointStub
                     Return CreateContentType(ListParam(soap, "listName"), soap)
                 Case "AddList"
                     Return AddList(soap)
-                Case "DeleteList"
-                    Dim list As XmlElement = ListParam(soap, "listName")
-                    list.ParentNode.RemoveChild(list)
-                    Return Nothing
             End Select
             Return NotSupported(soap)
         End Function
@@ -255,23 +244,14 @@ Namespace SharePointStub
             Return sb.Append("</Versions>").ToString()
         End Function
 
-        ''' <summary>CheckInFile, CheckOutFile and UndoCheckOut on the document at pageUrl.</summary>
-        Private Function CheckInOut(ByVal soap As SoapCall) As String
+        ''' <summary>CheckInFile on the document at pageUrl: a minor (0), major (1) or overwriting (2) check-in.</summary>
+        Private Function CheckIn(ByVal soap As SoapCall) As String
             Dim list As XmlElement = Nothing
             Dim item As XmlElement = Store.ItemAt(soap.Required("pageUrl"), list)
             If item Is Nothing Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " does not exist.", "0x80070002")
-            Select Case soap.Operation
-                Case "CheckOutFile"
-                    If item.GetAttribute("CheckoutUser") <> "" Then Return Bool(False)
-                    item.SetAttribute("CheckoutUser", "1;#" & Store.Site.SelectSingleNode("Users/User/@Name").Value)
-                Case "UndoCheckOut"
-                    If item.GetAttribute("CheckoutUser") = "" Then Return Bool(False)
-                    item.RemoveAttribute("CheckoutUser")
-                Case Else
-                    If item.GetAttribute("CheckoutUser") = "" Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " is not checked out.", "0x81020015")
-                    item.RemoveAttribute("CheckoutUser")
-                    WebsService.AddVersion(item, If(soap.Text("CheckinType") = "1", "major", "minor"), soap.Text("comment"))
-            End Select
+            If item.GetAttribute("CheckoutUser") = "" Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " is not checked out.", "0x81020015")
+            item.RemoveAttribute("CheckoutUser")
+            If soap.Text("CheckinType") <> "2" Then WebsService.AddVersion(item, If(soap.Text("CheckinType") = "1", "major", "minor"), soap.Text("comment"))
             Return Bool(True)
         End Function
 

@@ -86,9 +86,9 @@ Namespace SharePointStub
                         Next
                         Dim owner As XmlElement = DirectCast(item.ParentNode, XmlElement)
                         reply.Append("<p>message=successfully put document '" & name & "' as '" & name & "'" & Lf & "<p>document=" & Lf & MetaBlock(owner, item, item, Store.CurrentVersion(item)) & Lf)
-                    Case "set document meta-info", "setDocsMetaInfo"
+                    Case "set document meta-info"
                         Dim list As XmlElement = Nothing
-                        Dim name As String = If(form("url_list") Is Nothing, Required(form, "document_name"), SplitList(form("url_list"))(0))
+                        Dim name As String = Required(form, "document_name")
                         Dim item As XmlElement = Store.ItemAt(Absolute(site, name), list)
                         If item Is Nothing Then Throw New ArgumentException("The file """ & name & """ does not exist.")
                         For Each pair As KeyValuePair(Of String, String) In MetaValues(Between(Required(form, "meta_info"), "[", "]"))
@@ -153,7 +153,7 @@ Namespace SharePointStub
             Return sb.Append("</ul></ul>").ToString()
         End Function
 
-        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n][&amp;IncludeVersions=TRUE]&amp;XMLDATA=TRUE, a rowset of the list's items (and their versions).</summary>
+        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's items.</summary>
         Private Sub ListData(ByVal context As HttpListenerContext, ByVal path As String)
             Dim query As NameValueCollection = HttpUtility.ParseQueryString(context.Request.Url.Query)
             Dim web As XmlElement = Store.WebAt(path.Substring(0, Math.Max(0, path.IndexOf("/_vti_bin", StringComparison.OrdinalIgnoreCase))))
@@ -165,15 +165,8 @@ Namespace SharePointStub
             Dim items As New List(Of XmlElement)
             Dim id As String = query("ID")
             Dim view As XmlElement = WebsService.FindView(list, query("View"))
-            Dim versions As Boolean = String.Equals(query("IncludeVersions"), "TRUE", StringComparison.OrdinalIgnoreCase)
             For Each item As XmlElement In list.SelectNodes("Item")
-                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then
-                    items.Add(item)
-                    ' With IncludeVersions each stored version follows as a row of its own.
-                    For Each version As XmlElement In If(versions, item.SelectNodes("Version"), New XmlDocument().ChildNodes)
-                        items.Add(Store.VersionRow(item, version))
-                    Next
-                End If
+                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then items.Add(item)
             Next
             Send(context, 200, "text/xml; charset=utf-8", WebsService.Rowset(list, items))
         End Sub

@@ -12,23 +12,12 @@ Namespace SharePointStub
         Friend Function Invoke(ByVal soap As SoapCall) As String
             Dim site As XmlElement = Store.Site
             Select Case soap.Operation
-                Case "GetUserCollectionFromWeb", "GetUserCollectionFromSite", "GetAllUserCollectionFromWeb"
+                Case "GetUserCollectionFromWeb"
                     Return Wrap(soap, "Users", UsersXml(site.SelectNodes("Users/User")))
                 Case "GetUserCollectionFromGroup"
                     Return Wrap(soap, "Users", UsersXml(MembersOf(Named("Groups/Group", soap.Required("groupName"), "Group"))))
                 Case "GetUserCollectionFromRole"
                     Return Wrap(soap, "Users", UsersXml(MembersOf(Named("Roles/Role", soap.Required("roleName"), "Role"))))
-                Case "GetUserInfo"
-                    Dim login As String = soap.Required("userLoginName")
-                    Dim user As XmlNode = site.SelectSingleNode("Users/User[translate(@LoginName,'ABCDEFGHIJKLMNOPQRSTUVWXYZ','abcdefghijklmnopqrstuvwxyz')='" & login.ToLowerInvariant().Replace("'", "") & "']")
-                    If user Is Nothing Then Throw New SoapFaultException("User cannot be found.", "0x80131600")
-                    Return Wrap(soap, Nothing, UserXml(DirectCast(user, XmlElement)))
-                Case "GetGroupCollectionFromWeb", "GetGroupCollectionFromSite"
-                    Dim sb As New StringBuilder()
-                    For Each group As XmlElement In site.SelectNodes("Groups/Group")
-                        sb.Append("<Group").Append(SiteStore.Attr(group, "ID", "Name", "Description", "OwnerID", "OwnerIsUser")).Append(" />")
-                    Next
-                    Return Wrap(soap, "Groups", sb.ToString())
                 Case "GetRoleCollectionFromWeb"
                     Return Wrap(soap, "Roles", RolesXml())
                 Case "GetRolesAndPermissionsForSite"
@@ -69,11 +58,6 @@ Namespace SharePointStub
                 Case "AddGroupToRole"
                     AddMember(Named("Roles/Role", soap.Required("roleName"), "Role"), Named("Groups/Group", soap.Required("groupName"), "Group").GetAttribute("ID"))
                     Return Nothing
-                Case "RemoveGroupFromRole"
-                    Dim role As XmlElement = Named("Roles/Role", soap.Required("roleName"), "Role")
-                    Dim member As XmlNode = role.SelectSingleNode("Member[@ID='" & Named("Groups/Group", soap.Required("groupName"), "Group").GetAttribute("ID") & "']")
-                    If member IsNot Nothing Then role.RemoveChild(member)
-                    Return Nothing
                 Case "AddUserCollectionToGroup", "AddUserCollectionToRole"
                     Dim target As XmlElement = If(soap.Operation.EndsWith("Group"), Named("Groups/Group", soap.Required("groupName"), "Group"), Named("Roles/Role", soap.Required("roleName"), "Role"))
                     Dim users As XmlElement = soap.Xml("usersInfoXml")
@@ -84,7 +68,7 @@ Namespace SharePointStub
                     Return Nothing
                 Case "GetPermissionCollection"
                     Return Wrap(soap, "Permissions", PermissionsXml(soap))
-                Case "SearchPrincipals", "ResolvePrincipals"
+                Case "SearchPrincipals"
                     Return Principals(soap)
             End Select
             Return NotSupported(soap)
@@ -167,16 +151,9 @@ Namespace SharePointStub
             Return sb.ToString()
         End Function
 
-        ''' <summary>People.SearchPrincipals and ResolvePrincipals: users and SharePoint groups whose name, login or e-mail fit.</summary>
+        ''' <summary>People.SearchPrincipals: users and SharePoint groups whose name, login or e-mail fit.</summary>
         Private Function Principals(ByVal soap As SoapCall) As String
-            Dim keys As New List(Of String)
-            If soap.Operation = "SearchPrincipals" Then
-                keys.Add(soap.Text("searchText"))
-            Else
-                For Each key As XmlNode In soap.Param("principalKeys").ChildNodes
-                    keys.Add(key.InnerText)
-                Next
-            End If
+            Dim keys As New List(Of String) From {soap.Text("searchText")}
             Dim types As String = If(soap.Text("principalType"), "All")
             Dim limit As Integer = CInt(Val(If(soap.Text("maxResults"), "100")))
             Dim sb As New StringBuilder()

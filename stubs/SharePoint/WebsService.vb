@@ -16,10 +16,9 @@ Namespace SharePointStub
                     Dim web As XmlElement = If(String.IsNullOrEmpty(url) OrElse url = "." OrElse url = "/", soap.Web, Store.WebAt(url))
                     If web Is Nothing Then Throw New SoapFaultException("There is no Web named """ & url & """.", "0x82000001")
                     Return WebXml(web, True)
-                Case "webs.GetWebCollection", "webs.GetAllSubWebCollection"
-                    Dim webs As XmlNodeList = If(soap.Operation = "GetWebCollection", soap.Web.SelectNodes("Web"), soap.Web.SelectNodes(".//Web"))
+                Case "webs.GetWebCollection"
                     Dim sb As New StringBuilder("<Webs xmlns=""" & SoapNs & """>")
-                    For Each web As XmlElement In webs
+                    For Each web As XmlElement In soap.Web.SelectNodes("Web")
                         sb.Append(WebXml(web, False))
                     Next
                     Return sb.Append("</Webs>").ToString()
@@ -45,11 +44,6 @@ Namespace SharePointStub
                     Return ViewXml(list, ViewParam(list, soap.Text("viewName")), True)
                 Case "views.AddView", "views.UpdateView"
                     Return SaveView(soap)
-                Case "views.DeleteView"
-                    Dim list As XmlElement = ListParam(soap, "listName")
-                    Dim view As XmlElement = ViewParam(list, soap.Required("viewName"))
-                    view.ParentNode.RemoveChild(view)
-                    Return Nothing
                 Case "versions.GetVersions"
                     Return Versions(soap)
                 Case "sitedata.GetWeb"
