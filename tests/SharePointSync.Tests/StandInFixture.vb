@@ -2,11 +2,11 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Threading
 
 ''' <summary>
 ''' Starts the SharePoint stand-in (stubs/SharePoint) as a child process "mono SharePointStub.exe &lt;port&gt;" on a
-''' free loopback port with a fresh copy of its site.xml, and stops it when the tests of the collection are done.
+''' free loopback port, serving the site.xml beside it (its writes stay in memory), and stops it when the tests of
+''' the collection are done.
 ''' </summary>
 Public Class StandInFixture
     Implements IDisposable
@@ -18,16 +18,13 @@ Public Class StandInFixture
     Public ReadOnly HostUrl As String
 
     Public Sub New()
-        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
         HostUrl = "http://127.0.0.1:" & port
         SiteUrl = HostUrl & "/sites/demo"
-        Dim data As String = Path.Combine(Path.GetTempPath(), "site-" & port & ".xml")
-        File.Copy(Path.Combine(folder, "site.xml"), data, True)
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(folder, "SharePointStub.exe") & """ " & port & " """ & data & """")
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SharePointStub.exe") & """ " & port)
         start.UseShellExecute = False
         start.RedirectStandardOutput = True
         _process = Process.Start(start)
