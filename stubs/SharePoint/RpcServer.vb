@@ -61,7 +61,7 @@ Namespace SharePointStub
                                 Case "checkin document"
                                     If item.GetAttribute("CheckoutUser") = "" Then Throw New ArgumentException("The file """ & name & """ is not checked out.")
                                     item.RemoveAttribute("CheckoutUser")
-                                    WebsService.AddVersion(item, "minor", If(form("comment"), ""))
+                                    WebsService.AddVersion(item, "major", If(form("comment"), ""))
                                 Case "remove documents"
                                     list.RemoveChild(item)
                                     Continue For

@@ -86,7 +86,7 @@ Public Class DocumentJobTests
     End Sub
 
     ''' <summary>Job 6, check-out: a document is checked out, the check-out undone, checked out again and checked in.</summary>
-    <Fact(Skip:="waits for the RPC method name that RemoteApiClient.CheckOut sends (StringTable.ListCommandMethod)")>
+    <Fact>
     Public Sub ChecksDocumentsOutAndIn()
         Dim report As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
         Assert.True(report.Attributes.CheckOut())

@@ -213,7 +213,7 @@ Namespace SharePointSync
         ''' <summary>
         ''' These command methods return True or throw; the reply text itself is not parsed.
         ''' </summary>
-        Friend Function CheckOut(ByVal siteUrl As String, ByVal listName As String) As Boolean
+        Friend Function ResetItem(ByVal siteUrl As String, ByVal listName As String) As Boolean
 
             Dim sb As New StringBuilder()
             sb.AppendFormat(StringTable.ListQueryTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
@@ -459,7 +459,7 @@ Namespace SharePointSync
 
         End Function
 
-        Friend Function ResetItem(ByVal siteUrl As String, ByVal listName As String) As Boolean
+        Friend Function CheckOut(ByVal siteUrl As String, ByVal listName As String) As Boolean
             Dim sb As New StringBuilder()
             sb.AppendFormat(StringTable.NotificationTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
 
