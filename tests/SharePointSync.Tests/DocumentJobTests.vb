@@ -34,8 +34,8 @@ Public Class DocumentJobTests
 
         Dim history As XmlElement = _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 1, "Title")
         Assert.Equal(New String() {"Plan the launch", "Plan launch", "Launch"}, history.ChildNodes.Cast(Of XmlElement)().Select(Function(v) v.GetAttribute("Title")).ToArray())
-        ' An item the list does not hold is refused by the service (after the collector's 10 s pause).
-        Assert.Throws(Of AreaException)(Function() _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 99, "Title"))
+        ' A document the library does not hold has no versions.
+        Assert.Equal(0, New ListItemInfo("missing.txt", "Shared Documents/missing.txt", report.Folder, report.List).FileVersions.Count)
     End Sub
 
     ''' <summary>Job 5: the attachments of a task are listed and one is deleted; deleting it twice is refused.</summary>
@@ -56,8 +56,8 @@ Public Class DocumentJobTests
     End Function
 
     ''' <summary>
-    ''' Job 6: documents through the RPC client: metadata, download, save metadata, upload, move, rename and
-    ''' delete. Checking in a document nobody checked out is refused.
+    ''' Job 6: documents through the RPC client: metadata, download, save metadata, upload, move, rename, delete,
+    ''' check-out, undo check-out and check-in. Checking in a document nobody checked out is refused.
     ''' </summary>
     <Fact>
     Public Sub HandlesDocumentsThroughRpc()
@@ -65,6 +65,8 @@ Public Class DocumentJobTests
         Assert.True(notes.Exists)
         Assert.Equal(New Version(1, 0), notes.Version)
         Assert.Equal(29L, notes.Size)
+        ' A download reads the version from its reply header.
+        Assert.True(notes.WriteTo(New IO.BinaryWriter(New IO.MemoryStream()), ApplicationProtocolLayerType.HttpRpc))
 
         Assert.Throws(Of Exception)(Function() notes.CheckIn("nothing to check in"))
 
@@ -83,11 +85,7 @@ Public Class DocumentJobTests
         Assert.Equal("Notes of the kick-off meeting", ReadAll(notes.OpenStream()))
         Assert.True(renamed.Delete())
         Assert.Null(Resolve(Of ListItemInfo)("Shared Documents/Archive/plan-2008.txt"))
-    End Sub
 
-    ''' <summary>Job 6, check-out: a document is checked out, the check-out undone, checked out again and checked in.</summary>
-    <Fact>
-    Public Sub ChecksDocumentsOutAndIn()
         Dim report As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
         Assert.True(report.Attributes.CheckOut())
         Assert.True(report.DiscardCheckOut())

@@ -1680,6 +1680,7 @@ Namespace SharePointSync
                     fileStream.Position = 0
                 End If
 
+                header = header.Replace(StringTable.RequestEnvelopeEnd(), StringTable.DecodedText407())
                 header = SharePointRequestClient.DecodeHtmlEntities(header, IsVersionSupported)
                 outputMessage = header
                 itemValue = GetNodevalue(outputMessage, StringTable.ErrorNodeName())
@@ -1815,6 +1816,7 @@ Namespace SharePointSync
                     End While
                 End If
 
+                header = header.Replace(StringTable.RequestEnvelopeEnd(), StringTable.DecodedText407())
                 header = SharePointRequestClient.DecodeHtmlEntities(header, IsVersionSupported)
                 outputMessage = header
                 itemValue = GetNodevalue(outputMessage, StringTable.ErrorNodeName())
