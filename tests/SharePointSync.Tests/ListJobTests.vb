@@ -1,5 +1,6 @@
 Imports App.SharePointFiles
 Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
+Imports Pelvera.Office.SharePoint.Remoting.Schema
 Imports SharePointSync
 
 ''' <summary>
@@ -70,9 +71,9 @@ Public Class ListJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 9: the Tasks fields give their schema for a copy, convert and check import values (numbers, a
-    ''' choice, a user and a lookup resolved against the site's users and the Projects list); text that is no
-    ''' number is refused with a message.
+    ''' Job 9: the Tasks fields give their schema, two are copied to Projects in one call, convert and check
+    ''' import values (numbers, a choice, a user and a lookup resolved against the site's users and the Projects
+    ''' list); text that is no number is refused with a message.
     ''' </summary>
     <Fact>
     Public Sub ConvertsAndResolvesFieldValues()
@@ -80,6 +81,10 @@ Public Class ListJobTests
         Dim priority As FieldDefinition = taskList.Fields("Priority")
         Assert.Equal(New String() {"(1) High", "(2) Normal", "(3) Low"}, priority.Choices.Cast(Of String)().ToArray())
         Assert.Contains("Priority", priority.GetCreateSchema().ToString() & priority.CreateSchemaXml)
+        Dim copy As New MethodDescriptor()
+        copy.Methods.Add(New FieldCreateMethodSchema With {.ID = "1", .Field = taskList.Fields("PercentComplete").GetCreateSchema()})
+        copy.Methods.Add(New FieldCreateMethodSchema With {.ID = "2", .Field = taskList.Fields("Project").GetCreateSchema()})
+        Assert.Equal(2, _client.RequestCollector.UpdateListFromMethod(_site.SiteUrl, Projects.ToString(), String.Empty, copy).NewMethods.Count)
 
         Dim converted As String = Nothing
         Dim target As String = Nothing
