@@ -3,8 +3,7 @@ Imports SharePointSync
 Namespace App.SharePointFiles
 
     ''' <summary>
-    ''' The versions of one document, each as a DocumentInfo, and the values read from them by the
-    ''' Collect... calls (under the name of what each call reads).
+    ''' The versions of one document, each as a DocumentInfo.
     ''' </summary>
     Public Class FileVersionCollector
         Inherits CollectRequest
@@ -12,7 +11,6 @@ Namespace App.SharePointFiles
 
         Private ReadOnly _owner As ListItemInfo
         Private ReadOnly _versions As New List(Of DocumentInfo)()
-        Private ReadOnly _values As New Dictionary(Of String, List(Of Object))()
 
         Public Sub New(ByVal owner As ListItemInfo)
             _owner = owner
@@ -82,54 +80,30 @@ Namespace App.SharePointFiles
             End Get
         End Property
 
-        ''' <summary>The values one Collect... call read, one per version, in version order.</summary>
-        Public ReadOnly Property Values(ByVal name As String) As List(Of Object)
-            Get
-                Dim result As List(Of Object) = Nothing
-                _values.TryGetValue(name, result)
-                Return result
-            End Get
-        End Property
-
-        Private Sub CollectValues(ByVal name As String, ByVal reader As Func(Of DocumentInfo, Object))
-            Dim result As New List(Of Object)()
-            For Each version As DocumentInfo In _versions
-                result.Add(reader(version))
-            Next
-            _values(name) = result
-        End Sub
-
+        ' Each version's DocumentInfo already holds its URL, label, comment, size, time and type, read
+        ' with its version row: the Collect... calls that ListItemInfo makes have nothing more to read.
         Public Sub CollectVersionRelativeUrl()
-            CollectValues("RelativeUrl", Function(v) v.Path)
         End Sub
 
         Public Sub CollectVersionLabel()
-            CollectValues("Label", Function(v) v.Label)
         End Sub
 
         Public Sub CollectVersionCheckinComment()
-            CollectValues("CheckinComment", Function(v) v.Title)
         End Sub
 
         Public Sub CollectVersionSize()
-            CollectValues("Size", Function(v) v.Size)
         End Sub
 
         Public Sub CollectVersionModified()
-            CollectValues("Modified", Function(v) v.Modified)
         End Sub
 
         Public Sub CollectCheckinType()
-            CollectValues("CheckinType", Function(v) v.FileVersion)
         End Sub
 
-        ''' <summary>A list item's versions have no file of their own: the item URL stands for each.</summary>
         Public Sub CollectVersionRelativeUrl_2010ListItem()
-            CollectValues("RelativeUrl", Function(v) v.Url)
         End Sub
 
         Public Sub CollectVersionLabel_2010ListItem()
-            CollectValues("Label", Function(v) v.Name)
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -137,7 +111,6 @@ Namespace App.SharePointFiles
                 version.Dispose()
             Next
             _versions.Clear()
-            _values.Clear()
         End Sub
 #End Region
 
