@@ -102,7 +102,7 @@ Public Class ServiceJobTests
     End Sub
 
     ''' <summary>A search of the site for the collector.</summary>
-    Private Class SiteSearch
+    Friend Class SiteSearch
         Inherits Sink
         Implements Global.Search.ISearchRequest
 
