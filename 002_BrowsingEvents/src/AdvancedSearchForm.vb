@@ -17,6 +17,10 @@ Public Class AdvancedSearchForm
     Private builtQuery As String
 
     Private searchCriteria As SearchSettings
+    Private activeContext As SearchContext
+    Private searchSchema As SearchSchema
+    Private managedProperties As List(Of ManagedProperty)
+    Private propertyDefinitions As List(Of PropertyDefinition)
 
     ''' <summary>
     ''' Created in StartProcess for each run and cleared afterwards, so its ExecuteProcess handler
@@ -260,6 +264,8 @@ Public Class AdvancedSearchForm
         Dim mappingForm As FieldMappingForm = Nothing
         Try
             mappingForm = New FieldMappingForm(searchCriteria)
+            ' A custom property may not take the name of a predefined one.
+            mappingForm.FieldNames = PropertiesComboBox.Items.OfType(Of PropertyOption)().Where(Function(o) o.Kind = ItemKind.Predefined).Select(Function(o) o.Value).ToList()
             If mappingForm.ShowDialog() = DialogResult.OK Then
                 LoadProperties(searchCriteria)
             End If
@@ -480,13 +486,13 @@ Public Class AdvancedSearchForm
             ' Every branch starts both caption and query with logicalOperator, which lets
             ' RemoveSelectedRule cut the same characters from each.
             If OperatorComboBox.Text = StringTable.Text522() Then
-                ruleQuery = logicalOperator & StringTable.Text313() & selectedOption.DisplayName & StringTable.Text523() & StringUtils.EscapeQuery(StringTable.Text524() & valueText & StringTable.Text524())
+                ruleQuery = logicalOperator & StringTable.Text313() & selectedOption.Value & StringTable.Text523() & StringUtils.EscapeQuery(StringTable.Text524() & valueText & StringTable.Text524())
                 ruleCaption = logicalOperator & StringTable.Text525() & selectedOption.ToString() & StringTable.Text526() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
             ElseIf OperatorComboBox.Text = StringTable.Text333() Then
-                ruleQuery = logicalOperator & selectedOption.DisplayName & StringTable.Text527() & StringUtils.EscapeQuery(StringTable.Text528() & valueText & StringTable.Text528())
+                ruleQuery = logicalOperator & selectedOption.Value & StringTable.Text527() & StringUtils.EscapeQuery(StringTable.Text528() & valueText & StringTable.Text528())
                 ruleCaption = logicalOperator & StringTable.Text526() & selectedOption.ToString() & StringTable.Text312() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
             ElseIf OperatorComboBox.Text = StringTable.Text529() Then
-                ruleQuery = logicalOperator & StringTable.Text530() & selectedOption.DisplayName & StringTable.Text527() & StringUtils.EscapeQuery(StringTable.Text528() & valueText & StringTable.Text528())
+                ruleQuery = logicalOperator & StringTable.Text530() & selectedOption.Value & StringTable.Text527() & StringUtils.EscapeQuery(StringTable.Text528() & valueText & StringTable.Text528())
                 ruleCaption = logicalOperator & StringTable.Text526() & selectedOption.ToString() & StringTable.Text312() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
             ElseIf selectedOption.Category = StringTable.Text480() Then
                 If OperatorComboBox.Text = StringTable.Text307() Then
