@@ -1,15 +1,18 @@
 ''' <summary>
-''' Text helpers for the search query that the advanced search dialog builds.
+''' Text helpers for the full-text query that the advanced search dialog builds.
 ''' </summary>
 Friend NotInheritable Class StringUtils
 
     ''' <summary>
-    ''' Makes text safe inside the query, which travels as the text of the XML query packet: the
-    ''' markup characters are escaped, quotes are left as they are.
+    ''' Doubles the single quotes inside a query literal. A value wrapped in single quotes keeps
+    ''' its outer pair, so "'it's'" gives "'it''s'".
     ''' </summary>
     Public Shared Function EscapeQuery(ByVal text As String) As String
         If String.IsNullOrEmpty(text) Then Return text
-        Return text.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
+        If text.Length >= 2 AndAlso text.StartsWith("'") AndAlso text.EndsWith("'") Then
+            Return "'" & text.Substring(1, text.Length - 2).Replace("'", "''") & "'"
+        End If
+        Return text.Replace("'", "''")
     End Function
 
     ''' <summary>

@@ -4,6 +4,8 @@ Imports Xunit
 Public Class AdvancedSearchTests
 
     Private Const SiteUrl As String = "http://127.0.0.1:1/sites/none"
+    Private Const CreatedProperty As Integer = 1
+    Private Const AuthorProperty As Integer = 3
     Private Const SizeProperty As Integer = 8
 
     Private Shared Function OpenDialog(ByVal settings As SearchSettings) As AdvancedSearchForm
@@ -26,6 +28,19 @@ Public Class AdvancedSearchTests
             AddRule(form, SizeProperty, StringTable.Text307(), "1000")
             form.OkButton.PerformClick()
             Assert.Equal("CONTAINS('""alpha""') AND CONTAINS('""beta""') AND  size > 1000 ", form.ResultFilter)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextAndDateRulesQuoteTheValueAndCountDaysFromToday()
+        Using form As AdvancedSearchForm = OpenDialog(New SearchSettings())
+            AddRule(form, AuthorProperty, StringTable.Text321(), "O'Brien")
+            DialogDriver.Pick(form.PropertiesComboBox, CreatedProperty)
+            form.OperatorComboBox.SelectedItem = StringTable.Text307()
+            form.ValueDatePicker.Value = Date.Today.AddDays(5)
+            form.AddPropertyButton.PerformClick()
+            form.OkButton.PerformClick()
+            Assert.Equal(" Author = 'O''Brien' AND  Created > DATEADD(DAY, 5, GETGMTDATE()) ", form.ResultFilter)
         End Using
     End Sub
 
