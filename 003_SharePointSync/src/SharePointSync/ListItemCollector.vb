@@ -229,7 +229,7 @@ Namespace SharePointSync
         userGroupManagement.Credentials = Credentials
         _context.ApplyFormsCookie(userGroupManagement)
         ' Serialization errors are not SoapException, so they propagate unwrapped.
-        userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).Serialize(users, StringTable.cbk()), XmlElement)
+        userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).ToXmlElement(users, StringTable.cbk()), XmlElement)
         ' The user collection is serialized before this branch. For any other strObjType nothing
         ' is sent and no error is raised.
         If strObjType = DefinitionType.SharePointGroup Then
@@ -458,7 +458,8 @@ Namespace SharePointSync
       Catch exp As Exception
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.bvb(), StringTable.п(), location, exp.Message)
       Finally
-        If Not webURL Is Nothing Then
+        ' The web is released only when nothing is returned; a returned object keeps using it.
+        If Not webURL Is Nothing AndAlso type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown Then
           webURL.CloseConnection()
           webURL.Dispose()
           webURL = Nothing
@@ -473,7 +474,7 @@ Namespace SharePointSync
 
     ''' <summary>
     ''' No site resolution happens here; the search runs against the given context. A Web match
-    ''' returns webOrType.ParentWeb rather than a new connection. Errors are logged and Nothing is
+    ''' returns webOrType.Connection rather than a new connection. Errors are logged and Nothing is
     ''' returned.
     ''' </summary>
     Public Function ResolveObjectByReference(ByVal webOrType As ListContext, ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
@@ -492,7 +493,7 @@ Namespace SharePointSync
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
             Return Nothing
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Web
-            Return webOrType.ParentWeb
+            Return webOrType.Connection
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.File
             Return objectType.File
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Folder
@@ -551,7 +552,7 @@ Namespace SharePointSync
       Dim areaPath As String = String.Empty
 
       Try
-        webRelativeUrl = AreaUrlHelper.GetWebRelativeUrl(location, _context)
+        webRelativeUrl = AreaUrlHelper.GetWebBaseUrl(location, _context)
         webUrl = AreaUrlHelper.GetWebUrl(location, _context)
         If webUrl.Length > webRelativeUrl.Length Then
           areaPath = webUrl.Substring(webRelativeUrl.Length)
