@@ -4,9 +4,25 @@
 ''' (GetPropertyDefinitions).
 ''' </summary>
 Public Class SearchSchema
+    Implements SharePointSync.IItemCollector
 
     Private ReadOnly _managedProperties As New List(Of ManagedProperty)
     Private ReadOnly _propertyDefinitions As New List(Of PropertyDefinition)
+
+    ''' <summary>
+    ''' Takes the metadata rows the library collects: a property row becomes a PropertyDefinition
+    ''' (a type name without namespace, such as String, is read as a System type), a scope row a
+    ''' ManagedProperty.
+    ''' </summary>
+    Public Sub OnCollect(ByVal result As SharePointSync.ResultBase) Implements SharePointSync.IItemCollector.OnCollect
+        If TypeOf result Is Search.SearchMetadataRow Then
+            Dim row As Search.SearchMetadataRow = CType(result, Search.SearchMetadataRow)
+            Dim typeName As String = If(row.Type.Contains("."), row.Type, "System." & row.Type)
+            _propertyDefinitions.Add(New PropertyDefinition(row.Name, If(Type.GetType(typeName), GetType(Object))))
+        ElseIf TypeOf result Is Search.SearchScopeRow Then
+            _managedProperties.Add(New ManagedProperty(CType(result, Search.SearchScopeRow).Name))
+        End If
+    End Sub
 
     Public Function GetManagedProperties() As List(Of ManagedProperty)
         Return _managedProperties

@@ -1,0 +1,81 @@
+Imports System.IO
+Imports MainForm = App.Proxy.MainForm
+Imports TextResources
+Imports Xunit
+
+''' <summary>
+''' The search joined to the main window, and the dialog's checks against the site's search schema,
+''' run against the SharePoint stand-in.
+''' </summary>
+Public Class MainWindowSearchTests
+    Implements IClassFixture(Of StandIn), IDisposable
+
+    Private ReadOnly _standIn As StandIn
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "search-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New(ByVal standIn As StandIn)
+        _standIn = standIn
+        TaskDatabase.DataFolder = _folder
+        MainForm.SiteUrl = standIn.SiteUrl
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Directory.Exists(_folder) Then Directory.Delete(_folder, True)
+    End Sub
+
+    Private Shared Function ListedNames(ByVal form As MainForm) As String()
+        Return form.FileListView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+    End Function
+
+    <Fact(Skip:="The library's search reply parser and the stand-in's Query reply do not agree yet (b/003, b/stub)")>
+    Public Sub SearchFromTheMainWindowListsTheMatchingDocuments()
+        Using form As New MainForm()
+            form.Show()
+            DialogDriver.WhenShown(Of AdvancedSearchForm)(
+                Sub(dialog)
+                    dialog.AllKeywordsTextBox.Text = "report quarter"
+                    DialogDriver.Pick(dialog.PropertiesComboBox, 3)
+                    dialog.OperatorComboBox.SelectedItem = StringTable.Text321()
+                    dialog.ValueTextBox.Text = "Bob Builder"
+                    dialog.AddPropertyButton.PerformClick()
+                    dialog.OkButton.PerformClick()
+                End Sub)
+            form.ToolbarSearchButton.PerformClick()
+            Assert.Equal({"report.txt"}, ListedNames(form))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CustomRulesAndScopeAreCheckedAgainstTheSchema()
+        Dim settings As New SearchSettings()
+        settings.ScopeEntries.Add(New ScopeEntry("Write", StringTable.Text302()))
+        settings.ScopeEntries.Add(New ScopeEntry("Author", StringTable.Text480()))
+        Using form As New AdvancedSearchForm(New SearchContext(_standIn.SiteUrl, Nothing), settings)
+            form.Show()
+            Dim custom As Integer = form.PropertiesComboBox.Items.Count - 2
+            DialogDriver.Pick(form.PropertiesComboBox, custom)
+            form.OperatorComboBox.SelectedItem = StringTable.Text307()
+            form.ValueDatePicker.Value = Date.Today
+            form.AddPropertyButton.PerformClick()
+            form.ScopeTextBox.Text = "all sites"
+            form.OkButton.PerformClick()
+            Assert.Equal(" Write > DATEADD(DAY, 0, GETGMTDATE())  AND (""SCOPE""='All Sites')", form.ResultFilter)
+
+            DialogDriver.Pick(form.PropertiesComboBox, custom + 1)
+            form.OperatorComboBox.SelectedItem = StringTable.Text321()
+            form.ValueTextBox.Text = "7"
+            form.AddPropertyButton.PerformClick()
+            Dim message As Func(Of String) = DialogDriver.AnswerMessageBox()
+            form.OkButton.PerformClick()
+            Assert.Equal(StringTable.Text483(), message())
+
+            form.RulesList.SelectedIndex = 1
+            form.RemoveButton.PerformClick()
+            form.ScopeTextBox.Text = "Nowhere"
+            message = DialogDriver.AnswerMessageBox()
+            form.OkButton.PerformClick()
+            Assert.Equal(StringTable.Text470() & "Nowhere" & StringTable.Text471(), message())
+        End Using
+    End Sub
+
+End Class
