@@ -29,13 +29,6 @@ Namespace SharePointStub
                         sb.Append("<Attachment>").Append(SiteStore.Escape(AttachmentUrl(soap, item, attachment))).Append("</Attachment>")
                     Next
                     Return sb.Append("</Attachments>").ToString()
-                Case "AddAttachment"
-                    Dim item As XmlElement = ItemParam(soap, ListParam(soap, "listName"), "listItemID")
-                    Dim attachment As XmlElement = Store.Doc.CreateElement("Attachment")
-                    attachment.SetAttribute("Name", soap.Required("fileName"))
-                    attachment.InnerText = Encoding.UTF8.GetString(Convert.FromBase64String(soap.Text("attachment")))
-                    item.AppendChild(attachment)
-                    Return SiteStore.Escape(AttachmentUrl(soap, item, attachment))
                 Case "DeleteAttachment"
                     Dim item As XmlElement = ItemParam(soap, ListParam(soap, "listName"), "listItemID")
                     Dim url As String = soap.Required("url")
@@ -48,8 +41,8 @@ Namespace SharePointStub
                     Throw New SoapFaultException("The attachment " & url & " does not exist.", "0x81020030")
                 Case "GetVersionCollection"
                     Return VersionCollection(soap)
-                Case "CheckInFile", "CheckOutFile", "UndoCheckOut"
-                    Return CheckInOut(soap)
+                Case "CheckInFile"
+                    Return CheckIn(soap)
                 Case "UpdateList"
                     Return UpdateList(soap)
                 Case "UpdateListItems"
@@ -64,10 +57,6 @@ Namespace SharePointStub
                     Return CreateContentType(ListParam(soap, "listName"), soap)
                 Case "AddList"
                     Return AddList(soap)
-                Case "DeleteList"
-                    Dim list As XmlElement = ListParam(soap, "listName")
-                    list.ParentNode.RemoveChild(list)
-                    Return Nothing
             End Select
             Return NotSupported(soap)
         End Function
@@ -81,7 +70,7 @@ Namespace SharePointStub
             Dim sb As New StringBuilder("<List")
             sb.AppendFormat(" DocTemplateUrl="""" DefaultViewUrl=""{0}"" ID=""{1}"" Title=""{2}"" Description=""{3}"" Name=""{1}""", SiteStore.Escape(DefaultViewUrl(list)), id, SiteStore.Escape(list.GetAttribute("Title")), SiteStore.Escape(list.GetAttribute("Description")))
             sb.AppendFormat(" BaseType=""{0}"" ServerTemplate=""{1}"" Created=""{2}"" Modified=""{2}"" ItemCount=""{3}"" Hidden=""{4}""", list.GetAttribute("BaseType"), list.GetAttribute("ServerTemplate"), If(list.GetAttribute("Created"), ""), list.SelectNodes("Item").Count, If(list.GetAttribute("Hidden") = "", "False", list.GetAttribute("Hidden")))
-            sb.AppendFormat(" RootFolder=""{0}"" WebFullUrl=""{1}"" WebId=""{2}"" EnableVersioning=""{3}"" Version=""{4}"" AllowMultiResponses=""False"" Direction=""none"" Flags=""0"">", SiteStore.Escape(Store.ListPath(list)), SiteStore.Escape(Store.WebPath(web)), web.GetAttribute("ID"), If(list.GetAttribute("EnableVersioning") = "", "False", list.GetAttribute("EnableVersioning")), If(list.GetAttribute("Version") = "", "1", list.GetAttribute("Version")))
+            sb.AppendFormat(" RootFolder=""{0}"" WebFullUrl=""{1}"" WebId=""{2}"" EnableVersioning=""{3}"" Version=""{4}"" EnableAttachments=""{5}"" AllowMultiResponses=""False"" Direction=""none"" Flags=""0"">", SiteStore.Escape(Store.ListPath(list)), SiteStore.Escape(Store.WebPath(web)), web.GetAttribute("ID"), If(list.GetAttribute("EnableVersioning") = "", "False", list.GetAttribute("EnableVersioning")), If(list.GetAttribute("Version") = "", "1", list.GetAttribute("Version")), If(list.HasAttribute("EnableAttachments"), list.GetAttribute("EnableAttachments"), If(Store.IsLibrary(list), "False", "True")))
             If full Then
                 Dim fields As XmlNode = list.SelectSingleNode("Fields")
                 sb.Append("<Fields>").Append(If(fields Is Nothing, "", fields.InnerXml)).Append("</Fields>")
@@ -247,31 +236,22 @@ Namespace SharePointStub
             Dim field As String = soap.Required("strFieldName")
             Dim sb As New StringBuilder("<Versions xmlns=""" & ListsNs & """>")
             sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, item, field)), item.GetAttribute("Modified"), SiteStore.Escape(item.GetAttribute("Editor")))
-            Dim versions As XmlNodeList = item.SelectNodes("Version")
-            For index As Integer = versions.Count - 1 To 0 Step -1
-                Dim version As XmlElement = DirectCast(versions(index), XmlElement)
-                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(If(version.HasAttribute(field), version.GetAttribute(field), Store.FieldValue(list, item, field))), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
+            ' Stored versions are kept newest first; each is read as the item with the version's values.
+            For Each version As XmlElement In item.SelectNodes("Version")
+                Dim row As XmlElement = Store.VersionRow(item, version)
+                sb.AppendFormat("<Version {0}=""{1}"" Modified=""{2}"" Editor=""{3}"" />", field, SiteStore.Escape(Store.FieldValue(list, row, field)), version.GetAttribute("Modified"), SiteStore.Escape(version.GetAttribute("Editor")))
             Next
             Return sb.Append("</Versions>").ToString()
         End Function
 
-        ''' <summary>CheckInFile, CheckOutFile and UndoCheckOut on the document at pageUrl.</summary>
-        Private Function CheckInOut(ByVal soap As SoapCall) As String
+        ''' <summary>CheckInFile on the document at pageUrl: a minor (0), major (1) or overwriting (2) check-in.</summary>
+        Private Function CheckIn(ByVal soap As SoapCall) As String
             Dim list As XmlElement = Nothing
             Dim item As XmlElement = Store.ItemAt(soap.Required("pageUrl"), list)
             If item Is Nothing Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " does not exist.", "0x80070002")
-            Select Case soap.Operation
-                Case "CheckOutFile"
-                    If item.GetAttribute("CheckoutUser") <> "" Then Return Bool(False)
-                    item.SetAttribute("CheckoutUser", "1;#" & Store.Site.SelectSingleNode("Users/User/@Name").Value)
-                Case "UndoCheckOut"
-                    If item.GetAttribute("CheckoutUser") = "" Then Return Bool(False)
-                    item.RemoveAttribute("CheckoutUser")
-                Case Else
-                    If item.GetAttribute("CheckoutUser") = "" Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " is not checked out.", "0x81020015")
-                    item.RemoveAttribute("CheckoutUser")
-                    WebsService.AddVersion(item, If(soap.Text("CheckinType") = "1", "major", "minor"), soap.Text("comment"))
-            End Select
+            If item.GetAttribute("CheckoutUser") = "" Then Throw New SoapFaultException("The file " & soap.Text("pageUrl") & " is not checked out.", "0x81020015")
+            item.RemoveAttribute("CheckoutUser")
+            If soap.Text("CheckinType") <> "2" Then WebsService.AddVersion(item, If(soap.Text("CheckinType") = "1", "major", "minor"), soap.Text("comment"))
             Return Bool(True)
         End Function
 
@@ -293,6 +273,8 @@ Namespace SharePointStub
                 Dim message As String = Nothing
                 Dim id As String = Nothing
                 values.TryGetValue("ID", id)
+                Dim unknown As String = values.Keys.FirstOrDefault(Function(name) list.SelectSingleNode("Fields/Field[@Name='" & name.Replace("'", "") & "']") Is Nothing)
+                If unknown IsNot Nothing AndAlso command <> "Delete" Then command = "Unknown field " & unknown
                 Select Case command
                     Case "New"
                         item = Store.Doc.CreateElement("Item")
@@ -306,7 +288,8 @@ Namespace SharePointStub
                         item = Store.FindItem(list, If(id, "0"))
                         If item Is Nothing Then code = "0x81020016" : message = "Item does not exist. It may have been deleted by another user."
                     Case Else
-                        code = "0x80070057" : message = "The command " & command & " is not known."
+                        code = If(unknown Is Nothing, "0x80070057", "0x81020014")
+                        message = If(unknown Is Nothing, "The command " & command & " is not known.", "One or more field types are not installed properly. Go to the list settings page to delete these fields.")
                 End Select
                 If item IsNot Nothing Then
                     If command = "Delete" Then
@@ -319,7 +302,7 @@ Namespace SharePointStub
                         item.SetAttribute("Modified", SiteStore.Iso(DateTime.UtcNow))
                     End If
                 End If
-                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & command)).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
+                sb.Append("<Result ID=""").Append(SiteStore.Escape(method.GetAttribute("ID") & "," & method.GetAttribute("Cmd"))).Append("""><ErrorCode>").Append(code).Append("</ErrorCode>")
                 If message IsNot Nothing Then sb.Append("<ErrorText>").Append(SiteStore.Escape(message)).Append("</ErrorText>")
                 If item IsNot Nothing AndAlso command <> "Delete" Then sb.Append(Store.Row(list, item, Nothing).Replace("<z:row", "<z:row xmlns:z=""#RowsetSchema"""))
                 sb.Append("</Result>")
