@@ -1,5 +1,8 @@
 Imports System.Reflection
 
+' Forms are driven from one thread at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Drives the dialogs as a user would: a forms timer runs on the UI thread inside the modal loop
 ''' of a dialog or message box and answers it.

@@ -27,7 +27,7 @@ Public Class MainWindowSearchTests
         Return form.FileListView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
     End Function
 
-    <Fact(Skip:="The library's search reply parser and the stand-in's Query reply do not agree yet (b/003, b/stub)")>
+    <Fact>
     Public Sub SearchFromTheMainWindowListsTheMatchingDocuments()
         Using form As New MainForm()
             form.Show()
