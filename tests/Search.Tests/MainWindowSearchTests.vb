@@ -46,6 +46,52 @@ Public Class MainWindowSearchTests
     End Sub
 
     <Fact>
+    Public Sub OptionsAndFieldMappingCarryToTheNextSearch()
+        Dim allIndexesShown As Boolean
+        Using form As New MainForm()
+            form.Show()
+            DialogDriver.WhenShown(Of AdvancedSearchForm)(
+                Sub(dialog)
+                    DialogDriver.WhenShown(Of FieldMappingForm)(
+                        Sub(mapping)
+                            mapping.FieldNameTextBox.Text = "Path"
+                            mapping.AddButton.PerformClick()
+                            mapping.OkButton.PerformClick()
+                        End Sub)
+                    dialog.AddManagedButton.PerformClick()
+                    DialogDriver.WhenShown(Of SearchOptionsForm)(
+                        Sub(options)
+                            options.AllContentIndexOption.Checked = True
+                            options.OKButton.PerformClick()
+                        End Sub)
+                    dialog.SearchTunerButton.PerformClick()
+                    dialog.CloseButton.PerformClick()
+                End Sub)
+            form.ToolbarSearchButton.PerformClick()
+
+            DialogDriver.WhenShown(Of AdvancedSearchForm)(
+                Sub(dialog)
+                    DialogDriver.WhenShown(Of SearchOptionsForm)(
+                        Sub(options)
+                            allIndexesShown = options.AllContentIndexOption.Checked
+                            options.CloseButton.PerformClick()
+                        End Sub)
+                    dialog.SearchTunerButton.PerformClick()
+                    dialog.AllKeywordsTextBox.Text = "report"
+                    DialogDriver.Pick(dialog.PropertiesComboBox, dialog.PropertiesComboBox.Items.Count - 1)
+                    dialog.OperatorComboBox.SelectedItem = StringTable.Text321()
+                    dialog.ValueTextBox.Text = "demo"
+                    dialog.AddPropertyButton.PerformClick()
+                    dialog.OkButton.PerformClick()
+                End Sub)
+            form.ToolbarSearchButton.PerformClick()
+            Assert.True(allIndexesShown)
+            ' The custom Path rule passed the schema check; the stand-in's index matches the keyword terms.
+            Assert.Equal({"report.txt", "old-plan.txt"}, ListedNames(form))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CustomRulesAndScopeAreCheckedAgainstTheSchema()
         Dim settings As New SearchSettings()
         settings.ScopeEntries.Add(New ScopeEntry("Write", StringTable.Text302()))
