@@ -1,5 +1,5 @@
-' Stand-in for the licence activation service, which cannot be reached here: every
-' activation is refused, so no serial number or key ever makes a licence stand.
+' Stand-in for the licence activation service, which cannot be reached here: every activation is
+' refused, so no serial number or key ever makes a licence stand. Compiled into the support library VssLic.
 
 ''' <summary>Registers the product through the activation service (a stand-in that always refuses).</summary>
 Public NotInheritable Class LicenseRegistration
@@ -14,8 +14,7 @@ Public NotInheritable Class LicenseRegistration
 
     ''' <summary>Asks the activation service to accept a serial number and key: always refused.</summary>
     Public Shared Function Activate(ByVal serialNumber As String, ByVal licenseKey As String) As Boolean
-        Dim logger As Logging.LogWriter = Logging.LoggerFactory.Current()
-        If logger IsNot Nothing Then logger.WriteToLog("LicenseRegistration", "Activate", "The activation service refused the licence")
+        Logging.LogManager.GetInstance().WriteToLog("LicenseRegistration", "Activate", "The activation service refused the licence")
         Return False
     End Function
 
