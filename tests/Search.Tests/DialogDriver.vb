@@ -9,15 +9,24 @@ Imports System.Reflection
 ''' </summary>
 Friend NotInheritable Class DialogDriver
 
-    ''' <summary>Hands the first visible open form that matches to the action, once.</summary>
+    ''' <summary>
+    ''' Hands the first visible open form that matches to the action, once. If none shows within
+    ''' 30 seconds, the open modal windows are closed, so that the test fails instead of hanging.
+    ''' </summary>
     Friend Shared Sub WhenShown(ByVal match As Func(Of Form, Boolean), ByVal action As Action(Of Form))
         Dim timer As New Timer() With {.Interval = 50}
+        Dim deadline As Date = Date.Now.AddSeconds(30)
         AddHandler timer.Tick,
             Sub()
                 Dim shown As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso match(f))
                 If shown IsNot Nothing Then
                     timer.Stop()
                     action(shown)
+                ElseIf Date.Now > deadline Then
+                    timer.Stop()
+                    For Each modal As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                        modal.Close()
+                    Next
                 End If
             End Sub
         timer.Start()
