@@ -27,6 +27,9 @@ Namespace SharePointStub
             End Select
             Dim fieldRef As XmlElement = children.Find(Function(c) c.LocalName = "FieldRef")
             Dim valueNode As XmlElement = children.Find(Function(c) c.LocalName = "Value")
+            ' A 2010 site's list view threshold: a list of more items may be filtered only on ID or an indexed column.
+            Dim threshold As Integer = CInt(Val(Store.Site.GetAttribute("ListViewThreshold")))
+            If threshold > 0 AndAlso list.SelectNodes("Item").Count > threshold AndAlso fieldRef.GetAttribute("Name") <> "ID" AndAlso list.SelectSingleNode("Fields/Field[@Name='" & fieldRef.GetAttribute("Name") & "' and @Indexed='TRUE']") Is Nothing Then Throw New SoapFaultException("The attempted operation is prohibited because it exceeds the list view threshold enforced by the administrator.", "0x80070024")
             Dim actual As String = Store.FieldValue(list, item, fieldRef.GetAttribute("Name"))
             If actual.Contains(";#") AndAlso Not fieldRef.GetAttribute("LookupId").Equals("TRUE", StringComparison.OrdinalIgnoreCase) Then actual = actual.Substring(actual.IndexOf(";#") + 2)
             If actual.Contains(";#") Then actual = actual.Substring(0, actual.IndexOf(";#"))

@@ -29,9 +29,9 @@ Namespace Hashing
             End Using
         End Function
 
-        ''' <summary>A file path as the file URI that an external DTD entity names.</summary>
+        ''' <summary>A file name as the quoted system literal of an external DTD entity, read beside the DTD.</summary>
         Public Function sfiqp(ByVal fileName As String) As String
-            Return New Uri(IO.Path.GetFullPath(fileName)).AbsoluteUri
+            Return """" & Uri.EscapeUriString(fileName) & """"
         End Function
 
     End Module

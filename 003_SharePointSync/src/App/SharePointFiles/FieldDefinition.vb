@@ -3470,6 +3470,7 @@ Partial Public Class FieldDefinition
             Dim xmlreadersettings As New System.Xml.XmlReaderSettings()
             xmlreadersettings.ProhibitDtd = False
             xmlreadersettings.ValidationType = System.Xml.ValidationType.DTD
+            xmlreadersettings.XmlResolver = New System.Xml.XmlUrlResolver()
             Dim cachefile As String = String.Empty
 
             Dim reader As System.Xml.XmlReader
@@ -3542,6 +3543,7 @@ Partial Public Class FieldDefinition
             Dim xmlreadersettings As New System.Xml.XmlReaderSettings()
             xmlreadersettings.ProhibitDtd = False
             xmlreadersettings.ValidationType = System.Xml.ValidationType.DTD
+            xmlreadersettings.XmlResolver = New System.Xml.XmlUrlResolver()
             Dim cachefile As String = String.Empty
 
             Dim reader As System.Xml.XmlReader
