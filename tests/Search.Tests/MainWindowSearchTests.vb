@@ -8,24 +8,11 @@ Imports Xunit
 ''' run against the SharePoint stand-in.
 ''' </summary>
 Public Class MainWindowSearchTests
-    Implements IClassFixture(Of StandIn), IDisposable
-
-    Private ReadOnly _standIn As StandIn
-    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "search-" & Guid.NewGuid().ToString("N"))
+    Inherits MainWindowOnSite(Of StandIn)
 
     Public Sub New(ByVal standIn As StandIn)
-        _standIn = standIn
-        TaskDatabase.DataFolder = _folder
-        MainForm.SiteUrl = standIn.SiteUrl
+        MyBase.New(standIn)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Directory.Exists(_folder) Then Directory.Delete(_folder, True)
-    End Sub
-
-    Private Shared Function ListedNames(ByVal form As MainForm) As String()
-        Return form.FileListView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
-    End Function
 
     <Fact>
     Public Sub SearchFromTheMainWindowListsTheMatchingDocuments()
@@ -96,7 +83,7 @@ Public Class MainWindowSearchTests
         Dim settings As New SearchSettings()
         settings.ScopeEntries.Add(New ScopeEntry("Write", StringTable.Text302()))
         settings.ScopeEntries.Add(New ScopeEntry("Author", StringTable.Text480()))
-        Using form As New AdvancedSearchForm(New SearchContext(_standIn.SiteUrl, Nothing), settings)
+        Using form As New AdvancedSearchForm(New SearchContext(Site.SiteUrl, Nothing), settings)
             form.Show()
             Dim custom As Integer = form.PropertiesComboBox.Items.Count - 2
             DialogDriver.Pick(form.PropertiesComboBox, custom)

@@ -348,7 +348,7 @@ Partial Class MainForm
         '
         'Handlers
         '
-        AddHandler Me.Load, AddressOf Me.OnPrimaryItemClick
+        AddHandler Me.Load, AddressOf Me.OnRefreshTick
         AddHandler Me.FileOpenMenuItem.Click, AddressOf Me.OnPrimaryItemClick
         AddHandler Me.PreviewRefreshButton.Click, AddressOf Me.OnSecondaryItemClick
         AddHandler Me.FileExitMenuItem.Click, Sub() Me.Close()

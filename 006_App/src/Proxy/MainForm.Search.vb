@@ -1,5 +1,6 @@
 Imports System.Configuration
 Imports System.Threading
+Imports App.SharePointFiles
 Imports Browsing.Events
 Imports Pelvera.Office.SharePoint.Remoting.RequestManagement
 Imports SharePointSync
@@ -51,22 +52,29 @@ Namespace Proxy
         End Sub
 
         ''' <summary>
-        ''' Runs the query through the library's search on a worker thread, so the search service's
-        ''' completion is not posted to this blocked window, then lists each hit by its file name.
+        ''' Runs the query through the library's search, then lists each hit by its file name.
         ''' </summary>
         Private Sub ListSearchResults(ByVal client As SharePointRequestClient, ByVal query As String)
             Dim service As SearchServiceInfo = client.GetSearchServiceInfo(client.SiteUrl)
             Dim request As New SearchResultRequest(client.SiteUrl, New QueryExpression(query), service.ServiceType)
-            Dim worker As New Thread(Sub() client.ExecuteRequest(RequestType.Search, request, False))
-            worker.Start()
-            While Not worker.Join(20)
-                Application.DoEvents()
-            End While
+            ExecuteOffWindow(client, RequestType.Search, request)
             FileListView.Items.Clear()
             For Each hit As Search.SearchResult In request.Results
                 Dim path As String = hit.Value1
                 AddListItem(Uri.UnescapeDataString(path.Substring(path.LastIndexOf("/"c) + 1)), path)
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Runs one request of the library on a worker thread, so the completion of its service call
+        ''' is not posted to this blocked window, and keeps the window painted until it ends.
+        ''' </summary>
+        Private Sub ExecuteOffWindow(ByVal client As SharePointRequestClient, ByVal type As RequestType, ByVal target As Object)
+            Dim worker As New Thread(Sub() client.ExecuteRequest(type, target, False))
+            worker.Start()
+            While Not worker.Join(20)
+                Application.DoEvents()
+            End While
         End Sub
 
         ''' <summary>
@@ -111,6 +119,70 @@ Namespace Proxy
                         Results.Add(CType(result, Search.SearchResult))
                     End SyncLock
                 End If
+            End Sub
+        End Class
+#End Region
+
+#Region "Browse"
+        ''' <summary>
+        ''' Lists in the file list the items of the current site's list titled listTitle, read with its
+        ''' view named viewName: each by its name, with its URL. An unknown list or view is logged and
+        ''' leaves the list empty.
+        ''' </summary>
+        Private Sub BrowseListItems(ByVal listTitle As String, ByVal viewName As String)
+            FileListView.Items.Clear()
+            Try
+                Dim client As New SharePointRequestClient(SiteUrl, Nothing)
+                Dim browse As New ListItemsRequest(client.SiteUrl, listTitle)
+                client.ExecuteRequest(RequestType.CollectLists, New ListCollectionRequest(client.SiteUrl, False, browse), False)
+                If browse.ListGuid = Guid.Empty Then Throw New ArgumentException(listTitle)
+                Dim views As New ViewInfoCollection(client.SiteUrl, browse.ListGuid)
+                client.ExecuteRequest(RequestType.CollectViews, views, False)
+                If views(viewName) Is Nothing Then Throw New ArgumentException(viewName)
+                browse.ViewGuid = views(viewName).Id
+                ExecuteOffWindow(client, RequestType.CollectFolderContent, browse)
+                ' The collector hands each item's server-relative link as its Description.
+                For Each item As SchemaInfo In browse.Items
+                    AddListItem(item.Name, New Uri(New Uri(client.SiteUrl), item.Description).AbsoluteUri)
+                Next
+            Catch ex As Exception
+                Logging.LogManager.GetInstance().WriteToLog("MainForm", "BrowseListItems", ex.Message)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' The items of one list of the site: its id is taken from the site's lists by its title, then
+        ''' its items are kept in the order they come.
+        ''' </summary>
+        Private Class ListItemsRequest
+            Implements ICollectionLifecycle
+
+            Private ReadOnly _title As String
+            Public ReadOnly Property Url As String Implements ICrawlSink.Url
+            Public ReadOnly Property RelativeUrl As String = String.Empty Implements ICollectTarget.RelativeUrl
+            Public Property ListGuid As Guid Implements ICollectTarget.ListGuid
+            Public Property ViewGuid As Guid Implements ICollectTarget.ViewGuid
+            Public ReadOnly Property ViewQuery As CamlQuery Implements ICollectTarget.ViewQuery
+            Public ReadOnly Property CollectFolderOnly As Boolean Implements ICollectTarget.CollectFolderOnly
+            Public ReadOnly Items As New List(Of SchemaInfo)
+
+            Public Sub New(ByVal url As String, ByVal title As String)
+                Me.Url = url
+                _title = title
+            End Sub
+
+            Public Sub OnCollect(ByVal result As ResultBase) Implements IItemCollector.OnCollect
+                If TypeOf result Is SchemaInfo Then
+                    Items.Add(CType(result, SchemaInfo))
+                ElseIf TypeOf result Is PrincipalEntry AndAlso CType(result, PrincipalEntry).Name = _title Then
+                    ListGuid = CType(result, PrincipalEntry).ListId
+                End If
+            End Sub
+
+            Public Sub OnPrepareCollect() Implements ICollectionLifecycle.OnPrepareCollect
+            End Sub
+
+            Public Sub OnEndCollect(ByVal state As ListItemCollectState) Implements ICollectionLifecycle.OnEndCollect
             End Sub
         End Class
 #End Region

@@ -49,18 +49,6 @@ Partial Public Class MainForm
 
 #Region "Task list"
     ''' <summary>
-    ''' Lists the tasks again under the given navigation and path captions.
-    ''' </summary>
-    Private Sub BrowseListItems(ByVal title As String, ByVal caption As String)
-        NavigationLabel.Text = title
-        PathLabel.Text = caption
-        FileListView.Items.Clear()
-        LoadTaskDirectories()
-        RefreshCommandState()
-        UpdateToolbar()
-    End Sub
-
-    ''' <summary>
     ''' Adds a task that holds a task file to the file list, unless it is listed already.
     ''' </summary>
     Private Sub UpdateWinServerFiles(ByVal taskDirectoryName As String)
