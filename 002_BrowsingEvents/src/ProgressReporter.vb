@@ -5,17 +5,14 @@
 Public Class ProgressReporter
 
 #Region " Fields "
-    Private ReadOnly _cancellable As Boolean
     Private _owner As Form
-    Private _statusText As String = String.Empty
-    Private _percent As Integer
 #End Region
 
     Public Event ExecuteProcess(ByVal sender As Object, ByVal e As ProgressEventArgs)
 
-    ''' <param name="cancellable">Whether the run may be cancelled; the dialogs pass False.</param>
+    ''' <param name="cancellable">Whether the run may be cancelled; the dialogs pass False and
+    ''' nothing offers a cancel.</param>
     Public Sub New(ByVal cancellable As Boolean)
-        _cancellable = cancellable
     End Sub
 
     ''' <summary>
@@ -24,7 +21,7 @@ Public Class ProgressReporter
     Public Sub Run(ByVal owner As Form, ByVal processName As String, ByVal node As TreeNode)
         _owner = owner
         Try
-            RaiseEvent ExecuteProcess(Me, New ProgressEventArgs(processName, node))
+            RaiseEvent ExecuteProcess(Me, New ProgressEventArgs(processName))
         Finally
             SetBusy(False)
         End Try
@@ -40,27 +37,23 @@ Public Class ProgressReporter
     End Sub
 
     ''' <summary>
-    ''' Keeps the status text and percentage of the running process.
+    ''' The status of the running process; the dialogs show none, so nothing keeps it.
     ''' </summary>
     Public Sub UpdateStatus(ByVal statusText As String, ByVal percent As Integer)
-        _statusText = statusText
-        _percent = percent
     End Sub
 
 End Class
 
 ''' <summary>
-''' The process a ProgressReporter runs: its name and the tree node it works on.
+''' The process a ProgressReporter runs, by its name.
 ''' </summary>
 Public Class ProgressEventArgs
     Inherits EventArgs
 
     Private ReadOnly _processName As String
-    Private ReadOnly _node As TreeNode
 
-    Public Sub New(ByVal processName As String, ByVal node As TreeNode)
+    Public Sub New(ByVal processName As String)
         _processName = processName
-        _node = node
     End Sub
 
     Public Function GetProcessName() As String

@@ -12,7 +12,6 @@ Namespace Proxy
     Partial Public Class MainForm
 
 #Region "Search"
-        Public Const SiteUrlSetting As String = "SiteUrl"
         Private Shared _siteUrl As String
 
         ''' <summary>
@@ -27,7 +26,7 @@ Namespace Proxy
         Friend Shared Property SiteUrl As String
             Get
                 If Not String.IsNullOrEmpty(_siteUrl) Then Return _siteUrl
-                Return ConfigurationManager.AppSettings(SiteUrlSetting)
+                Return ConfigurationManager.AppSettings("SiteUrl")
             End Get
             Set(value As String)
                 _siteUrl = value
