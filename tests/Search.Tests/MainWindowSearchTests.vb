@@ -1,4 +1,3 @@
-Imports System.IO
 Imports MainForm = App.Proxy.MainForm
 Imports TextResources
 Imports Xunit
