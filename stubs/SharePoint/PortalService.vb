@@ -107,7 +107,7 @@ Namespace SharePointStub
             End Using
         End Function
 
-        ''' <summary>Query: the documents of the search index whose text holds every term of the query, as a ResponsePacket (TotalRows, and per document an element of Name/Type/Value properties).</summary>
+        ''' <summary>Query: the documents of the search index that the query's condition selects, as a ResponsePacket (TotalRows, and per document an element of Name/Type/Value properties). A CONTAINS or FREETEXT clause holds when the document's text has every term of it; the dialog's property rules compare Path, Title, Author, Created, Write, FileName, FileExtension and Size; And, Or and Not join them as written.</summary>
         Private Function Query(ByVal queryXml As String) As String
             Dim packet As New XmlDocument()
             packet.LoadXml(queryXml)
@@ -115,20 +115,52 @@ Namespace SharePointStub
             Dim startAt As Integer = Math.Max(1, CInt(Val(packet.SelectSingleNode("//*[local-name()='StartAt']")?.InnerText)))
             Dim count As Integer = CInt(Val(packet.SelectSingleNode("//*[local-name()='Count']")?.InnerText))
             If count <= 0 Then count = 10
-            Dim terms As New List(Of String)
-            Dim quoted As MatchCollection = Regex.Matches(text, "(?:CONTAINS|FREETEXT)\s*\(\s*(?:[^,()]*,\s*)?'([^']*)'", RegexOptions.IgnoreCase)
-            For Each match As Match In quoted
-                terms.AddRange(match.Groups(1).Value.Replace("""", " ").Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
-            Next
-            If quoted.Count = 0 Then terms.AddRange(text.Replace("""", " ").Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
-            terms.RemoveAll(Function(t) t.Equals("AND", StringComparison.OrdinalIgnoreCase) OrElse t.Equals("OR", StringComparison.OrdinalIgnoreCase))
-            If terms.Count = 0 Then
+            If text.Trim() = "" Then
                 Return "<ResponsePacket xmlns=""urn:Microsoft.Search.Response""><Response><Status>ERROR_NO_RESPONSE</Status><DebugErrorMessage>The query text is empty.</DebugErrorMessage></Response></ResponsePacket>"
             End If
-            Dim hits As New List(Of XmlElement)
+            ' Each full-text clause becomes a column K0, K1, ... of the index table (text with neither clause nor rule is one clause),
+            ' a rule's day count from today a date literal, and the scope clause holds for every document.
+            Dim clauses As New List(Of String)
+            Dim condition As String = Regex.Replace(text, "(?:CONTAINS|FREETEXT)\s*\(\s*(?:[^,()]*,\s*)?'([^']*)'\s*\)",
+                Function(m)
+                    clauses.Add(m.Groups(1).Value)
+                    Return "K" & (clauses.Count - 1)
+                End Function, RegexOptions.IgnoreCase)
+            If clauses.Count = 0 AndAlso Not Regex.IsMatch(text, "[=<>]| LIKE ") Then
+                clauses.Add(text)
+                condition = "K0"
+            End If
+            condition = Regex.Replace(condition, "DATEADD\(DAY, (-?\d+), GETGMTDATE\(\)\)", Function(m) Date.UtcNow.AddDays(CDbl(m.Groups(1).Value)).ToString("\#MM\/dd\/yyyy HH:mm:ss\#", Globalization.CultureInfo.InvariantCulture))
+            condition = Regex.Replace(condition, """SCOPE""='[^']*'", "TRUE")
+            Dim index As New DataTable()
+            For Each name As String In New String() {"Path", "Title", "Author", "FileName", "FileExtension"}
+                index.Columns.Add(name)
+            Next
+            index.Columns.Add("Created", GetType(Date))
+            index.Columns.Add("Write", GetType(Date))
+            index.Columns.Add("Size", GetType(Long))
+            index.Columns.Add("Document", GetType(XmlElement))
+            For k As Integer = 0 To clauses.Count - 1
+                index.Columns.Add("K" & k, GetType(Boolean))
+            Next
             For Each document As XmlElement In Store.Site.SelectNodes("Search/Document")
-                Dim haystack As String = document.GetAttribute("Title") & " " & document.GetAttribute("Keywords") & " " & document.GetAttribute("Author") & " " & document.GetAttribute("Url")
-                If terms.TrueForAll(Function(t) haystack.IndexOf(t, StringComparison.OrdinalIgnoreCase) >= 0) Then hits.Add(document)
+                Dim url As String = document.GetAttribute("Url")
+                Dim content As XmlNode = Store.ItemAt(url, Nothing)?.SelectSingleNode("Content")
+                Dim haystack As String = document.GetAttribute("Title") & " " & document.GetAttribute("Keywords") & " " & document.GetAttribute("Author") & " " & url
+                Dim row As DataRow = index.Rows.Add(Store.HostUrl & url, document.GetAttribute("Title"), document.GetAttribute("Author"), url.Substring(url.LastIndexOf("/"c) + 1),
+                    If(url.Contains("."), url.Substring(url.LastIndexOf("."c) + 1), ""), Date.Parse(document.GetAttribute("Created"), Nothing, Globalization.DateTimeStyles.AdjustToUniversal),
+                    Date.Parse(document.GetAttribute("Modified"), Nothing, Globalization.DateTimeStyles.AdjustToUniversal), If(content Is Nothing, 0, Encoding.UTF8.GetByteCount(content.InnerText)), document)
+                For k As Integer = 0 To clauses.Count - 1
+                    Dim terms As New List(Of String)(clauses(k).Replace("""", " ").Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+                    terms.RemoveAll(Function(t) t.Equals("AND", StringComparison.OrdinalIgnoreCase) OrElse t.Equals("OR", StringComparison.OrdinalIgnoreCase))
+                    row("K" & k) = terms.TrueForAll(Function(t) haystack.IndexOf(t, StringComparison.OrdinalIgnoreCase) >= 0)
+                Next
+            Next
+            ' A column computed per row: under Mono, DataTable.Select answered "K0 AND NOT K1 AND FileExtension = 'txt'" wrongly, and out of row order.
+            index.Columns.Add("Hit", GetType(Boolean), condition)
+            Dim hits As New List(Of XmlElement)
+            For Each row As DataRow In index.Rows
+                If CBool(row("Hit")) Then hits.Add(DirectCast(row("Document"), XmlElement))
             Next
             Dim sb As New StringBuilder("<ResponsePacket xmlns=""urn:Microsoft.Search.Response""><Response><Range>")
             Dim page As List(Of XmlElement) = hits.GetRange(Math.Min(startAt - 1, hits.Count), Math.Max(0, Math.Min(count, hits.Count - startAt + 1)))

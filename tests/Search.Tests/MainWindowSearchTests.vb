@@ -19,7 +19,8 @@ Public Class MainWindowSearchTests
             form.Show()
             DialogDriver.WhenShown(Of AdvancedSearchForm)(
                 Sub(dialog)
-                    dialog.AllKeywordsTextBox.Text = "report quarter"
+                    ' Both keywords are in report.txt and old-plan.txt; the Author rule leaves out old-plan.txt.
+                    dialog.AllKeywordsTextBox.Text = "report demo"
                     DialogDriver.Pick(dialog.PropertiesComboBox, 3)
                     dialog.OperatorComboBox.SelectedItem = StringTable.Text321()
                     dialog.ValueTextBox.Text = "Bob Builder"
@@ -66,14 +67,14 @@ Public Class MainWindowSearchTests
                     dialog.AllKeywordsTextBox.Text = "report"
                     DialogDriver.Pick(dialog.PropertiesComboBox, dialog.PropertiesComboBox.Items.Count - 1)
                     dialog.OperatorComboBox.SelectedItem = StringTable.Text321()
-                    dialog.ValueTextBox.Text = "demo"
+                    dialog.ValueTextBox.Text = Site.SiteUrl & "/Shared Documents/Archive/old-plan.txt"
                     dialog.AddPropertyButton.PerformClick()
                     dialog.OkButton.PerformClick()
                 End Sub)
             form.ToolbarSearchButton.PerformClick()
             Assert.True(allIndexesShown)
-            ' The custom Path rule passed the schema check; the stand-in's index matches the keyword terms.
-            Assert.Equal({"report.txt", "old-plan.txt"}, ListedNames(form))
+            ' The custom Path rule passed the schema check and leaves out report.txt, which holds the keyword too.
+            Assert.Equal({"old-plan.txt"}, ListedNames(form))
         End Using
     End Sub
 
