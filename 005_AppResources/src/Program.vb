@@ -3,7 +3,7 @@ Imports Pelvera.Office.Application.Schedule
 Module ExportRunner
 
 #Region "Variables"
-    Private m_objLogger As Logging.LogWriter
+    Friend m_objLogger As Logging.LogWriter
     Friend TaskName As String
     Friend TaskId As String
     Friend StartTime As Date
@@ -98,6 +98,14 @@ Module ExportRunner
             End If
         End If
 
+        Call ExecuteTask()
+    End Sub
+
+    ''' <summary>
+    ''' The run behind the command line and licence checks: the run folder and its log, the
+    ''' history row, the credentials (scheduled, from the switches or by the prompt) and the export.
+    ''' </summary>
+    Friend Sub ExecuteTask()
         OutputFolder = String.Format(StringResources.TaskRunFolderFormat(), Support.AppSettings.TaskLogRoot(), TaskName, StartTime)
         ReportSummary = String.Format(StringResources.TaskSummaryFormat(), TaskName, StartTime)
 
@@ -135,8 +143,8 @@ Module ExportRunner
                 Else
                     ' The prompt is shown only when the non-interactive switch was absent and
                     ' the process can show UI, for example when it is not running as a
-                    ' service.
-                    Interactive = Interactive And Environment.UserInteractive
+                    ' service. Mono's UserInteractive is always False; there an X display counts.
+                    Interactive = Interactive And (Environment.UserInteractive OrElse Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")))
                     If Interactive = False Then
                         bStartExecution = True
                         Dim sUserName As String = Nothing

@@ -45,14 +45,23 @@ Public Class RunTests
         StartRun("Docs")
         ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
         Threading.Thread.Sleep(1100)
+        ' A second run started with the task name alone goes on behind the licence check; its prompt is cancelled.
+        WriteTask("Docs", "http://127.0.0.1:1/", "Shared Documents")
         StartRun("Docs")
-        Directory.CreateDirectory(ExportRunner.OutputFolder)
-        File.WriteAllText(Path.Combine(ExportRunner.OutputFolder, StringResources.TaskLogFileName()), "log")
-        ExportRunner.RecordTaskHistory(StringResources.RunningStatusText())
-        Using dialog As New CredentialDialog()
-            AddHandler dialog.Shown, Sub() dialog.CancelDialogButton.PerformClick()
-            If dialog.ShowDialog() <> DialogResult.OK Then ExportRunner.SyncTaskData()
+        ExportRunner.Interactive = True
+        ExportRunner.m_objLogger = Logging.LoggerFactory.CreateLogger(Pelvera.Office.Application.Logging.LogFileType.Application)
+        Dim prompt As String = Nothing
+        Using closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each dialog As CredentialDialog In Application.OpenForms.OfType(Of CredentialDialog)().ToArray()
+                                            prompt = dialog.Text
+                                            dialog.CancelDialogButton.PerformClick()
+                                        Next
+                                    End Sub
+            closer.Start()
+            ExportRunner.ExecuteTask()
         End Using
+        Assert.Equal("Docs" & StringResources.CredentialTitleSuffix(), prompt)
         Assert.False(Directory.Exists(ExportRunner.OutputFolder))
         Dim rows As DataRow() = New TaskDatabase().GetHistory().Select("TaskName = 'Docs'")
         Assert.Single(rows)
