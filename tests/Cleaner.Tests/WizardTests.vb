@@ -17,8 +17,8 @@ Public Class WizardTests
 
     Public Sub New()
         Control.CheckForIllegalCrossThreadCalls = False
-        ' The cleanup moves to the desktop folder (Mono reads it from XDG_DESKTOP_DIR); a bare account has none.
-        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.GetTempPath())
+        ' An account with no desktop folder (Mono reads its path from XDG_DESKTOP_DIR): the cleanup still ends.
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.Combine(dataFolder, "Desktop"))
         XPlicaTaskCleaner.DataFolder = dataFolder
         StoredCredential.StoreFile = Path.Combine(dataFolder, "credentials.txt")
         For Each folder As String In {Path.Combine(XPlicaTaskCleaner.RamDriveDriver, "Nightly"), Path.Combine(XPlicaTaskCleaner.RamDriveDriver, "Weekly1"), XPlicaTaskCleaner.XPlicaCleanerTempFilesPath, XPlicaTaskCleaner.LogFilePath}
@@ -96,6 +96,7 @@ Public Class WizardTests
         Assert.NotNull(StoredCredential.Load("Other"))
         Assert.False(Directory.Exists(XPlicaTaskCleaner.ComputerTaskPath))
         Assert.False(File.Exists(Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.TASK_LOG_FILENAME)))
+        Assert.False(File.Exists(Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.DIAGNOSTIC_LOG_FILENAME)))
         Assert.Equal("Deleting Temporary Files...", wizard.Progress.StatusLabel.Text)
         wizard.FinishButton.PerformClick()
         Assert.False(wizard.Visible)

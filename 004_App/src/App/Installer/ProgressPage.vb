@@ -353,9 +353,9 @@ Friend Class ProgressPage
                 End If
 
 
-                ' The working directory moves to the desktop so the process does not hold a folder
-                ' that is about to be deleted.
-                System.Environment.CurrentDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+                ' The working directory moves to the user's profile folder, which every account has
+                ' (unlike the desktop), so the process does not hold a folder that is about to be deleted.
+                System.Environment.CurrentDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
                 If Directory.Exists(XPlicaTaskCleaner.ComputerTaskPath) = True Then
 
                     Try
