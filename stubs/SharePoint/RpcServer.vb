@@ -139,12 +139,12 @@ Namespace SharePointStub
                 New String() {"vti_filesize", "IR|" & Encoding.UTF8.GetByteCount(content)},
                 New String() {"vti_sourcecontrolversion", "SR|V" & version.TrimStart("@"c)},
                 New String() {"vti_sourcecontrolcheckedoutby", "SR|" & Person(item.GetAttribute("CheckoutUser"))},
-                New String() {"vti_sourcecontrolcheckincomment", "SR|" & source.GetAttribute("CheckinComment")},
+                New String() {"vti_sourcecontrolcheckincomment", "SR|" & source.GetAttribute("_CheckinComment")},
                 New String() {"vti_doclibrowid", "IR|" & item.GetAttribute("ID")},
                 New String() {"vti_listid", "SW|" & list.GetAttribute("ID")},
                 New String() {"vti_title", "SW|" & source.GetAttribute("Title")}}
             For Each attribute As XmlAttribute In source.Attributes
-                If Array.IndexOf(New String() {"ID", "Title", "Modified", "Created", "Author", "Editor", "CheckoutUser", "CheckinComment", "Version", "Folder", "FileLeafRef", "FSObjType"}, attribute.Name) < 0 Then values.Add(New String() {attribute.Name, "SW|" & attribute.Value})
+                If Array.IndexOf(New String() {"ID", "Title", "Modified", "Created", "Author", "Editor", "CheckoutUser", "_CheckinComment", "Version", "Folder", "FileLeafRef", "FSObjType"}, attribute.Name) < 0 Then values.Add(New String() {attribute.Name, "SW|" & attribute.Value})
             Next
             For Each pair As String() In values
                 If pair(1).Length > 3 Then sb.Append("<li>").Append(pair(0)).Append(Lf).Append("<li>").Append(HttpUtility.HtmlEncode(pair(1))).Append(Lf)
@@ -153,7 +153,11 @@ Namespace SharePointStub
             Return sb.Append("</ul></ul>").ToString()
         End Function
 
-        ''' <summary>The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's items.</summary>
+        ''' <summary>
+        ''' The list-data page: GET ...owssvr.dll?Cmd=Display&amp;List={id}[&amp;View=..][&amp;ID=n]&amp;XMLDATA=TRUE, a rowset of the list's
+        ''' items. An item asked by its ID is followed by a row for each of its stored versions (newest first), which the
+        ''' version history pairs with the rows of Versions.GetVersions.
+        ''' </summary>
         Private Sub ListData(ByVal context As HttpListenerContext, ByVal path As String)
             Dim query As NameValueCollection = HttpUtility.ParseQueryString(context.Request.Url.Query)
             Dim web As XmlElement = Store.WebAt(path.Substring(0, Math.Max(0, path.IndexOf("/_vti_bin", StringComparison.OrdinalIgnoreCase))))
@@ -166,7 +170,13 @@ Namespace SharePointStub
             Dim id As String = query("ID")
             Dim view As XmlElement = WebsService.FindView(list, query("View"))
             For Each item As XmlElement In list.SelectNodes("Item")
-                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then items.Add(item)
+                If (String.IsNullOrEmpty(id) OrElse item.GetAttribute("ID") = id) AndAlso Caml.Matches(list, item, If(view Is Nothing, Nothing, DirectCast(view.SelectSingleNode("Query"), XmlElement))) Then
+                    items.Add(item)
+                    If String.IsNullOrEmpty(id) Then Continue For
+                    For Each version As XmlElement In item.SelectNodes("Version")
+                        items.Add(Store.VersionRow(item, version))
+                    Next
+                End If
             Next
             Send(context, 200, "text/xml; charset=utf-8", WebsService.Rowset(list, items))
         End Sub

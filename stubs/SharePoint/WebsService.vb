@@ -199,7 +199,7 @@ Namespace SharePointStub
             If before Is Nothing Then item.PrependChild(version) Else item.InsertBefore(version, before)
             Dim number As String() = Store.CurrentVersion(item).Split("."c)
             item.SetAttribute("Version", If(kind = "major", (CInt(number(0)) + 1) & ".0", number(0) & "." & (CInt(number(1)) + 1)))
-            If comment IsNot Nothing Then item.SetAttribute("CheckinComment", comment)
+            If comment IsNot Nothing Then item.SetAttribute("_CheckinComment", comment)
         End Sub
 
         ''' <summary>Versions.GetVersions: the current version (marked @) and the stored ones of a document.</summary>
@@ -223,7 +223,7 @@ Namespace SharePointStub
             Dim content As XmlNode = source.SelectSingleNode("Content")
             Dim editor As String = source.GetAttribute("Editor")
             If editor.Contains(";#") Then editor = editor.Substring(editor.IndexOf(";#") + 2)
-            Return String.Format("<result version=""{0}"" url=""{1}"" created=""{2}"" createdBy=""{3}"" size=""{4}"" comments=""{5}"" />", label, SiteStore.Escape(url), source.GetAttribute("Modified"), SiteStore.Escape(editor), If(content Is Nothing, 0, Encoding.UTF8.GetByteCount(content.InnerText)), SiteStore.Escape(source.GetAttribute("CheckinComment")))
+            Return String.Format("<result version=""{0}"" url=""{1}"" created=""{2}"" createdBy=""{3}"" size=""{4}"" comments=""{5}"" />", label, SiteStore.Escape(url), source.GetAttribute("Modified"), SiteStore.Escape(editor), If(content Is Nothing, 0, Encoding.UTF8.GetByteCount(content.InnerText)), SiteStore.Escape(source.GetAttribute("_CheckinComment")))
         End Function
 
 #End Region

@@ -29,8 +29,13 @@ Public Class DocumentJobTests
     Public Sub ReadsVersionHistory()
         Dim report As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
         Dim versions As FileVersionCollector = report.FileVersions
-        ' The past version 1.0 always comes back; the current one only when the list-data page pairs a record with each version.
-        Assert.Contains(New Version(1, 0), Enumerable.Range(0, versions.Count).Select(Function(i) versions(i).FileVersion))
+        ' Every version with its own size and URL, the current one first (2.0, or 3.0 once job 6 has checked it in).
+        Assert.Equal(report.Version.Major, versions.Count)
+        Assert.Equal(report.Version, versions(0).FileVersion)
+        Assert.Equal(CInt(report.Size), versions(0).Size)
+        Assert.Equal(report.FullUrl, versions(0).Url)
+        Dim first As DocumentInfo = versions(versions.Count - 1)
+        Assert.Equal(New Object() {New Version(1, 0), 29, _site.SiteUrl & "/_vti_history/512/Shared Documents/report.txt", "first draft"}, New Object() {first.FileVersion, first.Size, first.Url, first.Name})
 
         Dim history As XmlElement = _client.RequestCollector.GetVersions(_site.SiteUrl, Tasks, 1, "Title")
         Assert.Equal(New String() {"Plan the launch", "Plan launch", "Launch"}, history.ChildNodes.Cast(Of XmlElement)().Select(Function(v) v.GetAttribute("Title")).ToArray())
@@ -91,7 +96,9 @@ Public Class DocumentJobTests
         Assert.True(report.DiscardCheckOut())
         Assert.True(report.Attributes.CheckOut())
         Assert.True(report.CheckIn("reviewed"))
-        Assert.Equal(New Version(3, 0), Resolve(Of ListItemInfo)("Shared Documents/report.txt").Version)
+        Dim checkedIn As ListItemInfo = Resolve(Of ListItemInfo)("Shared Documents/report.txt")
+        Assert.Equal(New Version(3, 0), checkedIn.Version)
+        Assert.Equal("reviewed", checkedIn.CheckInComment)
     End Sub
 
 End Class

@@ -80,8 +80,10 @@ Namespace App.SharePointFiles
             End Get
         End Property
 
-        ' Each version's DocumentInfo already holds its URL, label, comment, size, time and type, read
-        ' with its version row: the Collect... calls that ListItemInfo makes have nothing more to read.
+        ' Each version's DocumentInfo already holds its URL, label, comment, size and time (Url,
+        ' FileVersion, Name, Size, Modified), read with its row of Versions.GetVersions; a version read
+        ' through the list's version collection holds its label and time. The Collect... calls that
+        ' ListItemInfo makes have nothing more to read.
         Public Sub CollectVersionRelativeUrl()
         End Sub
 
