@@ -335,7 +335,7 @@ Namespace SharePointStub
             Throw New SoapFaultException("Content type " & key & " not found.", "0x81020030")
         End Function
 
-        ''' <summary>CreateContentType on a list or web: a child id of the parent type, with the given fields and properties.</summary>
+        ''' <summary>CreateContentType on a list or web: a child id of the parent type, with the given field links, description and group.</summary>
         Friend Function CreateContentType(ByVal owner As XmlElement, ByVal soap As SoapCall) As String
             Dim name As String = soap.Required("displayName")
             Dim parent As XmlElement = FindContentType(If(owner.Name = "List", owner, Store.RootWeb), soap.Required("parentType"))
@@ -347,16 +347,18 @@ Namespace SharePointStub
             Dim created As XmlElement = Store.Doc.CreateElement("ContentType")
             created.SetAttribute("ID", parent.GetAttribute("ID") & "00" & Guid.NewGuid().ToString("N").ToUpperInvariant())
             created.SetAttribute("Name", name)
-            created.SetAttribute("Group", parent.GetAttribute("Group"))
             Dim properties As XmlElement = soap.Xml("contentTypeProperties")
+            created.SetAttribute("Group", If(properties IsNot Nothing AndAlso properties.HasAttribute("Group"), properties.GetAttribute("Group"), parent.GetAttribute("Group")))
             If properties IsNot Nothing AndAlso properties.HasAttribute("Description") Then created.SetAttribute("Description", properties.GetAttribute("Description"))
             Dim refs As XmlElement = DirectCast(created.AppendChild(Store.Doc.CreateElement("FieldRefs")), XmlElement)
             For Each ref As XmlNode In parent.SelectNodes("FieldRefs/FieldRef")
                 refs.AppendChild(ref.CloneNode(True))
             Next
-            Dim fields As XmlElement = soap.Xml("fields")
+            ' Lists.CreateContentType names its field links "fields", Webs.CreateContentType "newFields"; a field the type already links is linked once.
+            Dim fields As XmlElement = soap.Xml(If(owner.Name = "List", "fields", "newFields"))
             If fields IsNot Nothing Then
                 For Each field As XmlElement In fields.SelectNodes(".//*[local-name()='Field' or local-name()='FieldRef']")
+                    If refs.SelectSingleNode("FieldRef[@Name='" & field.GetAttribute("Name").Replace("'", "") & "']") IsNot Nothing Then Continue For
                     Dim ref As XmlElement = Store.Doc.CreateElement("FieldRef")
                     ref.SetAttribute("ID", field.GetAttribute("ID"))
                     ref.SetAttribute("Name", field.GetAttribute("Name"))

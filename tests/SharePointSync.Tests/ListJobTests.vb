@@ -47,7 +47,8 @@ Public Class ListJobTests
 
     ''' <summary>
     ''' Job 8: the root web's content types are loaded, compared with those of the Projects web, and the missing
-    ''' ones are created there; creating them a second time is refused and adds nothing.
+    ''' ones are created there with their description, group and field links; creating them a second time is refused
+    ''' and adds nothing.
     ''' </summary>
     <Fact>
     Public Sub CopiesContentTypesToAnotherWeb()
@@ -67,6 +68,11 @@ Public Class ListJobTests
         copied.Load()
         Assert.Empty(ContentTypeCollection.FindMissing(source, copied))
         Assert.StartsWith("0x0100", copied("Task").Id)
+        ' Each copy keeps its description, its group (Document's is not that of its parent Item) and its field links.
+        For Each type As ContentTypeInfo In source
+            Assert.Equal(New String() {type.Description, type.Group}, New String() {copied(type.Name).Description, copied(type.Name).Group})
+            Assert.Equal(type.LinkFieldNames, copied(type.Name).LinkFieldNames)
+        Next
         Assert.Equal(String.Empty, target.BuildUpdateCommands(missing))
     End Sub
 

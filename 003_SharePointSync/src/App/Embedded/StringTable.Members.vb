@@ -361,7 +361,7 @@ Namespace App.Embedded
         Friend Shared ReadOnly Property DefaultVersion As String = "1.0"
         Friend Shared ReadOnly Property DefaultVersionText As String = "6.0.2.5530"
         Friend Shared ReadOnly Property DefaultViewFieldsXml As String = "DefaultViewFieldsXml"
-        Friend Shared ReadOnly Property DefaultsElementName As String = "DefaultsElementName"
+        Friend Shared ReadOnly Property DefaultsElementName As String = "Defaults"
         Friend Shared ReadOnly Property DeleteAttachmentErrorMessage As String = "DeleteAttachmentErrorMessage"
         Friend Shared ReadOnly Property DescriptionAttributeName As String = "Description"
         Friend Shared ReadOnly Property DisplayAttributeText As String = "DisplayAttributeText"
