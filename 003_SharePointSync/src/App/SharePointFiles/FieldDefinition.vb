@@ -574,10 +574,11 @@ Partial Public Class FieldDefinition
             schema.Group = source.Group
             schema.Type = source.Type
             schema.FromBaseType = source.FromBaseType
-            schema.Choices.AddRange(source.Choices)
+            schema.Choices.AddRange(source.Choices.Cast(Of String)())
         ElseIf (copy = RemoteObjectCopyType.DataLossSafe) Then
             schema = GetUpdateSchema(Me, RemoteObjectCopyType.Equivalent)
         End If
+        Return schema
 
     End Function
 
