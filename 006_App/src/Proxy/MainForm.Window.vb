@@ -89,8 +89,8 @@ Partial Public Class MainForm
 #Region "Commands"
     ''' <summary>
     ''' Runs a command on the selected task: confirm runs it, open shows its runs (or, from the
-    ''' history grid, the selected run's record file), and the default command deletes it with its
-    ''' record files.
+    ''' history grid, the selected run's record file), and the default command deletes the task the
+    ''' file list shows selected, with its record files.
     ''' </summary>
     Private Sub ExecuteCommand(ByVal command As String, ByVal argument As String)
         Select Case command
@@ -103,6 +103,7 @@ Partial Public Class MainForm
                     OpenSelectedTask()
                 End If
             Case StringTable.LoadString023()
+                OpenSelectedTask()
                 DeleteTask(selectedTaskName)
         End Select
         RefreshCommandState()
