@@ -15,6 +15,7 @@ Public Class MainWindowTests
     Private _form As MainForm
 
     Public Sub New()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         TaskDatabase.DataFolder = _folder
         For Each name As String In {"Alpha", "Beta"}
             Call New TaskSettings() With {.Name = name, .TaskType = "SiteBulk"}.Save()
@@ -58,11 +59,16 @@ Public Class MainWindowTests
         Return GetType(MainForm).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_form)
     End Function
 
-    ''' <summary>Selects the task in the file list and runs the open command on it.</summary>
-    Private Sub OpenTask(ByVal name As String)
+    ''' <summary>Selects the task in the file list, as a click on it does.</summary>
+    Private Sub SelectTask(ByVal name As String)
         For Each item As ListViewItem In _form.FileListView.Items
             item.Selected = (item.Text = name)
         Next
+    End Sub
+
+    ''' <summary>Selects the task in the file list and runs the open command on it.</summary>
+    Private Sub OpenTask(ByVal name As String)
+        SelectTask(name)
         _form.FileListView.Focus()
         CallPrivate("ExecuteCommand", StringTable.LoadString026(), "")
     End Sub
@@ -70,6 +76,15 @@ Public Class MainWindowTests
     Private Function ResultsShown() As String()
         Return _form.RecordsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(3).Value)).ToArray()
     End Function
+
+    ''' <summary>Lets the window handle events until no runner is shown in the status bar (at most a minute).</summary>
+    Private Sub WaitForRunnersToEnd()
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(60)
+        While _form.StatusLabel.Text <> String.Empty AndAlso DateTime.Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
 #End Region
 
     <Fact>
@@ -100,6 +115,8 @@ Public Class MainWindowTests
     Public Sub RunTask_WithoutTheRunnerProgramLogsAndTracksNothing()
         Dim log As String = Path.Combine(_folder, "app.log")
         Logging.LogManager.GetInstance().ErrorLogPath = log
+        ' A working folder with no runner in it.
+        Environment.CurrentDirectory = _folder
         OpenWindow()
         OpenTask("Alpha")
         CallPrivate("ExecuteCommand", StringTable.ConfirmCommand(), "")
@@ -124,13 +141,36 @@ Public Class MainWindowTests
         ' A running task shows in the status bar and cannot be started again.
         Assert.Equal("Alpha", _form.StatusLabel.Text)
         Assert.False(_form.ToolbarSaveButton.Enabled)
-        Dim deadline As DateTime = DateTime.Now.AddSeconds(10)
-        While _form.StatusLabel.Text <> String.Empty AndAlso DateTime.Now < deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
+        WaitForRunnersToEnd()
         Assert.Equal(String.Empty, _form.StatusLabel.Text)
         Assert.False(Directory.Exists(TaskDatabase.GetDeploymentPath()))
+    End Sub
+
+    <Fact>
+    Public Sub RunTask_StartsTheRunnerBesideAppExeOnTheSameDataFolderAndShowsTheRunsAgainWhenItEnds()
+        ' The runner as the build lays it beside App.exe, with its configuration; neither program
+        ' has a data folder set, and the local application data is the test's own.
+        Assert.True(File.Exists(TaskDatabase.GetRunnerPath() & ".config"))
+        Dim localData As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _folder)
+        TaskDatabase.DataFolder = Nothing
+        Call New TaskSettings() With {.Name = "Gamma", .TaskType = "SiteBulk"}.Save()
+        Directory.CreateDirectory(TaskDatabase.GetRecordsDirectory())
+        Try
+            OpenWindow()
+            OpenTask("Gamma")
+            ' A run recorded after the task was opened shows once the runner has ended.
+            AddRun("Gamma", _start, False, "Finished", "g1.log")
+            CallPrivate("ExecuteCommand", StringTable.ConfirmCommand(), "")
+            Assert.Equal("Gamma", _form.StatusLabel.Text)
+            WaitForRunnersToEnd()
+            Assert.Equal({"Gamma", "Finished"}, ResultsShown())
+            Dim log As String = File.ReadAllText(Path.Combine(TaskDatabase.DataFolder, "AppResources.log"))
+            Assert.Contains(vbTab & "Gamma" & vbTab, log)
+            Assert.Contains(vbTab & "LicenseInvalidText", log)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", localData)
+        End Try
     End Sub
 
     <Fact>
@@ -147,11 +187,13 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub DefaultCommand_DeletesTheTaskFolderAndItsRecordFiles()
+    Public Sub DefaultCommand_DeletesTheTaskTheListShowsSelectedWithItsFolderAndRecordFiles()
         OpenWindow()
-        OpenTask("Alpha")
+        OpenTask("Beta")
+        ' A right-click on Alpha selects it in the list without opening it; Delete from the list's menu.
+        SelectTask("Alpha")
         File.SetAttributes(Path.Combine(TaskBase.GetTaskDirectory("Alpha"), TaskBase.TaskFileName), FileAttributes.ReadOnly)
-        CallPrivate("ExecuteCommand", StringTable.LoadString023(), "")
+        _form.ContextDeleteMenuItem.PerformClick()
         Assert.False(Directory.Exists(TaskBase.GetTaskDirectory("Alpha")))
         Assert.Equal({"b1.log"}, Directory.GetFiles(TaskDatabase.GetRecordsDirectory()).Select(Function(f) Path.GetFileName(f)).ToArray())
         Assert.Equal({"Beta"}, _form.FileListView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
