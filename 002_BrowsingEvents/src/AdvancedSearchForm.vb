@@ -251,6 +251,7 @@ Public Class AdvancedSearchForm
             If optionsForm.ShowDialog() = DialogResult.OK Then
                 searchCriteria = optionsForm.Settings
             End If
+            optionsForm.Dispose()
         Catch ex As Exception
             AppLogHost.AppLogger.GetInstance().WriteToLog(StringTable.Text474(), StringTable.Text554(), ex.Message)
         End Try
@@ -269,6 +270,7 @@ Public Class AdvancedSearchForm
             If mappingForm.ShowDialog() = DialogResult.OK Then
                 LoadProperties(searchCriteria)
             End If
+            mappingForm.Dispose()
         Catch ex As Exception
             AppLogHost.AppLogger.GetInstance().WriteToLog(StringTable.Text474(), StringTable.Text553(), ex.Message)
         End Try
