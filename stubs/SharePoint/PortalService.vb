@@ -107,7 +107,7 @@ Namespace SharePointStub
             End Using
         End Function
 
-        ''' <summary>Query: the documents of the search index that the query's condition selects, as a ResponsePacket (TotalRows, and per document an element of Name/Type/Value properties). A CONTAINS or FREETEXT clause holds when the document's text has every term of it; the dialog's property rules compare Path, Title, Author, Created, Write, FileName, FileExtension and Size; And, Or and Not join them as written.</summary>
+        ''' <summary>Query: the documents of the search index that the query's condition selects, as a ResponsePacket (TotalRows, and per document an element of Name/Type/Value properties). A CONTAINS or FREETEXT clause holds when the document's text has every term of it; the dialog's property rules compare Path, Title, Author, Created, Write, FileName, FileExtension and Size; And, Or and Not join them as written. A full-text SQL query's SITE restriction (site: in keywords) keeps the search to that site and its subsites, and TrimDuplicates (unless false) drops duplicate hits.</summary>
         Private Function Query(ByVal queryXml As String) As String
             Dim packet As New XmlDocument()
             packet.LoadXml(queryXml)
@@ -115,6 +115,12 @@ Namespace SharePointStub
             Dim startAt As Integer = Math.Max(1, CInt(Val(packet.SelectSingleNode("//*[local-name()='StartAt']")?.InnerText)))
             Dim count As Integer = CInt(Val(packet.SelectSingleNode("//*[local-name()='Count']")?.InnerText))
             If count <= 0 Then count = 10
+            ' A full-text SQL query keeps its condition; its "SITE" restriction (site: in keywords) keeps the index to that site and its subsites.
+            text = Regex.Replace(text, "^\s*SELECT .*? FROM SCOPE\(\) WHERE ", "", RegexOptions.IgnoreCase)
+            Dim scope As Match = Regex.Match(text, "\s*(?:AND\s+""SITE""\s*=\s*'((?:[^']|'')*)'|site:""([^""]*)"")", RegexOptions.IgnoreCase)
+            Dim sitePath As String = If(scope.Success, Store.ToPath(scope.Groups(1).Value.Replace("''", "'") & scope.Groups(2).Value).TrimEnd("/"c) & "/", "/")
+            If scope.Success Then text = text.Remove(scope.Index, scope.Length)
+            Dim trimDuplicates As Boolean = packet.SelectSingleNode("//*[local-name()='TrimDuplicates']")?.InnerText <> "false"
             If text.Trim() = "" Then
                 Return "<ResponsePacket xmlns=""urn:Microsoft.Search.Response""><Response><Status>ERROR_NO_RESPONSE</Status><DebugErrorMessage>The query text is empty.</DebugErrorMessage></Response></ResponsePacket>"
             End If
@@ -140,16 +146,19 @@ Namespace SharePointStub
             index.Columns.Add("Write", GetType(Date))
             index.Columns.Add("Size", GetType(Long))
             index.Columns.Add("Document", GetType(XmlElement))
+            index.Columns.Add("IndexedText")
             For k As Integer = 0 To clauses.Count - 1
                 index.Columns.Add("K" & k, GetType(Boolean))
             Next
             For Each document As XmlElement In Store.Site.SelectNodes("Search/Document")
                 Dim url As String = document.GetAttribute("Url")
+                If Not url.StartsWith(sitePath, StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim content As XmlNode = Store.ItemAt(url, Nothing)?.SelectSingleNode("Content")
                 Dim haystack As String = document.GetAttribute("Title") & " " & document.GetAttribute("Keywords") & " " & document.GetAttribute("Author") & " " & url
                 Dim row As DataRow = index.Rows.Add(Store.HostUrl & url, document.GetAttribute("Title"), document.GetAttribute("Author"), url.Substring(url.LastIndexOf("/"c) + 1),
                     If(url.Contains("."), url.Substring(url.LastIndexOf("."c) + 1), ""), Date.Parse(document.GetAttribute("Created"), Nothing, Globalization.DateTimeStyles.AdjustToUniversal),
-                    Date.Parse(document.GetAttribute("Modified"), Nothing, Globalization.DateTimeStyles.AdjustToUniversal), If(content Is Nothing, 0, Encoding.UTF8.GetByteCount(content.InnerText)), document)
+                    Date.Parse(document.GetAttribute("Modified"), Nothing, Globalization.DateTimeStyles.AdjustToUniversal), If(content Is Nothing, 0, Encoding.UTF8.GetByteCount(content.InnerText)), document,
+                    document.GetAttribute("Title") & vbLf & document.GetAttribute("Author") & vbLf & document.GetAttribute("Keywords"))
                 For k As Integer = 0 To clauses.Count - 1
                     Dim terms As New List(Of String)(clauses(k).Replace("""", " ").Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
                     terms.RemoveAll(Function(t) t.Equals("AND", StringComparison.OrdinalIgnoreCase) OrElse t.Equals("OR", StringComparison.OrdinalIgnoreCase))
@@ -159,8 +168,10 @@ Namespace SharePointStub
             ' A column computed per row: under Mono, DataTable.Select answered "K0 AND NOT K1 AND FileExtension = 'txt'" wrongly, and out of row order.
             index.Columns.Add("Hit", GetType(Boolean), condition)
             Dim hits As New List(Of XmlElement)
+            ' Duplicate removal keeps the first of the hits that the index describes alike (same title, author and keywords).
+            Dim seen As New HashSet(Of String)
             For Each row As DataRow In index.Rows
-                If CBool(row("Hit")) Then hits.Add(DirectCast(row("Document"), XmlElement))
+                If CBool(row("Hit")) AndAlso (Not trimDuplicates OrElse seen.Add(CStr(row("IndexedText")))) Then hits.Add(DirectCast(row("Document"), XmlElement))
             Next
             Dim sb As New StringBuilder("<ResponsePacket xmlns=""urn:Microsoft.Search.Response""><Response><Range>")
             Dim page As List(Of XmlElement) = hits.GetRange(Math.Min(startAt - 1, hits.Count), Math.Max(0, Math.Min(count, hits.Count - startAt + 1)))
