@@ -79,6 +79,35 @@ Public Class MainWindowSearchTests
     End Sub
 
     <Fact>
+    Public Sub ScopeAndDuplicateRemovalInTheOptionsDecideWhatTheNextSearchLists()
+        Using form As New MainForm()
+            form.Show()
+            Dim search As Func(Of Boolean, Boolean, String()) =
+                Function(allContent, trimDuplicates)
+                    DialogDriver.WhenShown(Of AdvancedSearchForm)(
+                        Sub(dialog)
+                            DialogDriver.WhenShown(Of SearchOptionsForm)(
+                                Sub(options)
+                                    options.AllContentIndexOption.Checked = allContent
+                                    options.SearchCurrentSiteAndItsSubsiteOption.Checked = Not allContent
+                                    options.TrimDuplicatesCheckBox.Checked = trimDuplicates
+                                    options.OKButton.PerformClick()
+                                End Sub)
+                            dialog.SearchTunerButton.PerformClick()
+                            dialog.AllKeywordsTextBox.Text = "meeting"
+                            dialog.OkButton.PerformClick()
+                        End Sub)
+                    form.ToolbarSearchButton.PerformClick()
+                    Return ListedNames(form)
+                End Function
+            ' The index holds notes.txt, its duplicate in the projects subsite, and minutes.txt of another site.
+            Assert.Equal({"notes.txt"}, search(False, True))
+            Assert.Equal({"notes.txt", "notes.txt"}, search(False, False))
+            Assert.Equal({"notes.txt", "minutes.txt"}, search(True, True))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CustomRulesAndScopeAreCheckedAgainstTheSchema()
         Dim settings As New SearchSettings()
         settings.ScopeEntries.Add(New ScopeEntry("Write", StringTable.Text302()))

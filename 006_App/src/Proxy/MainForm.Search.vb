@@ -51,11 +51,22 @@ Namespace Proxy
         End Sub
 
         ''' <summary>
-        ''' Runs the query through the library's search, then lists each hit by its file name.
+        ''' Runs the query through the library's search, with the options of searchCriteria, then lists
+        ''' each hit by its file name. The dialog's query is a full-text SQL condition unless KeywordQuery
+        ''' is set; the scope of the current site and its subsites keeps the search to client.SiteUrl.
         ''' </summary>
         Private Sub ListSearchResults(ByVal client As SharePointRequestClient, ByVal query As String)
             Dim service As SearchServiceInfo = client.GetSearchServiceInfo(client.SiteUrl)
-            Dim request As New SearchResultRequest(client.SiteUrl, New QueryExpression(query), service.ServiceType)
+            Dim expression As New QueryExpression(query) With {
+                .KeywordQuery = searchCriteria.KeywordQuery,
+                .SiteScope = If(searchCriteria.Scope = SearchScope.CurrentSiteAndItsSubsite, client.SiteUrl, String.Empty),
+                .ImplicitAndBehavior = searchCriteria.ResultsMode = ResultsMode.ItemsMatchingAllKeywords,
+                .EnableStemming = searchCriteria.IncludeStemming,
+                .TrimDuplicates = searchCriteria.TrimDuplicates,
+                .IncludeRelevantResults = searchCriteria.IncludeRelevance,
+                .IncludeHighConfidenceResults = (searchCriteria.Flags And ResultType.HighConfidenceResults) <> 0,
+                .IncludeSpecialTermResults = (searchCriteria.Flags And ResultType.SpecialTermResults) <> 0}
+            Dim request As New SearchResultRequest(client.SiteUrl, expression, service.ServiceType)
             ExecuteOffWindow(client, RequestType.Search, request)
             FileListView.Items.Clear()
             For Each hit As Search.SearchResult In request.Results

@@ -1,5 +1,6 @@
 Imports System.Security
 Imports System.Text
+Imports System.Xml
 
 Namespace Search
 
@@ -98,6 +99,19 @@ Public Class QueryExpression
     Public ReadOnly QueryText As String
     Public CountStart As Long = 1
     Public EndCount As Long = 100
+    ''' <summary>
+    ''' The query options, each sent in the packet element of its name. KeywordQuery marks QueryText
+    ''' as keywords (type STRING); else it is the condition of a full-text SQL query (type MSSQLFT).
+    ''' SiteScope keeps the search to that site and its subsites; empty searches all content.
+    ''' </summary>
+    Public KeywordQuery As Boolean = True
+    Public SiteScope As String = String.Empty
+    Public ImplicitAndBehavior As Boolean = True
+    Public EnableStemming As Boolean = False
+    Public TrimDuplicates As Boolean = True
+    Public IncludeRelevantResults As Boolean = True
+    Public IncludeHighConfidenceResults As Boolean = True
+    Public IncludeSpecialTermResults As Boolean = True
     Public ContentClassSearch As String = String.Empty
     Public MainQuery As String = String.Empty
     Public Resultrow As String = String.Empty
@@ -111,10 +125,17 @@ Public Class QueryExpression
     Public Sub BuildSearchQuery()
         Dim text As String = QueryText
         If Not String.IsNullOrEmpty(ContentClassSearch) Then text = text & " " & ContentClassSearch
+        If KeywordQuery Then
+            If SiteScope <> "" Then text = text & " site:""" & SiteScope & """"
+        Else
+            text = "SELECT Path, Title, Author, FileExtension, Created, Write FROM SCOPE() WHERE " & If(SiteScope = "", text, "(" & text & ") AND ""SITE""='" & SiteScope.Replace("'", "''") & "'")
+        End If
         Dim packet As New StringBuilder()
         packet.Append("<QueryPacket xmlns=""urn:Microsoft.Search.Query""><Query><Context>")
-        packet.Append("<QueryText language=""en-US"" type=""STRING"">").Append(SecurityElement.Escape(text)).Append("</QueryText></Context>")
+        packet.Append("<QueryText language=""en-US"" type=""").Append(If(KeywordQuery, "STRING", "MSSQLFT")).Append(""">").Append(SecurityElement.Escape(text)).Append("</QueryText></Context>")
         packet.Append("<Range><StartAt>").Append(CountStart).Append("</StartAt><Count>").Append(EndCount).Append("</Count></Range>")
+        packet.AppendFormat("<EnableStemming>{0}</EnableStemming><TrimDuplicates>{1}</TrimDuplicates><ImplicitAndBehavior>{2}</ImplicitAndBehavior>", XmlConvert.ToString(EnableStemming), XmlConvert.ToString(TrimDuplicates), XmlConvert.ToString(ImplicitAndBehavior))
+        packet.AppendFormat("<IncludeRelevantResults>{0}</IncludeRelevantResults><IncludeHighConfidenceResults>{1}</IncludeHighConfidenceResults><IncludeSpecialTermResults>{2}</IncludeSpecialTermResults>", XmlConvert.ToString(IncludeRelevantResults), XmlConvert.ToString(IncludeHighConfidenceResults), XmlConvert.ToString(IncludeSpecialTermResults))
         packet.Append("</Query></QueryPacket>")
         MainQuery = packet.ToString()
     End Sub
