@@ -59,6 +59,7 @@ Namespace Proxy
             Dim service As SearchServiceInfo = client.GetSearchServiceInfo(client.SiteUrl)
             Dim expression As New QueryExpression(query) With {
                 .KeywordQuery = searchCriteria.KeywordQuery,
+                .ResultSource = searchCriteria.Flags And Not (ResultType.RelevantResults Or ResultType.HighConfidenceResults Or ResultType.SpecialTermResults),
                 .SiteScope = If(searchCriteria.Scope = SearchScope.CurrentSiteAndItsSubsite, client.SiteUrl, String.Empty),
                 .ImplicitAndBehavior = searchCriteria.ResultsMode = ResultsMode.ItemsMatchingAllKeywords,
                 .EnableStemming = searchCriteria.IncludeStemming,

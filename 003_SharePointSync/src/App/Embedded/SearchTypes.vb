@@ -103,8 +103,10 @@ Public Class QueryExpression
     ''' The query options, each sent in the packet element of its name. KeywordQuery marks QueryText
     ''' as keywords (type STRING); else it is the condition of a full-text SQL query (type MSSQLFT).
     ''' SiteScope keeps the search to that site and its subsites; empty searches all content.
+    ''' ResultSource, the result type picked, goes in the Query's domain.
     ''' </summary>
     Public KeywordQuery As Boolean = True
+    Public ResultSource As Integer = 0
     Public SiteScope As String = String.Empty
     Public ImplicitAndBehavior As Boolean = True
     Public EnableStemming As Boolean = False
@@ -128,10 +130,10 @@ Public Class QueryExpression
         If KeywordQuery Then
             If SiteScope <> "" Then text = text & " site:""" & SiteScope & """"
         Else
-            text = "SELECT Path, Title, Author, FileExtension, Created, Write FROM SCOPE() WHERE " & If(SiteScope = "", text, "(" & text & ") AND ""SITE""='" & SiteScope.Replace("'", "''") & "'")
+            text = "SELECT Path, FileExtension, ListItemId, Created, Write FROM SCOPE() WHERE " & If(SiteScope = "", text, "(" & text & ") AND ""SITE""='" & SiteScope.Replace("'", "''") & "'")
         End If
         Dim packet As New StringBuilder()
-        packet.Append("<QueryPacket xmlns=""urn:Microsoft.Search.Query""><Query><Context>")
+        packet.Append("<QueryPacket xmlns=""urn:Microsoft.Search.Query""><Query domain=""").Append(ResultSource).Append("""><Context>")
         packet.Append("<QueryText language=""en-US"" type=""").Append(If(KeywordQuery, "STRING", "MSSQLFT")).Append(""">").Append(SecurityElement.Escape(text)).Append("</QueryText></Context>")
         packet.Append("<Range><StartAt>").Append(CountStart).Append("</StartAt><Count>").Append(EndCount).Append("</Count></Range>")
         packet.AppendFormat("<EnableStemming>{0}</EnableStemming><TrimDuplicates>{1}</TrimDuplicates><ImplicitAndBehavior>{2}</ImplicitAndBehavior>", XmlConvert.ToString(EnableStemming), XmlConvert.ToString(TrimDuplicates), XmlConvert.ToString(ImplicitAndBehavior))
