@@ -22,7 +22,7 @@ Public Class FieldMappingForm
 
     Public Function IsFieldNameDuplicate() As Boolean
         Try
-            If existingVariables.Count > 1 Then
+            If existingVariables.Count > 0 Then
                 For Each item As String In existingVariables
                     If String.Compare(item, FieldNameTextBox.Text.Trim, StringComparison.InvariantCultureIgnoreCase) = 0 Then
                         Return True
@@ -30,7 +30,7 @@ Public Class FieldMappingForm
                 Next
 
             Else
-                Return True
+                Return False
 
             End If
         Catch exp As Exception
@@ -63,12 +63,12 @@ Public Class FieldMappingForm
     End Function
 
     ''' <summary>
-    ''' Only the first row whose name equals the box text exactly gets the new type.
+    ''' Only the first row whose name equals the trimmed box text exactly gets the new type.
     ''' </summary>
     Public Sub UpdateExistingRow(ByVal grid As DataGridView)
 
         For i As Integer = 0 To grid.Rows.Count - 1
-            If (grid.Rows.Item(i).Cells(0).Value.Equals(FieldNameTextBox.Text)) Then
+            If (grid.Rows.Item(i).Cells(0).Value.Equals(FieldNameTextBox.Text.Trim)) Then
                 grid.Rows.Item(i).Cells(1).Value = FieldTypeComboBox.Text
                 Exit For
             End If

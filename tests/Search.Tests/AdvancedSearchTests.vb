@@ -131,6 +131,14 @@ Public Class AdvancedSearchTests
         Dim entry As ScopeEntry = Assert.Single(settings.ScopeEntries)
         Assert.Equal("Department", entry.Label)
         Assert.Equal(StringTable.Text480(), entry.Value)
+
+        ' With no name set through FieldNames, or one, another name is not taken.
+        Using mapping As New FieldMappingForm(settings)
+            mapping.FieldNameTextBox.Text = "Region"
+            Assert.False(mapping.IsFieldNameDuplicate())
+            mapping.FieldNames = New List(Of String) From {"Title"}
+            Assert.False(mapping.IsFieldNameDuplicate())
+        End Using
     End Sub
 
 End Class
