@@ -16,7 +16,8 @@ Public Class WizardTests
     Private ReadOnly wizard As CleanerWizard
 
     Public Sub New()
-        Control.CheckForIllegalCrossThreadCalls = False
+        ' A control touched from another thread than its own throws, so the cleanup's status updates must not.
+        Control.CheckForIllegalCrossThreadCalls = True
         ' An account with no desktop folder (Mono reads its path from XDG_DESKTOP_DIR): the cleanup still ends.
         Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.Combine(dataFolder, "Desktop"))
         XPlicaTaskCleaner.DataFolder = dataFolder

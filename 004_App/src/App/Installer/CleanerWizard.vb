@@ -11,8 +11,6 @@ Friend Module Program
     <STAThread()>
     Friend Sub Main()
         Application.EnableVisualStyles()
-        ' The progress page shows its status from its worker thread.
-        Control.CheckForIllegalCrossThreadCalls = False
         Application.Run(New CleanerWizard())
     End Sub
 End Module

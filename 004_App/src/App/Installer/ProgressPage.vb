@@ -394,8 +394,8 @@ Friend Class ProgressPage
     ''' <param name="statusText"></param>
     ''' <remarks></remarks>
     Public Sub OnProcessStatusUpdate(ByVal statusText As String)
-        ' Handled by OnViewStatusUpdate on this page through InitState, on the thread that raises
-        ' it.
+        ' Handled by OnViewStatusUpdate on this page through InitState, which shows it on the
+        ' page's own thread.
         RaiseEvent ProcessStatusUpdate(Me, New ProcessStatusEventArgs(statusText))
     End Sub
 
@@ -423,6 +423,11 @@ Friend Class ProgressPage
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub OnViewStatusUpdate(ByVal sender As Object, ByVal e As ProcessStatusEventArgs) Handles InitState.ProcessStatusUpdate
+        ' Raised on the worker thread of StartWork: the controls are changed on the thread that made them.
+        If InvokeRequired Then
+            BeginInvoke(New EventHandler(Of ProcessStatusEventArgs)(AddressOf OnViewStatusUpdate), sender, e)
+            Return
+        End If
         StatusLabel.Text = e.StatusText
         StatusLabel.Refresh()
         ' The bar uses the Marquee style, so Value does not change what is drawn.
