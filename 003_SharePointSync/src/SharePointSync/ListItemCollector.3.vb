@@ -77,7 +77,7 @@ Partial Public Class ListItemCollector
                 Dim upperBound As Integer = 0
                 For Each versionRow As XmlElement In versionList
                     Try
-                        Dim propertyCollection As Hashtable
+                        Dim propertyCollection As Hashtable = Nothing
                         If versionRow.HasAttribute(StringTable.DecodedText370()) Then
                             Dim versionAbsoluteUrl As String = versionRow.Attributes(StringTable.DecodedText370()).Value
                             ' Rows whose URL starts with DecodedText371 are passed on with no
@@ -178,7 +178,7 @@ Partial Public Class ListItemCollector
 
                     For Each versionRow As XmlElement In versionList
                         Try
-                            Dim propertyCollection As Hashtable
+                            Dim propertyCollection As Hashtable = Nothing
                             If versionRow.HasAttribute(_key) Then
                                 Dim versionAbsoluteUrl As String = versionRow.Attributes(_key).Value
                                 If versionAbsoluteUrl.StartsWith(StringTable.DecodedText371()) Then
@@ -299,10 +299,8 @@ Partial Public Class ListItemCollector
                                         hashResult.Add(StringTable.DecodedText359(), _LastModFn)
                                     End If
 
-                                    ' The values are inserted into the markup unescaped. If the
-                                    ' result does not parse, InnerXml throws and the row is logged
-                                    ' and skipped.
-                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), _LastModFn, rowsResult.Attributes(StringTable.DecodedText338()).Value)
+                                    ' The values are escaped before they go into the markup.
+                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                     ' NewNode.InnerXml is replaced for the next row, so the
                                     ' element handed to the callback is replaced too.
@@ -377,9 +375,8 @@ Partial Public Class ListItemCollector
                                 hashResult.Add(StringTable.DecodedText356(), rowsResult.Attributes(StringTable.DecodedText338()).Value)
                                 hashResult.Add(StringTable.DecodedText359(), _LastModFn)
 
-                                ' Raw values go into the markup here as well. A value that does
-                                ' not parse is logged and that row is skipped.
-                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), _LastModFn, rowsResult.Attributes(StringTable.DecodedText338()).Value)
+                                ' The values are escaped here as well.
+                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                 para.OnCollect(New PropertyMapXml(CType(NewNode.FirstChild, System.Xml.XmlElement), hashResult))
                             End If
