@@ -671,6 +671,7 @@ Namespace Proxy
                         End If
                     Next row
                 End If
+                result = True
             Catch ex As Exception
                 Logging.LogManager.GetInstance().WriteToLog(StringTable.LoadString024(), StringTable.RecordsLogMethod(), ex.Message)
             Finally

@@ -27,22 +27,26 @@ Namespace Proxy
                 ' A Nothing result from the read keeps the default form, so the dialog still opens
                 ' with empty settings.
                 If httpproxy IsNot Nothing Then
+                    frmHttpProxySettings.Dispose()
                     frmHttpProxySettings = New ProxySettingsForm(httpproxy)
                 End If
             End If
             frmHttpProxySettings.ShowDialog(Me)
+            frmHttpProxySettings.Dispose()
         End Sub
 
 
         Private Sub ShowOptionsDialog(ByVal sender As Object, ByVal e As EventArgs)
             Dim optionsForm As New OptionsForm(True)
             optionsForm.ShowDialog(Me)
+            optionsForm.Dispose()
         End Sub
 
 
         Private Sub ShowInfoDialog(ByVal sender As Object, ByVal e As EventArgs)
             Dim frmInfo As New InfoForm()
             frmInfo.ShowDialog()
+            frmInfo.Dispose()
         End Sub
 #End Region
 
