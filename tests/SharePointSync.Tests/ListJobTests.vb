@@ -43,6 +43,10 @@ Public Class ListJobTests
 
         again.SetParameter("Colour", "red")
         Assert.Throws(Of AreaException)(Function() again.UpdateFields())
+
+        ' An item with nothing set sends nothing, so the server makes no new version of it.
+        Assert.True(Item("Lists/Tasks/5_.000").UpdateFields())
+        Assert.Equal(New Version(1, 0), Item("Lists/Tasks/5_.000").Version)
     End Sub
 
     ''' <summary>

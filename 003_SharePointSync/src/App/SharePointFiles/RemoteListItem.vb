@@ -621,7 +621,7 @@ Namespace App.SharePointFiles
 
       ' Get the response xml
       ' #Skip this part if there is no Write back fields. 
-      If (xmlUpdateItem.Field.Count >= 1) Then
+      If (xmlUpdateItem.Field.Count > 1) Then
 
         Try
           ' This response XmlElement is the ListData from the Web Service
