@@ -136,6 +136,11 @@ Public Class ListJobTests
         Dim target As ViewInfoCollection = Views(projectList)
         Dim missing As List(Of ViewInfo) = ViewInfoCollection.FindMissing(source, target)
         Assert.Equal(New String() {"All Tasks", "High Priority"}, missing.Select(Function(v) v.Name).ToArray())
+        ' A view that cannot be read (its collection knows the list by id alone) is passed over, and the views
+        ' after it are still created.
+        Dim unread As New ViewInfoCollection(_site.SiteUrl, Tasks)
+        _client.ExecuteRequest(RequestType.CollectViews, unread, False)
+        missing.Insert(0, unread("High Priority"))
         target.CreateViews(missing)
 
         Dim copied As ViewInfoCollection = Views(projectList)

@@ -403,10 +403,11 @@ Partial Public Class ViewInfo
 		Catch ex As Exception
 			viewsuccess = False
 			LogHost.LoggerProvider.GetInstance().WriteToLog(StringTable.ViewInfoSource(), StringTable.UpdateViewFailed(), ex.Message)
+			Throw
 		Finally
 			' The remote update runs only when the descriptor was built without error; a failure
-			' is logged and the server is left untouched. Errors thrown by SetView itself are not
-			' caught here and reach the caller.
+			' is logged, the server is left untouched and the error reaches the caller. Errors
+			' thrown by SetView itself are not caught here and reach the caller too.
 			If viewsuccess Then
 				Me._listinfo.Connection.RequestManager.RequestCollector.UpdateView(Me._listinfo.Connection.WebUrl, Me._listinfo.ListGuid.ToString(), Me.Id.ToString(), viewdescriptor)
 			End If
@@ -635,6 +636,8 @@ Public Class ViewInfoCollection
 		If Not views Is Nothing Then
 			Try
 				For Each view As ViewInfo In views
+					' A view whose descriptor fails is skipped alone; the next one is built afresh.
+					viewsuccess = True
 					Try
 
 						viewdescriptor = New Pelvera.Office.SharePoint.Remoting.Schema.ViewDescriptor()
@@ -652,7 +655,8 @@ Public Class ViewInfoCollection
 						If viewsuccess Then
 							' Requires the collection to be built with a ListContext. The query of
 							' each view is not sent. Only the element of the last created view is
-							' returned; with a Nothing or empty list the result is Nothing.
+							' returned; with a Nothing or empty list the result is Nothing. An error
+							' of the server call ends the loop and reaches the caller.
 							retresult = Me._listobject.Connection.RequestManager.RequestCollector.AddView(Me._listobject.Connection.WebUrl, Me._listobject.ListGuid.ToString(), view.Name, viewdescriptor)
 						End If
 					End Try
@@ -660,6 +664,7 @@ Public Class ViewInfoCollection
 			Catch ex As Exception
 				viewsuccess = False
 				LogHost.LoggerProvider.GetInstance().WriteToLog(StringTable.ViewCollectionSource(), StringTable.CreateViewsFailed(), ex.Message)
+				Throw
 			End Try
 		End If
 		Return retresult
