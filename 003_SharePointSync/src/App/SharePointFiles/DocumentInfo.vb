@@ -233,18 +233,24 @@ Public Class DocumentInfo
 
             '' If CreationTime is not present then set the Modified to current DateTime
             Dim created As String = GetAttributeValue(StringTable.DecodedText376(), node)
-            ' A missing or unparseable time falls back to the current UTC time.
+            ' A missing or unparseable time, or a locale that cannot be found, falls back to the
+            ' current UTC time; the rest of the version is still read.
             If created IsNot Nothing AndAlso created <> String.Empty Then
-                Dim culInfo As New System.Globalization.CultureInfo _
-                    (Me.m_ownerDoc.List.LanguageId, False)
-                ' The parsed time is shifted by the bias in minutes; a bias of -60 turns 10:00
-                ' into 09:00.
-                If System.DateTime.TryParse(created, culInfo, Globalization.DateTimeStyles.None, m_created) = True Then
-                    '' Convert the UTC Time as per the user timezone
-                    m_created = m_created.AddMinutes(Me.Connection.List.TimeZoneBias)
-                Else
+                Try
+                    Dim culInfo As New System.Globalization.CultureInfo _
+                        (Me.m_ownerDoc.List.LanguageId, False)
+                    ' The parsed time is shifted by the bias in minutes; a bias of -60 turns 10:00
+                    ' into 09:00.
+                    If System.DateTime.TryParse(created, culInfo, Globalization.DateTimeStyles.None, m_created) = True Then
+                        '' Convert the UTC Time as per the user timezone
+                        m_created = m_created.AddMinutes(Me.Connection.List.TimeZoneBias)
+                    Else
+                        m_created = System.DateTime.UtcNow
+                    End If
+                Catch ex As Exception
                     m_created = System.DateTime.UtcNow
-                End If
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText32440x26(), StringTable.LoadFailedText(), ex.Message)
+                End Try
             Else
                 m_created = System.DateTime.UtcNow
             End If
@@ -253,10 +259,14 @@ Public Class DocumentInfo
             m_creator = GetAttributeValue(StringTable.DecodedText377(), node)
 
             ' Names that do not contain the given text are replaced by the site's display name for
-            ' that user.
+            ' that user; when the site cannot be asked, the name read stays.
             If Not m_creator.Contains(StringTable.DecodedText378()) = True Then
-                m_creator = m_ownerDoc.Site.ResolveUserName _
-                    (m_creator, RequestManagement.UserNameQueryType.DisplayName)
+                Try
+                    m_creator = m_ownerDoc.Site.ResolveUserName _
+                        (m_creator, RequestManagement.UserNameQueryType.DisplayName)
+                Catch ex As Exception
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText32440x26(), StringTable.LoadFailedText(), ex.Message)
+                End Try
             End If
 
 
