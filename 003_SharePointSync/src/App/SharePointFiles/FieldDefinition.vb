@@ -3752,6 +3752,7 @@ Partial Public Class FieldDefinition
                 Dim folderresult As SchemaInfo = CType(result, SchemaInfo)
 
                 Dim fieldvalue As String = String.Empty
+                Dim itemStarted As Boolean = False
 
                 Try
                     fieldvalue = CStr(folderresult.FieldTable.Rows(0)(Me.m_Collector.m_Field.Name))
@@ -3787,6 +3788,7 @@ Partial Public Class FieldDefinition
                     ' WriteDtdFile. The item is written before the match test below, so a matched
                     ' item is already in the cache when the caller reads it back.
                     Me.m_Collector.m_ItemWriter.WriteStartElement(StringTable.DecodeText612x8())
+                    itemStarted = True
 
                     Me.m_Collector.m_ItemWriter.WriteStartElement(StringTable.DecodeText1032x6())
                     Me.m_Collector.m_ItemWriter.WriteValue(folderresult.Description)
@@ -3810,8 +3812,12 @@ Partial Public Class FieldDefinition
 
                 Finally
 
-                    Me.m_Collector.m_ItemWriter.WriteEndElement()
-                    Me.m_Collector.m_ItemWriter.Flush()
+                    ' Only the item element this call started is ended. A writer whose write failed
+                    ' is in its error state and takes nothing more.
+                    If itemStarted AndAlso Me.m_Collector.m_ItemWriter.WriteState <> WriteState.Error Then
+                        Me.m_Collector.m_ItemWriter.WriteEndElement()
+                        Me.m_Collector.m_ItemWriter.Flush()
+                    End If
 
                     Me.m_Collector.m_ItemCount = Me.m_Collector.m_ItemCount + 1
 
