@@ -25,7 +25,7 @@ Public Class FileCollection
     End Property
     Friend Function AddItem(ByVal oHeader As ListItemInfo) As Integer
 
-        Me.InnerList.Add(oHeader)
+        Return Me.InnerList.Add(oHeader)
     End Function
 
 End Class
