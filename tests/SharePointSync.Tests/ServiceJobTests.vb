@@ -108,6 +108,7 @@ Public Class ServiceJobTests
 
         Private ReadOnly _url As String
         Private ReadOnly _query As QueryExpression
+        Public ServiceType As Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch
 
         Public Sub New(ByVal url As String, ByVal text As String)
             _url = url
@@ -128,14 +129,15 @@ Public Class ServiceJobTests
 
         Public ReadOnly Property SearchServiceType() As Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType Implements Global.Search.ISearchRequest.SearchServiceType
             Get
-                Return Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch
+                Return ServiceType
             End Get
         End Property
     End Class
 
     ''' <summary>
     ''' Job 12: the search service is online, its managed properties and scopes are listed, and a query returns
-    ''' the two documents of the index about reports; a query that matches nothing returns none.
+    ''' the two documents of the index about reports; a query that matches nothing returns none. A hit lacking a
+    ''' value has none, and a search of a site address without its scheme ends.
     ''' </summary>
     <Fact>
     Public Sub SearchesTheSite()
@@ -159,6 +161,22 @@ Public Class ServiceJobTests
         Dim unmatched As New SiteSearch(_site.SiteUrl, "invoice")
         _client.ExecuteRequest(RequestType.Search, unmatched, False)
         Assert.Empty(unmatched.Results)
+
+        ' minutes.txt of another site is no item here: it has no item ID, nor that of notes.txt before it.
+        Dim meetings As New SiteSearch(_site.SiteUrl, "meeting")
+        _client.ExecuteRequest(RequestType.Search, meetings, False)
+        Assert.Equal(New String() {"2", ""}, meetings.OfType(Of Global.Search.SearchResult)().Select(Function(r) r.Value3).ToArray())
+        ' Through the standard search service: agenda.txt has no author, nor that of minutes.txt before it.
+        Dim sales As New SiteSearch(_site.SiteUrl, "sales") With {.ServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.StandardSearch}
+        _client.ExecuteRequest(RequestType.Search, sales, False)
+        Assert.Equal(New String() {"Carol Clerk", ""}, sales.OfType(Of Global.Search.SearchResult)().Select(Function(r) r.Value3).ToArray())
+
+        ' A site address without its scheme makes no service URL: the search ends, with nothing found.
+        Dim schemeless As New SiteSearch(_site.SiteUrl.Substring("http://".Length), "report")
+        Dim search As New Threading.Thread(Sub() _client.ExecuteRequest(RequestType.Search, schemeless, False)) With {.IsBackground = True}
+        search.Start()
+        Assert.True(search.Join(30000))
+        Assert.Empty(schemeless.Results)
     End Sub
 
     Private Shared ReadOnly HomeArea As New Guid("B1C2D3E4-F506-4172-8394-A5B6C7D8E9F0")

@@ -64,6 +64,8 @@ Namespace SharePointSync
                     End If
                 Catch ex As Exception
                     LoggerProvider.GetLogger().WriteToLog(StringTable.QueryLogCategory(), StringTable.StartQuerySource(), ex.Message)
+                    ' No query was sent, so no completion event comes; the done event is set here.
+                    _doneEvent.Set()
 
                 End Try
 
@@ -290,17 +292,16 @@ Namespace SharePointSync
                             LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ElementLoadError(), Ex.Message)
                         End Try
 
-                        ' Declared outside the row loop, so a row missing a field, or with an
-                        ' unparsable date, keeps the previous row's value.
-                        Dim sFileExtension As String = String.Empty
-                        Dim fileUIVersionstring As String = String.Empty
-                        Dim docListItemID As String = String.Empty
-                        Dim created, modified As Date
-                        created = Nothing
-                        modified = Nothing
-
                         If Not (_resultElements Is Nothing) Then
                             For j = 0 To _resultElements.Count - 1
+                                ' Declared in the row loop, so a row missing a field, or with an
+                                ' unparsable date, has it empty and not the previous row's value.
+                                Dim sFileExtension As String = String.Empty
+                                Dim fileUIVersionstring As String = String.Empty
+                                Dim docListItemID As String = String.Empty
+                                Dim created, modified As Date
+                                created = Nothing
+                                modified = Nothing
                                 Try
                                     Dim xe As XmlElement = CType(_resultElements.Item(j), XmlElement)
                                     Dim temp As XmlNode

@@ -88,14 +88,16 @@ Namespace SharePointSync
                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_SearchXMLTagFault, ex.Message)
                         End Try
 
-                        Dim title As String = String.Empty
-                        Dim path As String = String.Empty
-                        Dim author As String = String.Empty
-                        ' MinValue marks a date that was never parsed.
-                        Dim dts As Date = Date.MinValue
-                        Dim dta As Date = Date.MinValue
                         If _resultElements IsNot Nothing Then
                             For row As Integer = 0 To _resultElements.Count - 1
+                                ' Declared in the row loop, so a row missing a value has it empty and
+                                ' not the previous row's.
+                                Dim title As String = String.Empty
+                                Dim path As String = String.Empty
+                                Dim author As String = String.Empty
+                                ' MinValue marks a date that was never parsed.
+                                Dim dts As Date = Date.MinValue
+                                Dim dta As Date = Date.MinValue
                                 Try
 
                                     Dim searchRow As Xml.XmlElement = CType(_resultElements.Item(row), Xml.XmlElement)
@@ -142,8 +144,8 @@ Namespace SharePointSync
                                         End Try
 
                                         Try
-                                            ' On failure dts keeps its earlier value, and the row
-                                            ' is still collected.
+                                            ' On failure dts stays MinValue, and the row is still
+                                            ' collected.
                                             dts = Convert.ToDateTime(tempdate)
                                         Catch ex As Exception
                                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_LastModifiedDateStringDateFailure, tempdate, ex.Message)
