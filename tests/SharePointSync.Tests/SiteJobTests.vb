@@ -80,8 +80,9 @@ Public Class SiteJobTests
     Private Shared ReadOnly ReadingsView As New Guid("5F607182-93A4-4B5C-8D6E-7F8091A2B3C4")
 
     ''' <summary>
-    ''' Job 3: the 120 items of Readings come in pages of 50; the run suspends after its first page, resumes and
-    ''' ends complete, and its kept entry is released. A folder of another list ends the run in error.
+    ''' Job 3: the 120 items of Readings (its URL holds an '&amp;') come in pages of 50; the run suspends after its
+    ''' first page, resumes and ends complete, and its kept entry is released. A folder of another list ends the run
+    ''' in error.
     ''' </summary>
     <Fact>
     Public Sub CollectsItemsPagedWithSuspendResumeAndRelease()

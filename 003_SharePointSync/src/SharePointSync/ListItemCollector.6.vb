@@ -384,9 +384,9 @@ Namespace SharePointSync
                         End If
 
                         ' The query element is created empty at the start of CollectItems, so this
-                        ' builds it from the prefix, the trimmed title, a second table string and
-                        ' the filter, in that order.
-                        Me._queryElement.InnerXml = Me._queryElement.InnerXml & StringTable.QueryPrefixText() & Me._listTitle & StringTable.DecodeText6686x18() & Me._queryFilter
+                        ' builds it from the prefix, the trimmed title (escaped for the markup), a
+                        ' second table string and the filter, in that order.
+                        Me._queryElement.InnerXml = Me._queryElement.InnerXml & StringTable.QueryPrefixText() & System.Web.HttpUtility.HtmlEncode(Me._listTitle) & StringTable.DecodeText6686x18() & Me._queryFilter
 
                         Try
 

@@ -149,7 +149,7 @@ Namespace SharePointSync
                                         ' page's request carries only the newest paging value
                                         ' followed by the list title and filter.
                                         _queryElement.InnerXml = [next]
-                                        _queryElement.InnerXml &= StringTable.QueryJoinText() & _listTitle & StringTable.DecodeText6686x18() & _queryFilter
+                                        _queryElement.InnerXml &= StringTable.QueryJoinText() & System.Web.HttpUtility.HtmlEncode(_listTitle) & StringTable.DecodeText6686x18() & _queryFilter
 
                                         _hasPaging = True
 
