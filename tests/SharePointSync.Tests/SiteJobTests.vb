@@ -81,8 +81,8 @@ Public Class SiteJobTests
 
     ''' <summary>
     ''' Job 3: the 120 items of Readings (its URL holds an '&amp;') come in pages of 50; the run suspends after its
-    ''' first page, resumes and ends complete, and its kept entry is released. A folder of another list ends the run
-    ''' in error.
+    ''' first page, resumes and ends complete, and its kept entry is released; stopped while suspended, it ends
+    ''' cancelled when resumed. A folder of another list ends the run in error.
     ''' </summary>
     <Fact>
     Public Sub CollectsItemsPagedWithSuspendResumeAndRelease()
@@ -97,6 +97,18 @@ Public Class SiteJobTests
         _client.EndTracking(kept)
         Assert.Equal(ListItemCollectState.EndByComplete, sink.Ends.Last())
         Assert.Equal(Enumerable.Range(1, 120).Select(Function(n) "Reading " & n), sink.Values.Select(Function(row) CStr(row("Title"))))
+        _client.RequestCollector.ReleaseEntry(kept)
+
+        ' A run stopped while it is suspended ends cancelled when it is resumed.
+        Dim stopped As New ItemSink(_site.SiteUrl, Readings, ReadingsView)
+        stopped.OnItem = Sub(item) If stopped.Items.Count = 1 Then kept = _client.BeginTracking(RequestType.CollectFolderContent)
+        _client.ExecuteRequest(RequestType.CollectFolderContent, stopped, False)
+        _client.IsCollecting = True
+        Dim resuming As New Threading.Thread(Sub() _client.EndTracking(kept)) With {.IsBackground = True}
+        resuming.Start()
+        Assert.True(resuming.Join(30000))
+        Assert.Equal(New ListItemCollectState() {ListItemCollectState.EndBySuspend, ListItemCollectState.EndByCancel}, stopped.Ends.ToArray())
+        _client.IsCollecting = False
         _client.RequestCollector.ReleaseEntry(kept)
 
         Dim elsewhere As New ItemSink(_site.SiteUrl, Readings, ReadingsView) With {.Folder = "Shared Documents/Archive"}

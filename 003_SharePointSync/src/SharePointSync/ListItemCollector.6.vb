@@ -443,15 +443,18 @@ Namespace SharePointSync
                 ' Runs before every request, so the first request after CollectItems notifies the
                 ' sink twice.
                 Me._collectSink.OnPrepareCollect()
-                ' Only failures raised while starting the request reach these Catch blocks. They
-                ' are logged and swallowed, so the caller gets no exception and nothing here sets
-                ' the completion event.
+                ' Only failures raised while starting the request reach these Catch blocks. No
+                ' completion event follows them, so they end the collection in error and set the
+                ' completion event before they are logged.
                 Try
 
                     ' While the client reports IsCollecting, the pending call on this proxy is
-                    ' cancelled and no new request is sent.
+                    ' cancelled and no new request is sent. No page follows, so the collection
+                    ' ends here as cancelled.
                     If Me._client.IsCollecting Then
                         Cancel()
+                        Me._collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
+                        Me._completionEvent.Set()
                         Return
                     End If
 
@@ -466,12 +469,16 @@ Namespace SharePointSync
 
                 Catch webex As System.Net.WebException
                     Me._hasPaging = False
+                    Me._collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
+                    Me._completionEvent.Set()
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), webex.Message)
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), webex.Status.ToString())
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), StringTable.GetListItemsPrefix() & Me._rowsRead & StringTable.ItemCountSuffix())
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), StringTable.GetListItemsPrefix() & Me._queryElement.InnerXml & StringTable.InputSuffix())
                 Catch ex As Exception
                     Me._hasPaging = False
+                    Me._collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
+                    Me._completionEvent.Set()
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), ex.Message)
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), StringTable.GetListItemsPrefix() & Me._rowsRead & StringTable.ItemCountSuffix())
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), StringTable.GetListItemsPrefix() & Me._queryElement.InnerXml & StringTable.InputSuffix())
