@@ -111,9 +111,10 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.EndCount = _currentPage
                     _searchRequest.SearchQuery.CountStart = _pauseTicks
                     _searchRequest.SearchQuery.BuildSearchQuery()
-                    ' When IsCollecting is true, no resend is made.
+                    ' When IsCollecting is true, no resend is made and the run ends.
                     If _context.IsCollecting = True Then
                         Cancel()
+                        _doneEvent.Set()
                     Else
                         RunEnterpriseQuery(_searchRequest.SearchQuery.MainQuery.ToString())
                     End If
@@ -129,6 +130,7 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.BuildSearchQuery()
                     If _context.IsCollecting = True Then
                         Cancel()
+                        _doneEvent.Set()
                     Else
                         RunStandardQuery(_searchRequest.SearchQuery.MainQuery.ToString())
                     End If
@@ -225,6 +227,8 @@ Namespace SharePointSync
                     ElseIf str.Contains(StringTable.ContentClassMarker()) Then
                         _searchRequest.SearchQuery.ContentClassSearch = StringTable.EmptyContentClass()
                         LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), str)
+                        ' No resend is made, so the counter starts over and the response is parsed.
+                        _retryCount = 0
                     ElseIf str.Contains(StringTable.StopMarker()) Then
                         _doneEvent.Set()
                         Exit Sub
@@ -241,6 +245,8 @@ Namespace SharePointSync
                             RemoveHandler _enterpriseQuery.QueryCompleted, New Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryCompletedEventHandler(AddressOf Me.OnEnterpriseQueryCompleted)
                             _currentPage = _currentPage + 100
                             _fetchedCount = _fetchedCount + 1
+                            ' StartQuery reads the page back from the query, so it is written there.
+                            _searchRequest.SearchQuery.EndCount = _currentPage
                             ' Restarts happen while _fetchedCount is 1 to 4. Above 5 the run ends.
                             ' At exactly 5 neither branch runs, and the current response is parsed
                             ' below.

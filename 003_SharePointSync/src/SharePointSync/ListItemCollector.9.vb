@@ -29,10 +29,11 @@ Namespace SharePointSync
                         Threading.Thread.Sleep(10000)
                         RetryStandardSearch()
                     ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeInvalidFAST) Then
-                        ' This branch does not exit. With _retryCount at 0, the response text
-                        ' still goes through the parse below.
+                        ' This branch does not exit. No retry is made, so the counter starts over
+                        ' and the response text still goes through the parse below.
                         _searchRequest.SearchQuery.Status = "ERR"
                         LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, e)
+                        _retryCount = 0
                     ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeServerTooBusy) Then
                         ' A busy server or an incomplete crawl ends the run at once, with no
                         ' parsing and no retry.
@@ -212,7 +213,7 @@ Namespace SharePointSync
                     End If
 
                 Catch ex As Exception
-                    LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_SearchResultsLoadFailed, My.Resources.Title, ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_SearchResultsLoadFailed, ex.Message)
                     ' Set even on an unexpected failure, so the waiting side is not left blocked.
                     _doneEvent.Set()
                 End Try
