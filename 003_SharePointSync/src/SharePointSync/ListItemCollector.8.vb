@@ -64,6 +64,8 @@ Namespace SharePointSync
                     End If
                 Catch ex As Exception
                     LoggerProvider.GetLogger().WriteToLog(StringTable.QueryLogCategory(), StringTable.StartQuerySource(), ex.Message)
+                    ' No query was sent, so no completion event comes; the done event is set here.
+                    _doneEvent.Set()
 
                 End Try
 
@@ -109,9 +111,10 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.EndCount = _currentPage
                     _searchRequest.SearchQuery.CountStart = _pauseTicks
                     _searchRequest.SearchQuery.BuildSearchQuery()
-                    ' When IsCollecting is true, no resend is made.
+                    ' When IsCollecting is true, no resend is made and the run ends.
                     If _context.IsCollecting = True Then
                         Cancel()
+                        _doneEvent.Set()
                     Else
                         RunEnterpriseQuery(_searchRequest.SearchQuery.MainQuery.ToString())
                     End If
@@ -127,6 +130,7 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.BuildSearchQuery()
                     If _context.IsCollecting = True Then
                         Cancel()
+                        _doneEvent.Set()
                     Else
                         RunStandardQuery(_searchRequest.SearchQuery.MainQuery.ToString())
                     End If
@@ -223,6 +227,8 @@ Namespace SharePointSync
                     ElseIf str.Contains(StringTable.ContentClassMarker()) Then
                         _searchRequest.SearchQuery.ContentClassSearch = StringTable.EmptyContentClass()
                         LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), str)
+                        ' No resend is made, so the counter starts over and the response is parsed.
+                        _retryCount = 0
                     ElseIf str.Contains(StringTable.StopMarker()) Then
                         _doneEvent.Set()
                         Exit Sub
@@ -239,6 +245,8 @@ Namespace SharePointSync
                             RemoveHandler _enterpriseQuery.QueryCompleted, New Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryCompletedEventHandler(AddressOf Me.OnEnterpriseQueryCompleted)
                             _currentPage = _currentPage + 100
                             _fetchedCount = _fetchedCount + 1
+                            ' StartQuery reads the page back from the query, so it is written there.
+                            _searchRequest.SearchQuery.EndCount = _currentPage
                             ' Restarts happen while _fetchedCount is 1 to 4. Above 5 the run ends.
                             ' At exactly 5 neither branch runs, and the current response is parsed
                             ' below.
@@ -290,17 +298,16 @@ Namespace SharePointSync
                             LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ElementLoadError(), Ex.Message)
                         End Try
 
-                        ' Declared outside the row loop, so a row missing a field, or with an
-                        ' unparsable date, keeps the previous row's value.
-                        Dim sFileExtension As String = String.Empty
-                        Dim fileUIVersionstring As String = String.Empty
-                        Dim docListItemID As String = String.Empty
-                        Dim created, modified As Date
-                        created = Nothing
-                        modified = Nothing
-
                         If Not (_resultElements Is Nothing) Then
                             For j = 0 To _resultElements.Count - 1
+                                ' Declared in the row loop, so a row missing a field, or with an
+                                ' unparsable date, has it empty and not the previous row's value.
+                                Dim sFileExtension As String = String.Empty
+                                Dim fileUIVersionstring As String = String.Empty
+                                Dim docListItemID As String = String.Empty
+                                Dim created, modified As Date
+                                created = Nothing
+                                modified = Nothing
                                 Try
                                     Dim xe As XmlElement = CType(_resultElements.Item(j), XmlElement)
                                     Dim temp As XmlNode

@@ -29,10 +29,11 @@ Namespace SharePointSync
                         Threading.Thread.Sleep(10000)
                         RetryStandardSearch()
                     ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeInvalidFAST) Then
-                        ' This branch does not exit. With _retryCount at 0, the response text
-                        ' still goes through the parse below.
+                        ' This branch does not exit. No retry is made, so the counter starts over
+                        ' and the response text still goes through the parse below.
                         _searchRequest.SearchQuery.Status = "ERR"
                         LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, e)
+                        _retryCount = 0
                     ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeServerTooBusy) Then
                         ' A busy server or an incomplete crawl ends the run at once, with no
                         ' parsing and no retry.
@@ -88,14 +89,16 @@ Namespace SharePointSync
                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_SearchXMLTagFault, ex.Message)
                         End Try
 
-                        Dim title As String = String.Empty
-                        Dim path As String = String.Empty
-                        Dim author As String = String.Empty
-                        ' MinValue marks a date that was never parsed.
-                        Dim dts As Date = Date.MinValue
-                        Dim dta As Date = Date.MinValue
                         If _resultElements IsNot Nothing Then
                             For row As Integer = 0 To _resultElements.Count - 1
+                                ' Declared in the row loop, so a row missing a value has it empty and
+                                ' not the previous row's.
+                                Dim title As String = String.Empty
+                                Dim path As String = String.Empty
+                                Dim author As String = String.Empty
+                                ' MinValue marks a date that was never parsed.
+                                Dim dts As Date = Date.MinValue
+                                Dim dta As Date = Date.MinValue
                                 Try
 
                                     Dim searchRow As Xml.XmlElement = CType(_resultElements.Item(row), Xml.XmlElement)
@@ -142,8 +145,8 @@ Namespace SharePointSync
                                         End Try
 
                                         Try
-                                            ' On failure dts keeps its earlier value, and the row
-                                            ' is still collected.
+                                            ' On failure dts stays MinValue, and the row is still
+                                            ' collected.
                                             dts = Convert.ToDateTime(tempdate)
                                         Catch ex As Exception
                                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_LastModifiedDateStringDateFailure, tempdate, ex.Message)
@@ -210,7 +213,7 @@ Namespace SharePointSync
                     End If
 
                 Catch ex As Exception
-                    LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_SearchResultsLoadFailed, My.Resources.Title, ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_SearchResultsLoadFailed, ex.Message)
                     ' Set even on an unexpected failure, so the waiting side is not left blocked.
                     _doneEvent.Set()
                 End Try
