@@ -81,6 +81,11 @@ Public Class DocumentJobTests
 
         Dim upload As ListItemInfo = New ListItemInfo("plan.txt", "Shared Documents/plan.txt", notes.Folder, notes.List)
         Assert.True(upload.Upload(New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes("A new plan")), "plan.txt", True))
+        ' A check-in comment of two lines leaves the document's metadata readable.
+        Assert.True(upload.Attributes.CheckOut())
+        Assert.True(upload.CheckIn("Drafted" & vbLf & "by Bob"))
+        Assert.Equal(New Version(2, 0), Resolve(Of ListItemInfo)("Shared Documents/plan.txt").Version)
+        Assert.Equal(2, _client.Authenticator.GetRecordDictionary(_site.SiteUrl, "Shared Documents/plan.txt").Count)
         Assert.Equal("A new plan", ReadAll(Resolve(Of ListItemInfo)("Shared Documents/plan.txt").OpenStream()))
 
         Assert.True(upload.MoveTo("Shared Documents/Archive/plan.txt"))

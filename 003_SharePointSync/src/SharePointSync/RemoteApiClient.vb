@@ -613,6 +613,8 @@ Namespace SharePointSync
             While source <> ""
                 Try
                     position = source.IndexOf(StringTable.AttributeMarker(), 2)
+                    ' A line too short for a name is passed over; with no further marker the list ends.
+                    If position < 6 Then source = If(position < 0, "", source.Substring(position)) : Continue While
                     text = source.Substring(6, position - 6)
                     text = HttpUtility.HtmlDecode(text.Trim())
 
@@ -936,6 +938,8 @@ Namespace SharePointSync
             While outputMessage <> ""
                 Try
                     iResult = outputMessage.IndexOf(StringTable.AttributeMarker(), 2)
+                    ' A line too short for a name is passed over; with no further marker the list ends.
+                    If iResult < 6 Then outputMessage = If(iResult < 0, "", outputMessage.Substring(iResult)) : Continue While
                     ' Each segment is expected to carry 6 characters before the name, and the name
                     ' runs up to the next marker. That marker is searched from index 2 so the one
                     ' at the start of the segment is skipped.
@@ -1024,6 +1028,8 @@ Namespace SharePointSync
 
                 Try
                     iResult = outputMessage.IndexOf(StringTable.AttributeMarker(), 2)
+                    ' A line too short for a name is passed over; with no further marker the list ends.
+                    If iResult < 6 Then outputMessage = If(iResult < 0, "", outputMessage.Substring(iResult)) : Continue While
                     attributeName = outputMessage.Substring(6, iResult - 6)
                     attributeName = HttpUtility.HtmlDecode(attributeName.Trim())
 
@@ -1104,6 +1110,8 @@ Namespace SharePointSync
             While outputMessage <> ""
                 Try
                     iResult = outputMessage.IndexOf(StringTable.AttributeMarker(), 2)
+                    ' A line too short for a name is passed over; with no further marker the list ends.
+                    If iResult < 6 Then outputMessage = If(iResult < 0, "", outputMessage.Substring(iResult)) : Continue While
                     attributeName = outputMessage.Substring(6, iResult - 6)
                     attributeName = HttpUtility.HtmlDecode(attributeName)
 
@@ -1181,7 +1189,7 @@ Namespace SharePointSync
                     Dim attributeType As String = String.Empty
                     Dim attributeValue As String = String.Empty
                     ' The name is read only when the marker was found and the length fits;
-                    ' otherwise this pass adds nothing.
+                    ' otherwise the text is passed over up to that marker, or to its end.
                     If iResult >= 0 And iNewStart >= 0 And iLength >= 0 And iLength <= outputMessage.Length Then
                         attributeName = outputMessage.Substring(6, iLength)
                         attributeName = HttpUtility.HtmlDecode(attributeName)
@@ -1224,6 +1232,8 @@ Namespace SharePointSync
 
                         ' Set replaces any earlier value for the name instead of appending to it.
                         nvcResult.[Set](attributeName.Trim(), attributeValue.Trim())
+                    Else
+                        outputMessage = If(iResult < 0, "", outputMessage.Substring(iResult))
                     End If
                 Catch ex As Exception
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.ResultSetLogSource(), ex.Message)
