@@ -41,6 +41,9 @@ Public Class DocumentJobTests
         Assert.Equal(New String() {"Plan the launch", "Plan launch", "Launch"}, history.ChildNodes.Cast(Of XmlElement)().Select(Function(v) v.GetAttribute("Title")).ToArray())
         ' A document the library does not hold has no versions.
         Assert.Equal(0, New ListItemInfo("missing.txt", "Shared Documents/missing.txt", report.Folder, report.List).FileVersions.Count)
+        ' Each row of the version list holds its own version's fields only: the first draft's comment stays on 1.0.
+        Dim rows As List(Of Hashtable) = _client.Authenticator.GetRecordList(_site.SiteUrl, "Shared Documents/report.txt")
+        Assert.All(rows.Where(Function(r) "first draft".Equals(r("vti_sourcecontrolcheckincomment"))), Sub(r) Assert.Equal("V1.0", r("vti_sourcecontrolversion")))
     End Sub
 
     ''' <summary>Job 5: the attachments of a task are listed and one is deleted; deleting it twice is refused.</summary>

@@ -2214,9 +2214,11 @@ Namespace SharePointSync
 
                 linearResult = linearResult.Substring(idx)
                 oItem = New Hashtable()
-                ' The text passed on runs to the end of the reply, not just to the end of this
-                ' row.
-                ParseRecordFields(linearResult, oItem)
+                ' Only the text up to the row's first ElementEnd is parsed, with RowClose appended
+                ' to end it, so the row does not take fields from the rows after it.
+                idx = linearResult.IndexOf(StringTable.ElementEnd())
+                If idx = -1 Then Exit While
+                ParseRecordFields(linearResult.Substring(0, idx) + StringTable.RowClose(), oItem)
 
                 FieldsAndValues.Add(oItem)
             End While
