@@ -1645,8 +1645,8 @@ Namespace SharePointSync
                 Dim sResponse As New StringBuilder()
                 ' The reply is read one byte at a time so that reading stops exactly at the end of
                 ' the XML header. Everything left in responseStream afterwards is the raw file
-                ' body. Each byte becomes one character, so the header is read as single-byte text
-                ' and is not decoded as UTF-8.
+                ' body. Each byte becomes one character here; the header is then decoded as the
+                ' UTF-8 text it is.
                 Dim oByte As Integer = responseStream.ReadByte()
                 While oByte >= 0
                     sResponse.Append(Convert.ToChar(oByte))
@@ -1663,15 +1663,15 @@ Namespace SharePointSync
                             ' One byte past the closing tag is also consumed and kept in the
                             ' header before the body is copied.
                             oByte = responseStream.ReadByte()
-                            sResponse.Append(Convert.ToChar(oByte))
+                            If oByte >= 0 Then sResponse.Append(Convert.ToChar(oByte))
                             Exit While
                         End If
                     End If
                     oByte = responseStream.ReadByte()
                 End While
-                sResponse.Append(Convert.ToChar(oByte))
+                If oByte >= 0 Then sResponse.Append(Convert.ToChar(oByte))
 
-                header = sResponse.ToString()
+                header = Encoding.UTF8.GetString(Encoding.GetEncoding(28591).GetBytes(sResponse.ToString()))
 
                 If fileStream IsNot Nothing Then
 
@@ -1801,15 +1801,15 @@ Namespace SharePointSync
 
                         If endpart = StringTable.ResponseHeaderEnd() Then
                             oByte = responseStream.ReadByte()
-                            sResponse.Append(Convert.ToChar(oByte))
+                            If oByte >= 0 Then sResponse.Append(Convert.ToChar(oByte))
                             Exit While
                         End If
                     End If
                     oByte = responseStream.ReadByte()
                 End While
-                sResponse.Append(Convert.ToChar(oByte))
+                If oByte >= 0 Then sResponse.Append(Convert.ToChar(oByte))
 
-                header = sResponse.ToString()
+                header = Encoding.UTF8.GetString(Encoding.GetEncoding(28591).GetBytes(sResponse.ToString()))
 
                 If writer IsNot Nothing Then
 
