@@ -41,6 +41,9 @@ Public Class DocumentJobTests
         Assert.Equal(New String() {"Plan the launch", "Plan launch", "Launch"}, history.ChildNodes.Cast(Of XmlElement)().Select(Function(v) v.GetAttribute("Title")).ToArray())
         ' A document the library does not hold has no versions.
         Assert.Equal(0, New ListItemInfo("missing.txt", "Shared Documents/missing.txt", report.Folder, report.List).FileVersions.Count)
+        ' Each row of the version list holds its own version's fields only: the first draft's comment stays on 1.0.
+        Dim rows As List(Of Hashtable) = _client.Authenticator.GetRecordList(_site.SiteUrl, "Shared Documents/report.txt")
+        Assert.All(rows.Where(Function(r) "first draft".Equals(r("vti_sourcecontrolcheckincomment"))), Sub(r) Assert.Equal("V1.0", r("vti_sourcecontrolversion")))
     End Sub
 
     ''' <summary>Job 5: the attachments of a task are listed and one is deleted; deleting it twice is refused.</summary>
@@ -81,6 +84,11 @@ Public Class DocumentJobTests
 
         Dim upload As ListItemInfo = New ListItemInfo("plan.txt", "Shared Documents/plan.txt", notes.Folder, notes.List)
         Assert.True(upload.Upload(New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes("A new plan")), "plan.txt", True))
+        ' A check-in comment of two lines leaves the document's metadata readable.
+        Assert.True(upload.Attributes.CheckOut())
+        Assert.True(upload.CheckIn("Drafted" & vbLf & "by Bob"))
+        Assert.Equal(New Version(2, 0), Resolve(Of ListItemInfo)("Shared Documents/plan.txt").Version)
+        Assert.Equal(2, _client.Authenticator.GetRecordDictionary(_site.SiteUrl, "Shared Documents/plan.txt").Count)
         Assert.Equal("A new plan", ReadAll(Resolve(Of ListItemInfo)("Shared Documents/plan.txt").OpenStream()))
 
         Assert.True(upload.MoveTo("Shared Documents/Archive/plan.txt"))
