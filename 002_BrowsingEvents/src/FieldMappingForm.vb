@@ -3,27 +3,26 @@ Imports Pelvera.Office.Resources
 
 Public Class FieldMappingForm
 
-    Private foo As SearchSettings
+    Private searchSettings As SearchSettings
 
 #Region " Private Control Variables. "
 
-    Dim existingVariables As New List(Of String)
-    Dim entries As New List(Of ScopeEntry)
+    Dim existingFieldNames As New List(Of String)
 
 #End Region
 
-    Sub New(ByVal p1 As SearchSettings)
+    Sub New(ByVal settings As SearchSettings)
 
         ' This method is required by the Windows Form Designer.
         Me.InitializeComponent()
 
-        foo = p1
+        searchSettings = settings
     End Sub
 
     Public Function IsFieldNameDuplicate() As Boolean
         Try
-            If existingVariables.Count > 0 Then
-                For Each item As String In existingVariables
+            If existingFieldNames.Count > 0 Then
+                For Each item As String In existingFieldNames
                     If String.Compare(item, FieldNameTextBox.Text.Trim, StringComparison.InvariantCultureIgnoreCase) = 0 Then
                         Return True
                     End If
@@ -102,7 +101,6 @@ Public Class FieldMappingForm
     Private Sub AddButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddButton.Click
 
         Dim exist As Boolean = False
-        Dim existingEntryNotFoundText As String = StringTable.Text631()
 
         Try
             Dim fieldName As String = FieldNameTextBox.Text.Trim
@@ -127,7 +125,7 @@ Public Class FieldMappingForm
                     FieldNameTextBox.Text = ""
                 Else
                     FieldNameTextBox.Text = ""
-                    MessageBox.Show(existingEntryNotFoundText, ResourceManager.GetInstance.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(StringTable.Text631(), ResourceManager.GetInstance.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
             Else
                 MessageBox.Show(StringTable.Text632(), ResourceManager.GetInstance.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -160,12 +158,12 @@ Public Class FieldMappingForm
 
         Try
 
-            For Each oitem As ScopeEntry In foo.ScopeEntries
+            For Each entry As ScopeEntry In searchSettings.ScopeEntries
 
                 ' Entries with an empty label never reach the grid, so OK drops them from the
                 ' settings.
-                If Not String.IsNullOrEmpty(oitem.Label) Then
-                    MappingGrid.Rows.Add(oitem.Label, oitem.Value)
+                If Not String.IsNullOrEmpty(entry.Label) Then
+                    MappingGrid.Rows.Add(entry.Label, entry.Value)
                 End If
             Next
 
@@ -184,12 +182,11 @@ Public Class FieldMappingForm
         Dim i As Integer
         Try
             i = 0
-            entries = foo.ScopeEntries
             ' The list is refilled from the grid rows in their order. If an exception occurs
             ' partway, only the rows added before it remain, and the dialog still closes with OK.
-            entries.Clear()
+            searchSettings.ScopeEntries.Clear()
             For i = 0 To MappingGrid.Rows.Count - 1
-                entries.Add(New ScopeEntry(CStr(MappingGrid.Rows(i).Cells(0).Value), CStr(MappingGrid.Rows(i).Cells(1).Value)))
+                searchSettings.ScopeEntries.Add(New ScopeEntry(CStr(MappingGrid.Rows(i).Cells(0).Value), CStr(MappingGrid.Rows(i).Cells(1).Value)))
 
             Next
         Catch exp As Exception
@@ -212,7 +209,7 @@ Public Class FieldMappingForm
 
     Public WriteOnly Property FieldNames() As List(Of String)
         Set(ByVal value As List(Of String))
-            Me.existingVariables = value
+            Me.existingFieldNames = value
         End Set
     End Property
 
