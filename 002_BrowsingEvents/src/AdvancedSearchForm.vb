@@ -64,25 +64,21 @@ Public Class AdvancedSearchForm
         LoadRules(searchCriteria)
         Try
             'Populate the data to the control from the search settings
-            If Not String.IsNullOrEmpty(searchCriteria.ResultSourceName) Then
-                ' The pairs here do not follow the control names. ResultSourceName fills
-                ' AllKeywordsTextBox, ScopeUrl fills AnyKeywordsTextBox, SortOrder fills
-                ' ExactPhraseTextBox, SiteUrl fills NoneWordsTextBox and QueryText fills
-                ' ScopeTextBox. SaveControls writes them back the same way, so both must change
-                ' together.
-                AllKeywordsTextBox.Text = searchCriteria.ResultSourceName
+            If Not String.IsNullOrEmpty(searchCriteria.AllWords) Then
+                ' Each field fills the box of its name; SaveControls writes them back.
+                AllKeywordsTextBox.Text = searchCriteria.AllWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.ScopeUrl) Then
-                AnyKeywordsTextBox.Text = searchCriteria.ScopeUrl
+            If Not String.IsNullOrEmpty(searchCriteria.AnyWords) Then
+                AnyKeywordsTextBox.Text = searchCriteria.AnyWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.SortOrder) Then
-                ExactPhraseTextBox.Text = searchCriteria.SortOrder
+            If Not String.IsNullOrEmpty(searchCriteria.ExactPhrase) Then
+                ExactPhraseTextBox.Text = searchCriteria.ExactPhrase
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.SiteUrl) Then
-                NoneWordsTextBox.Text = searchCriteria.SiteUrl
+            If Not String.IsNullOrEmpty(searchCriteria.NoneWords) Then
+                NoneWordsTextBox.Text = searchCriteria.NoneWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.QueryText) Then
-                ScopeTextBox.Text = searchCriteria.QueryText
+            If Not String.IsNullOrEmpty(searchCriteria.ScopeName) Then
+                ScopeTextBox.Text = searchCriteria.ScopeName
             End If
 
             'Show the result type
@@ -653,8 +649,8 @@ Public Class AdvancedSearchForm
         LoadManagedProperties()
         Dim query As New StringBuilder
         Try
-            If (Not String.IsNullOrEmpty(settings.ResultSourceName)) Then
-                Dim words As String = settings.ResultSourceName
+            If (Not String.IsNullOrEmpty(settings.AllWords)) Then
+                Dim words As String = settings.AllWords
                 ' With several words, each word but the last is wrapped in Text487 and Text488,
                 ' and the last in Text489 and Text490. For "a b c" the loop wraps a and b, then c
                 ' is closed off. Split keeps empty entries, so two spaces in a row give an empty
@@ -669,19 +665,19 @@ Public Class AdvancedSearchForm
                     query.Append(StringTable.Text487() & (words) & StringTable.Text491())
                 End If
             End If
-            If (Not String.IsNullOrEmpty(settings.SortOrder)) Then
+            If (Not String.IsNullOrEmpty(settings.ExactPhrase)) Then
                 ' The joiner is added only after earlier content, so the query never starts with
                 ' it.
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text493() & StringUtils.EscapeQuery(StringUtils.Quote(settings.SortOrder)) & StringTable.Text494())
+                query.Append(StringTable.Text493() & StringUtils.EscapeQuery(StringUtils.Quote(settings.ExactPhrase)) & StringTable.Text494())
             End If
-            If (Not String.IsNullOrEmpty(settings.ScopeUrl)) Then
+            If (Not String.IsNullOrEmpty(settings.AnyWords)) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text495() & StringUtils.EscapeQuery(settings.ScopeUrl) & StringTable.Text494())
+                query.Append(StringTable.Text495() & StringUtils.EscapeQuery(settings.AnyWords) & StringTable.Text494())
             End If
-            If (Not String.IsNullOrEmpty(settings.SiteUrl)) Then
+            If (Not String.IsNullOrEmpty(settings.NoneWords)) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text496() & StringUtils.EscapeQuery(settings.SiteUrl) & StringTable.Text497())
+                query.Append(StringTable.Text496() & StringUtils.EscapeQuery(settings.NoneWords) & StringTable.Text497())
             End If
             ' Rule fragments are appended even when BuildRuleQuery reports an error.
             ' OkButton_Click then rejects the result through errorMessage.
@@ -690,9 +686,9 @@ Public Class AdvancedSearchForm
                 Dim ruleQuery As String = BuildRuleQuery(settings)
                 query.Append(ruleQuery)
             End If
-            ' AndAlso skips the schema check when QueryText is empty, so no error is raised then.
+            ' AndAlso skips the schema check when ScopeName is empty, so no error is raised then.
             ' Otherwise IsValidManagedProperty sets errorMessage when no property matches.
-            If Not String.IsNullOrEmpty(settings.QueryText) AndAlso IsValidManagedProperty() Then
+            If Not String.IsNullOrEmpty(settings.ScopeName) AndAlso IsValidManagedProperty() Then
                 query.Append(StringTable.Text498() & StringUtils.Quote(StringTable.Text499()) & StringTable.Text500() & StringUtils.EscapeQuery(managedPropertyName) & StringTable.Text494())
             End If
 
@@ -798,7 +794,7 @@ Public Class AdvancedSearchForm
         Try
             For Each propertyItem As ManagedProperty In managedProperties
                 ' The match ignores case, and the schema's own spelling is kept for the query.
-                If (String.Compare(propertyItem.GetName(), searchCriteria.QueryText, StringComparison.InvariantCultureIgnoreCase) = 0) Then
+                If (String.Compare(propertyItem.GetName(), searchCriteria.ScopeName, StringComparison.InvariantCultureIgnoreCase) = 0) Then
                     isValid = True
                     managedPropertyName = propertyItem.GetName()
                     Exit For
@@ -806,7 +802,7 @@ Public Class AdvancedSearchForm
             Next
             If (Not isValid) Then
                 ' The message shows the box text as typed, while the match used the trimmed
-                ' QueryText.
+                ' ScopeName.
                 errorMessage = StringTable.Text470() & (ScopeTextBox.Text) & StringTable.Text471()
             End If
 
@@ -834,11 +830,11 @@ Public Class AdvancedSearchForm
         Next
 
         ' Mirrors the mapping in LoadControls, with values trimmed here.
-        searchCriteria.QueryText = ScopeTextBox.Text.Trim
-        searchCriteria.ResultSourceName = AllKeywordsTextBox.Text.Trim
-        searchCriteria.ScopeUrl = AnyKeywordsTextBox.Text.Trim
-        searchCriteria.SiteUrl = NoneWordsTextBox.Text.Trim
-        searchCriteria.SortOrder = ExactPhraseTextBox.Text.Trim
+        searchCriteria.ScopeName = ScopeTextBox.Text.Trim
+        searchCriteria.AllWords = AllKeywordsTextBox.Text.Trim
+        searchCriteria.AnyWords = AnyKeywordsTextBox.Text.Trim
+        searchCriteria.NoneWords = NoneWordsTextBox.Text.Trim
+        searchCriteria.ExactPhrase = ExactPhraseTextBox.Text.Trim
         searchCriteria.Flags = GetResultType()
         ' ShowResults stores the And option, and LoadControls reads it back the same way.
         searchCriteria.ShowResults = AndFilterOption.Checked

@@ -4,11 +4,11 @@
 ''' </summary>
 Public Class SearchSettings
 
-    Public QueryText As String
-    Public ScopeUrl As String
-    Public SiteUrl As String
-    Public ResultSourceName As String
-    Public SortOrder As String
+    Public ScopeName As String
+    Public AnyWords As String
+    Public NoneWords As String
+    Public AllWords As String
+    Public ExactPhrase As String
     Public ScopeEntries As New List(Of ScopeEntry)
     Public ResultGroups As New List(Of ResultGroup)
     Public PropertyItems As New List(Of PropertyItem)
