@@ -87,10 +87,10 @@ Public Class AdvancedSearchForm
             'Disable the add button
             AddPropertyButton.Enabled = False
             'Show the selected Filter operator
-            AndFilterOption.Checked = searchCriteria.ShowResults
+            AndFilterOption.Checked = searchCriteria.MatchAllRules
             ' Setting either option raises FilterOption_CheckedChanged, which rewrites the joining
-            ' word of every rule after the first to match ShowResults.
-            OrFilterOption.Checked = Not searchCriteria.ShowResults
+            ' word of every rule after the first to match MatchAllRules.
+            OrFilterOption.Checked = Not searchCriteria.MatchAllRules
         Catch ex As Exception
             AppLogHost.AppLogger.GetInstance().WriteToLog(StringTable.Text474(), StringTable.Text467(), ex.Message)
         End Try
@@ -836,8 +836,8 @@ Public Class AdvancedSearchForm
         searchCriteria.NoneWords = NoneWordsTextBox.Text.Trim
         searchCriteria.ExactPhrase = ExactPhraseTextBox.Text.Trim
         searchCriteria.Flags = GetResultType()
-        ' ShowResults stores the And option, and LoadControls reads it back the same way.
-        searchCriteria.ShowResults = AndFilterOption.Checked
+        ' MatchAllRules stores the And option, and LoadControls reads it back the same way.
+        searchCriteria.MatchAllRules = AndFilterOption.Checked
     End Sub
     ''' <summary>
     ''' Setting this after construction does not refill the controls, because LoadControls runs only

@@ -17,7 +17,7 @@ Public Class SearchSettings
     ''' requested.
     ''' </summary>
     Public Flags As ResultType = ResultType.RelevantResults Or ResultType.HighConfidenceResults Or ResultType.SpecialTermResults
-    Public ShowResults As Boolean = True
+    Public MatchAllRules As Boolean = True
     Public Scope As SearchScope = SearchScope.CurrentSiteAndItsSubsite
     Public ResultsMode As ResultsMode = ResultsMode.ItemsMatchingAllKeywords
     Public IncludeStemming As Boolean = False

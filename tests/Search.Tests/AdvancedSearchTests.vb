@@ -79,7 +79,7 @@ Public Class AdvancedSearchTests
             form.RemoveButton.PerformClick()
             form.OkButton.PerformClick()
             Assert.Equal(" size < 5000 ", form.ResultFilter)
-            Assert.False(form.Criteria.ShowResults)
+            Assert.False(form.Criteria.MatchAllRules)
         End Using
     End Sub
 
