@@ -205,7 +205,7 @@ Public Class AdvancedSearchForm
             If filterGroup.Rule IsNot Nothing Then
                 ' The argument order matches the RuleDetails constructor, and SaveControls
                 ' reverses it when it builds a SearchRule.
-                item.Details = New RuleDetails(filterGroup.Rule.Name, filterGroup.Rule.Value, filterGroup.Rule.[Operator], filterGroup.Rule.Pattern, filterGroup.Rule.Scope, filterGroup.Rule.Label)
+                item.Details = New RuleDetails(filterGroup.Rule.Name, filterGroup.Rule.Value, filterGroup.Rule.[Operator], filterGroup.Rule.Pattern, filterGroup.Rule.Category, filterGroup.Rule.Label)
             End If
             RulesList.Items.Add(item)
             ruleCount += 1
@@ -717,9 +717,9 @@ Public Class AdvancedSearchForm
                         ' Names match ignoring case, and the first matching definition decides.
                         If (String.Compare(filterGroup.Rule.Name, definition.GetName(), StringComparison.InvariantCultureIgnoreCase) = 0) Then
                             isFound = True
-                            ' Rule.Scope holds the property's category, which IsValidType compares
+                            ' IsValidType compares the property's category (Rule.Category)
                             ' against the schema type.
-                            If IsValidType(filterGroup.Rule.Scope, definition.GetPropertyType().ToString()) Then
+                            If IsValidType(filterGroup.Rule.Category, definition.GetPropertyType().ToString()) Then
                                 ruleQuery.Append(filterGroup.Title & StringTable.Text313())
                             Else
                                 ' A failing rule is left out of the query. errorMessage keeps only
@@ -823,7 +823,7 @@ Public Class AdvancedSearchForm
             ' Only rules with details get a SearchRule, and only those are checked in
             ' BuildRuleQuery.
             If Not item.Details Is Nothing Then
-                filterGroup.Rule = New SearchRule(item.Details.PropertyName, item.Details.PropertyKey, item.Details.OperatorName, item.Details.ValueText, item.Details.ScopeName, item.Details.ExtraText)
+                filterGroup.Rule = New SearchRule(item.Details.PropertyName, item.Details.PropertyKey, item.Details.OperatorName, item.Details.ValueText, item.Details.Category, item.Details.LogicalOperator)
             End If
 
             searchCriteria.ResultGroups.Add(filterGroup)
@@ -929,16 +929,16 @@ Public Class AdvancedSearchForm
         Public PropertyKey As String
         Public OperatorName As String
         Public ValueText As String
-        Public ScopeName As String
-        Public ExtraText As String
+        Public Category As String
+        Public LogicalOperator As String
 
-        Public Sub New(ByVal nameText As String, ByVal keyText As String, ByVal operatorText As String, ByVal valueData As String, ByVal scopeText As String, ByVal extra As String)
+        Public Sub New(ByVal nameText As String, ByVal keyText As String, ByVal operatorText As String, ByVal valueData As String, ByVal categoryText As String, ByVal logicalOperatorText As String)
             PropertyName = nameText
             PropertyKey = keyText
             OperatorName = operatorText
             ValueText = valueData
-            ScopeName = scopeText
-            ExtraText = extra
+            Category = categoryText
+            LogicalOperator = logicalOperatorText
         End Sub
     End Class
 

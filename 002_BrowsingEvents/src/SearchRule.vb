@@ -7,12 +7,12 @@ Public Class SearchRule
     ''' </summary>
     Public [Operator] As String
     Public Pattern As String
-    Public Scope As String
+    Public Category As String
     Public Label As String
 
 
     ''' <summary>
-    ''' All fields start empty, not Nothing; Scope here is a string, not SearchScope.
+    ''' All fields start empty, not Nothing.
     ''' </summary>
     Public Sub New()
         Name = ""
@@ -20,16 +20,16 @@ Public Class SearchRule
         [Operator] = ""
         Pattern = ""
         Label = ""
-        Scope = ""
+        Category = ""
     End Sub
 
 
-    Public Sub New(ByVal ruleName As String, ByVal ruleValue As String, ByVal ruleOperator As String, ByVal rulePattern As String, ByVal ruleScope As String, ByVal ruleLabel As String)
+    Public Sub New(ByVal ruleName As String, ByVal ruleValue As String, ByVal ruleOperator As String, ByVal rulePattern As String, ByVal ruleCategory As String, ByVal ruleLabel As String)
         Name = ruleName
         Value = ruleValue
         [Operator] = ruleOperator
         Pattern = rulePattern
-        Scope = ruleScope
+        Category = ruleCategory
         Label = ruleLabel
     End Sub
 End Class
