@@ -191,7 +191,6 @@ Public Class AdvancedSearchForm
     ''' </summary>
     ''' <param name="settings"></param>
     Private Sub LoadRules(ByVal settings As SearchSettings)
-        Dim ruleCount As Integer = 0
         RulesList.Items.Clear()
         ' The remove buttons stay disabled when the settings have no groups, and each added group
         ' turns them on.
@@ -208,7 +207,6 @@ Public Class AdvancedSearchForm
                 item.Details = New RuleDetails(filterGroup.Rule.Name, filterGroup.Rule.Value, filterGroup.Rule.[Operator], filterGroup.Rule.Pattern, filterGroup.Rule.Category, filterGroup.Rule.Label)
             End If
             RulesList.Items.Add(item)
-            ruleCount += 1
             EnableRemoveButtons(True)
         Next
     End Sub
@@ -366,7 +364,6 @@ Public Class AdvancedSearchForm
         StartProcess(Nothing, StringTable.Text545())
         If String.IsNullOrEmpty(errorMessage) Then
             resultFilterText = builtQuery
-            searchCriteria = searchCriteria
             DialogResult = DialogResult.OK
         Else
             MessageBox.Show(errorMessage, StringTable.Text472(), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -378,9 +375,8 @@ Public Class AdvancedSearchForm
 
     Private Sub processStatusUpdater_ExecuteProcess(ByVal sender As Object, ByVal e As ProgressEventArgs) Handles processStatusUpdater.ExecuteProcess
         processStatusUpdater.SetBusy(True)
-        Dim processName As String = e.GetProcessName()
         ' Only the build process is handled here. Any other name leaves builtQuery unchanged.
-        If processName = StringTable.Text545() Then
+        If e.GetProcessName() = StringTable.Text545() Then
             processStatusUpdater.UpdateStatus(StringTable.Text546(), 0)
             builtQuery = BuildQuery(searchCriteria)
         End If
@@ -683,8 +679,7 @@ Public Class AdvancedSearchForm
             ' OkButton_Click then rejects the result through errorMessage.
             If (settings.ResultGroups.Count > 0) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                Dim ruleQuery As String = BuildRuleQuery(settings)
-                query.Append(ruleQuery)
+                query.Append(BuildRuleQuery(settings))
             End If
             ' AndAlso skips the schema check when ScopeName is empty, so no error is raised then.
             ' Otherwise IsValidManagedProperty sets errorMessage when no property matches.
