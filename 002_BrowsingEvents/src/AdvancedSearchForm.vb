@@ -198,8 +198,8 @@ Public Class AdvancedSearchForm
             EnableRemoveButtons(False)
         End If
         For Each filterGroup As ResultGroup In searchCriteria.ResultGroups
-            ' A group's Id becomes the shown caption (DisplayKey) and its Title the query fragment
-            ' (DisplayText). SaveControls writes them back in that order.
+            ' A group's Id becomes the shown caption (Caption) and its Title the query fragment
+            ' (Query). SaveControls writes them back in that order.
             Dim item As New RuleItem(filterGroup.Id, filterGroup.Title)
             If filterGroup.Rule IsNot Nothing Then
                 ' The argument order matches the RuleDetails constructor, and SaveControls
@@ -340,15 +340,15 @@ Public Class AdvancedSearchForm
         ' Starts at 1 because the first rule never carries a joining word.
         For index As Integer = 1 To RulesList.Items.Count - 1
             Dim item As RuleItem = CType(RulesList.Items(index), RuleItem)
-            Dim trimmedText As String = item.DisplayText.TrimStart()
+            Dim trimmedText As String = item.Query.TrimStart()
             ' The prefix test ignores case and leading spaces, but Replace is case-sensitive and
             ' changes every match in the text, not only the prefix.
             If trimmedText.StartsWith(StringTable.Text547(), StringComparison.InvariantCultureIgnoreCase) Then
-                item.DisplayText = item.DisplayText.Replace(StringTable.Text547(), logicalOperator)
-                item.DisplayKey = item.DisplayKey.Replace(StringTable.Text547(), logicalOperator)
+                item.Query = item.Query.Replace(StringTable.Text547(), logicalOperator)
+                item.Caption = item.Caption.Replace(StringTable.Text547(), logicalOperator)
             ElseIf trimmedText.StartsWith(StringTable.Text548(), StringComparison.InvariantCultureIgnoreCase) Then
-                item.DisplayText = item.DisplayText.Replace(StringTable.Text548(), logicalOperator)
-                item.DisplayKey = item.DisplayKey.Replace(StringTable.Text548(), logicalOperator)
+                item.Query = item.Query.Replace(StringTable.Text548(), logicalOperator)
+                item.Caption = item.Caption.Replace(StringTable.Text548(), logicalOperator)
             End If
             ' Removing and reinserting makes the ListBox redraw the item, since changing its
             ' fields alone does not refresh the shown text.
@@ -527,8 +527,7 @@ Public Class AdvancedSearchForm
                 ruleCaption = logicalOperator & StringTable.Text311() & selectedOption.ToString() & StringTable.Text312() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
                 ruleQuery = logicalOperator & StringTable.Text313() & selectedOption.Value & StringTable.Text313() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
             End If
-            ' The caption becomes DisplayKey and is what the list shows. The query becomes
-            ' DisplayText.
+            ' The list shows the item's Caption and keeps its Query beside it.
             item = New RuleItem(ruleCaption, ruleQuery)
             item.Details = details
             RulesList.Items.Add(item)
@@ -609,12 +608,12 @@ Public Class AdvancedSearchForm
             ' the start of both.
             If RulesList.Items.Count > 0 Then
                 Dim firstItem As RuleItem = CType(RulesList.Items(0), RuleItem)
-                If firstItem.DisplayText.StartsWith(StringTable.Text502()) Then
-                    firstItem.DisplayText = firstItem.DisplayText.Substring(4)
-                    firstItem.DisplayKey = firstItem.DisplayKey.Substring(4)
-                ElseIf firstItem.DisplayText.StartsWith(StringTable.Text503()) Then
-                    firstItem.DisplayText = firstItem.DisplayText.Substring(4)
-                    firstItem.DisplayKey = firstItem.DisplayKey.Substring(4)
+                If firstItem.Query.StartsWith(StringTable.Text502()) Then
+                    firstItem.Query = firstItem.Query.Substring(4)
+                    firstItem.Caption = firstItem.Caption.Substring(4)
+                ElseIf firstItem.Query.StartsWith(StringTable.Text503()) Then
+                    firstItem.Query = firstItem.Query.Substring(4)
+                    firstItem.Caption = firstItem.Caption.Substring(4)
                 End If
                 ' Reassigning the item makes the ListBox redraw its new text.
                 RulesList.Items(0) = firstItem
@@ -814,7 +813,7 @@ Public Class AdvancedSearchForm
         ' Groups are rebuilt in list order, so the first group is the one without a joining word.
         searchCriteria.ResultGroups.Clear()
         For Each item As RuleItem In RulesList.Items
-            Dim filterGroup As New ResultGroup(item.DisplayKey, item.DisplayText)
+            Dim filterGroup As New ResultGroup(item.Caption, item.Query)
             ' Only rules with details get a SearchRule, and only those are checked in
             ' BuildRuleQuery.
             If Not item.Details Is Nothing Then
@@ -881,12 +880,12 @@ Public Class AdvancedSearchForm
     End Class
 
     ''' <summary>
-    ''' ToString returns DisplayKey, so the list shows the caption while DisplayText holds the query
+    ''' ToString returns Caption, so the list shows the caption while Query holds the query
     ''' fragment.
     ''' </summary>
     Private Class RuleItem
-        Public DisplayKey As String
-        Public DisplayText As String
+        Public Caption As String
+        Public Query As String
         Public PropertyName As String
         Public OperatorName As String
         Public FilterType As String
@@ -894,24 +893,24 @@ Public Class AdvancedSearchForm
         Public ExtraText As String
         Public Details As RuleDetails = Nothing
 
-        Public Sub New(ByVal key As String, ByVal text As String)
-            DisplayKey = key
-            DisplayText = text
+        Public Sub New(ByVal captionText As String, ByVal queryText As String)
+            Caption = captionText
+            Query = queryText
         End Sub
 
-        Public Sub New(ByVal key As String, ByVal text As String, ByVal propertyText As String, ByVal operatorText As String, ByVal extra As String, ByVal typeText As String, ByVal scopeText As String)
-            DisplayKey = key
-            DisplayText = text
+        Public Sub New(ByVal captionText As String, ByVal queryText As String, ByVal propertyText As String, ByVal operatorText As String, ByVal extra As String, ByVal typeText As String, ByVal scopeText As String)
+            Caption = captionText
+            Query = queryText
             PropertyName = propertyText
             OperatorName = operatorText
             FilterType = typeText
             ScopeName = scopeText
             ExtraText = extra
-            Details = New RuleDetails(key, text, propertyText, operatorText, typeText, ScopeName)
+            Details = New RuleDetails(captionText, queryText, propertyText, operatorText, typeText, ScopeName)
         End Sub
 
         Public Overrides Function ToString() As String
-            Return DisplayKey
+            Return Caption
         End Function
     End Class
 
