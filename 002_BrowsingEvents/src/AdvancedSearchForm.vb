@@ -198,9 +198,8 @@ Public Class AdvancedSearchForm
             EnableRemoveButtons(False)
         End If
         For Each filterGroup As ResultGroup In searchCriteria.ResultGroups
-            ' A group's Id becomes the shown caption (Caption) and its Title the query fragment
-            ' (Query). SaveControls writes them back in that order.
-            Dim item As New RuleItem(filterGroup.Id, filterGroup.Title)
+            ' A group's Caption and Query become the item's; SaveControls writes them back.
+            Dim item As New RuleItem(filterGroup.Caption, filterGroup.Query)
             If filterGroup.Rule IsNot Nothing Then
                 ' The argument order matches the RuleDetails constructor, and SaveControls
                 ' reverses it when it builds a SearchRule.
@@ -714,7 +713,7 @@ Public Class AdvancedSearchForm
                             ' IsValidType compares the property's category (Rule.Category)
                             ' against the schema type.
                             If IsValidType(filterGroup.Rule.Category, definition.GetPropertyType().ToString()) Then
-                                ruleQuery.Append(filterGroup.Title & StringTable.Text313())
+                                ruleQuery.Append(filterGroup.Query & StringTable.Text313())
                             Else
                                 ' A failing rule is left out of the query. errorMessage keeps only
                                 ' the last failure.
@@ -728,7 +727,7 @@ Public Class AdvancedSearchForm
                         errorMessage = StringTable.Text484() & (filterGroup.Rule.Name) & StringTable.Text485()
                     End If
                 Else
-                    ruleQuery.Append(filterGroup.Title & StringTable.Text313())
+                    ruleQuery.Append(filterGroup.Query & StringTable.Text313())
                 End If
             Next
         Catch ex As Exception

@@ -1,7 +1,7 @@
 Public Class ResultGroup
 
-    Public Id As String
-    Public Title As String
+    Public Caption As String
+    Public Query As String
     Public Rule As SearchRule
 
 
@@ -9,13 +9,13 @@ Public Class ResultGroup
     ''' Rule stays Nothing in both constructors and must be assigned separately.
     ''' </summary>
     Public Sub New()
-        Id = ""
-        Title = ""
+        Caption = ""
+        Query = ""
     End Sub
 
 
-    Public Sub New(ByVal groupId As String, ByVal groupTitle As String)
-        Id = groupId
-        Title = groupTitle
+    Public Sub New(ByVal groupCaption As String, ByVal groupQuery As String)
+        Caption = groupCaption
+        Query = groupQuery
     End Sub
 End Class
