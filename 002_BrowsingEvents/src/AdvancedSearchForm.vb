@@ -64,25 +64,21 @@ Public Class AdvancedSearchForm
         LoadRules(searchCriteria)
         Try
             'Populate the data to the control from the search settings
-            If Not String.IsNullOrEmpty(searchCriteria.ResultSourceName) Then
-                ' The pairs here do not follow the control names. ResultSourceName fills
-                ' AllKeywordsTextBox, ScopeUrl fills AnyKeywordsTextBox, SortOrder fills
-                ' ExactPhraseTextBox, SiteUrl fills NoneWordsTextBox and QueryText fills
-                ' ScopeTextBox. SaveControls writes them back the same way, so both must change
-                ' together.
-                AllKeywordsTextBox.Text = searchCriteria.ResultSourceName
+            If Not String.IsNullOrEmpty(searchCriteria.AllWords) Then
+                ' Each field fills the box of its name; SaveControls writes them back.
+                AllKeywordsTextBox.Text = searchCriteria.AllWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.ScopeUrl) Then
-                AnyKeywordsTextBox.Text = searchCriteria.ScopeUrl
+            If Not String.IsNullOrEmpty(searchCriteria.AnyWords) Then
+                AnyKeywordsTextBox.Text = searchCriteria.AnyWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.SortOrder) Then
-                ExactPhraseTextBox.Text = searchCriteria.SortOrder
+            If Not String.IsNullOrEmpty(searchCriteria.ExactPhrase) Then
+                ExactPhraseTextBox.Text = searchCriteria.ExactPhrase
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.SiteUrl) Then
-                NoneWordsTextBox.Text = searchCriteria.SiteUrl
+            If Not String.IsNullOrEmpty(searchCriteria.NoneWords) Then
+                NoneWordsTextBox.Text = searchCriteria.NoneWords
             End If
-            If Not String.IsNullOrEmpty(searchCriteria.QueryText) Then
-                ScopeTextBox.Text = searchCriteria.QueryText
+            If Not String.IsNullOrEmpty(searchCriteria.ScopeName) Then
+                ScopeTextBox.Text = searchCriteria.ScopeName
             End If
 
             'Show the result type
@@ -91,10 +87,10 @@ Public Class AdvancedSearchForm
             'Disable the add button
             AddPropertyButton.Enabled = False
             'Show the selected Filter operator
-            AndFilterOption.Checked = searchCriteria.ShowResults
+            AndFilterOption.Checked = searchCriteria.MatchAllRules
             ' Setting either option raises FilterOption_CheckedChanged, which rewrites the joining
-            ' word of every rule after the first to match ShowResults.
-            OrFilterOption.Checked = Not searchCriteria.ShowResults
+            ' word of every rule after the first to match MatchAllRules.
+            OrFilterOption.Checked = Not searchCriteria.MatchAllRules
         Catch ex As Exception
             AppLogHost.AppLogger.GetInstance().WriteToLog(StringTable.Text474(), StringTable.Text467(), ex.Message)
         End Try
@@ -195,7 +191,6 @@ Public Class AdvancedSearchForm
     ''' </summary>
     ''' <param name="settings"></param>
     Private Sub LoadRules(ByVal settings As SearchSettings)
-        Dim ruleCount As Integer = 0
         RulesList.Items.Clear()
         ' The remove buttons stay disabled when the settings have no groups, and each added group
         ' turns them on.
@@ -203,16 +198,14 @@ Public Class AdvancedSearchForm
             EnableRemoveButtons(False)
         End If
         For Each filterGroup As ResultGroup In searchCriteria.ResultGroups
-            ' A group's Id becomes the shown caption (DisplayKey) and its Title the query fragment
-            ' (DisplayText). SaveControls writes them back in that order.
-            Dim item As New RuleItem(filterGroup.Id, filterGroup.Title)
+            ' A group's Caption and Query become the item's; SaveControls writes them back.
+            Dim item As New RuleItem(filterGroup.Caption, filterGroup.Query)
             If filterGroup.Rule IsNot Nothing Then
                 ' The argument order matches the RuleDetails constructor, and SaveControls
                 ' reverses it when it builds a SearchRule.
-                item.Details = New RuleDetails(filterGroup.Rule.Name, filterGroup.Rule.Value, filterGroup.Rule.[Operator], filterGroup.Rule.Pattern, filterGroup.Rule.Scope, filterGroup.Rule.Label)
+                item.Details = New RuleDetails(filterGroup.Rule.Name, filterGroup.Rule.Value, filterGroup.Rule.[Operator], filterGroup.Rule.Pattern, filterGroup.Rule.Category, filterGroup.Rule.Label)
             End If
             RulesList.Items.Add(item)
-            ruleCount += 1
             EnableRemoveButtons(True)
         Next
     End Sub
@@ -346,15 +339,15 @@ Public Class AdvancedSearchForm
         ' Starts at 1 because the first rule never carries a joining word.
         For index As Integer = 1 To RulesList.Items.Count - 1
             Dim item As RuleItem = CType(RulesList.Items(index), RuleItem)
-            Dim trimmedText As String = item.DisplayText.TrimStart()
+            Dim trimmedText As String = item.Query.TrimStart()
             ' The prefix test ignores case and leading spaces, but Replace is case-sensitive and
             ' changes every match in the text, not only the prefix.
             If trimmedText.StartsWith(StringTable.Text547(), StringComparison.InvariantCultureIgnoreCase) Then
-                item.DisplayText = item.DisplayText.Replace(StringTable.Text547(), logicalOperator)
-                item.DisplayKey = item.DisplayKey.Replace(StringTable.Text547(), logicalOperator)
+                item.Query = item.Query.Replace(StringTable.Text547(), logicalOperator)
+                item.Caption = item.Caption.Replace(StringTable.Text547(), logicalOperator)
             ElseIf trimmedText.StartsWith(StringTable.Text548(), StringComparison.InvariantCultureIgnoreCase) Then
-                item.DisplayText = item.DisplayText.Replace(StringTable.Text548(), logicalOperator)
-                item.DisplayKey = item.DisplayKey.Replace(StringTable.Text548(), logicalOperator)
+                item.Query = item.Query.Replace(StringTable.Text548(), logicalOperator)
+                item.Caption = item.Caption.Replace(StringTable.Text548(), logicalOperator)
             End If
             ' Removing and reinserting makes the ListBox redraw the item, since changing its
             ' fields alone does not refresh the shown text.
@@ -370,7 +363,6 @@ Public Class AdvancedSearchForm
         StartProcess(Nothing, StringTable.Text545())
         If String.IsNullOrEmpty(errorMessage) Then
             resultFilterText = builtQuery
-            searchCriteria = searchCriteria
             DialogResult = DialogResult.OK
         Else
             MessageBox.Show(errorMessage, StringTable.Text472(), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -382,9 +374,8 @@ Public Class AdvancedSearchForm
 
     Private Sub processStatusUpdater_ExecuteProcess(ByVal sender As Object, ByVal e As ProgressEventArgs) Handles processStatusUpdater.ExecuteProcess
         processStatusUpdater.SetBusy(True)
-        Dim processName As String = e.GetProcessName()
         ' Only the build process is handled here. Any other name leaves builtQuery unchanged.
-        If processName = StringTable.Text545() Then
+        If e.GetProcessName() = StringTable.Text545() Then
             processStatusUpdater.UpdateStatus(StringTable.Text546(), 0)
             builtQuery = BuildQuery(searchCriteria)
         End If
@@ -535,8 +526,7 @@ Public Class AdvancedSearchForm
                 ruleCaption = logicalOperator & StringTable.Text311() & selectedOption.ToString() & StringTable.Text312() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
                 ruleQuery = logicalOperator & StringTable.Text313() & selectedOption.Value & StringTable.Text313() & OperatorComboBox.Text & StringTable.Text313() & StringUtils.EscapeQuery(valueText)
             End If
-            ' The caption becomes DisplayKey and is what the list shows. The query becomes
-            ' DisplayText.
+            ' The list shows the item's Caption and keeps its Query beside it.
             item = New RuleItem(ruleCaption, ruleQuery)
             item.Details = details
             RulesList.Items.Add(item)
@@ -617,12 +607,12 @@ Public Class AdvancedSearchForm
             ' the start of both.
             If RulesList.Items.Count > 0 Then
                 Dim firstItem As RuleItem = CType(RulesList.Items(0), RuleItem)
-                If firstItem.DisplayText.StartsWith(StringTable.Text502()) Then
-                    firstItem.DisplayText = firstItem.DisplayText.Substring(4)
-                    firstItem.DisplayKey = firstItem.DisplayKey.Substring(4)
-                ElseIf firstItem.DisplayText.StartsWith(StringTable.Text503()) Then
-                    firstItem.DisplayText = firstItem.DisplayText.Substring(4)
-                    firstItem.DisplayKey = firstItem.DisplayKey.Substring(4)
+                If firstItem.Query.StartsWith(StringTable.Text502()) Then
+                    firstItem.Query = firstItem.Query.Substring(4)
+                    firstItem.Caption = firstItem.Caption.Substring(4)
+                ElseIf firstItem.Query.StartsWith(StringTable.Text503()) Then
+                    firstItem.Query = firstItem.Query.Substring(4)
+                    firstItem.Caption = firstItem.Caption.Substring(4)
                 End If
                 ' Reassigning the item makes the ListBox redraw its new text.
                 RulesList.Items(0) = firstItem
@@ -653,8 +643,8 @@ Public Class AdvancedSearchForm
         LoadManagedProperties()
         Dim query As New StringBuilder
         Try
-            If (Not String.IsNullOrEmpty(settings.ResultSourceName)) Then
-                Dim words As String = settings.ResultSourceName
+            If (Not String.IsNullOrEmpty(settings.AllWords)) Then
+                Dim words As String = settings.AllWords
                 ' With several words, each word but the last is wrapped in Text487 and Text488,
                 ' and the last in Text489 and Text490. For "a b c" the loop wraps a and b, then c
                 ' is closed off. Split keeps empty entries, so two spaces in a row give an empty
@@ -669,30 +659,29 @@ Public Class AdvancedSearchForm
                     query.Append(StringTable.Text487() & (words) & StringTable.Text491())
                 End If
             End If
-            If (Not String.IsNullOrEmpty(settings.SortOrder)) Then
+            If (Not String.IsNullOrEmpty(settings.ExactPhrase)) Then
                 ' The joiner is added only after earlier content, so the query never starts with
                 ' it.
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text493() & StringUtils.EscapeQuery(StringUtils.Quote(settings.SortOrder)) & StringTable.Text494())
+                query.Append(StringTable.Text493() & StringUtils.EscapeQuery(StringUtils.Quote(settings.ExactPhrase)) & StringTable.Text494())
             End If
-            If (Not String.IsNullOrEmpty(settings.ScopeUrl)) Then
+            If (Not String.IsNullOrEmpty(settings.AnyWords)) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text495() & StringUtils.EscapeQuery(settings.ScopeUrl) & StringTable.Text494())
+                query.Append(StringTable.Text495() & StringUtils.EscapeQuery(settings.AnyWords) & StringTable.Text494())
             End If
-            If (Not String.IsNullOrEmpty(settings.SiteUrl)) Then
+            If (Not String.IsNullOrEmpty(settings.NoneWords)) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                query.Append(StringTable.Text496() & StringUtils.EscapeQuery(settings.SiteUrl) & StringTable.Text497())
+                query.Append(StringTable.Text496() & StringUtils.EscapeQuery(settings.NoneWords) & StringTable.Text497())
             End If
             ' Rule fragments are appended even when BuildRuleQuery reports an error.
             ' OkButton_Click then rejects the result through errorMessage.
             If (settings.ResultGroups.Count > 0) Then
                 If (Not String.IsNullOrEmpty(query.ToString())) Then query.Append(StringTable.Text492())
-                Dim ruleQuery As String = BuildRuleQuery(settings)
-                query.Append(ruleQuery)
+                query.Append(BuildRuleQuery(settings))
             End If
-            ' AndAlso skips the schema check when QueryText is empty, so no error is raised then.
+            ' AndAlso skips the schema check when ScopeName is empty, so no error is raised then.
             ' Otherwise IsValidManagedProperty sets errorMessage when no property matches.
-            If Not String.IsNullOrEmpty(settings.QueryText) AndAlso IsValidManagedProperty() Then
+            If Not String.IsNullOrEmpty(settings.ScopeName) AndAlso IsValidManagedProperty() Then
                 query.Append(StringTable.Text498() & StringUtils.Quote(StringTable.Text499()) & StringTable.Text500() & StringUtils.EscapeQuery(managedPropertyName) & StringTable.Text494())
             End If
 
@@ -721,10 +710,10 @@ Public Class AdvancedSearchForm
                         ' Names match ignoring case, and the first matching definition decides.
                         If (String.Compare(filterGroup.Rule.Name, definition.GetName(), StringComparison.InvariantCultureIgnoreCase) = 0) Then
                             isFound = True
-                            ' Rule.Scope holds the property's category, which IsValidType compares
+                            ' IsValidType compares the property's category (Rule.Category)
                             ' against the schema type.
-                            If IsValidType(filterGroup.Rule.Scope, definition.GetPropertyType().ToString()) Then
-                                ruleQuery.Append(filterGroup.Title & StringTable.Text313())
+                            If IsValidType(filterGroup.Rule.Category, definition.GetPropertyType().ToString()) Then
+                                ruleQuery.Append(filterGroup.Query & StringTable.Text313())
                             Else
                                 ' A failing rule is left out of the query. errorMessage keeps only
                                 ' the last failure.
@@ -738,7 +727,7 @@ Public Class AdvancedSearchForm
                         errorMessage = StringTable.Text484() & (filterGroup.Rule.Name) & StringTable.Text485()
                     End If
                 Else
-                    ruleQuery.Append(filterGroup.Title & StringTable.Text313())
+                    ruleQuery.Append(filterGroup.Query & StringTable.Text313())
                 End If
             Next
         Catch ex As Exception
@@ -798,7 +787,7 @@ Public Class AdvancedSearchForm
         Try
             For Each propertyItem As ManagedProperty In managedProperties
                 ' The match ignores case, and the schema's own spelling is kept for the query.
-                If (String.Compare(propertyItem.GetName(), searchCriteria.QueryText, StringComparison.InvariantCultureIgnoreCase) = 0) Then
+                If (String.Compare(propertyItem.GetName(), searchCriteria.ScopeName, StringComparison.InvariantCultureIgnoreCase) = 0) Then
                     isValid = True
                     managedPropertyName = propertyItem.GetName()
                     Exit For
@@ -806,7 +795,7 @@ Public Class AdvancedSearchForm
             Next
             If (Not isValid) Then
                 ' The message shows the box text as typed, while the match used the trimmed
-                ' QueryText.
+                ' ScopeName.
                 errorMessage = StringTable.Text470() & (ScopeTextBox.Text) & StringTable.Text471()
             End If
 
@@ -823,25 +812,25 @@ Public Class AdvancedSearchForm
         ' Groups are rebuilt in list order, so the first group is the one without a joining word.
         searchCriteria.ResultGroups.Clear()
         For Each item As RuleItem In RulesList.Items
-            Dim filterGroup As New ResultGroup(item.DisplayKey, item.DisplayText)
+            Dim filterGroup As New ResultGroup(item.Caption, item.Query)
             ' Only rules with details get a SearchRule, and only those are checked in
             ' BuildRuleQuery.
             If Not item.Details Is Nothing Then
-                filterGroup.Rule = New SearchRule(item.Details.PropertyName, item.Details.PropertyKey, item.Details.OperatorName, item.Details.ValueText, item.Details.ScopeName, item.Details.ExtraText)
+                filterGroup.Rule = New SearchRule(item.Details.PropertyName, item.Details.PropertyKey, item.Details.OperatorName, item.Details.ValueText, item.Details.Category, item.Details.LogicalOperator)
             End If
 
             searchCriteria.ResultGroups.Add(filterGroup)
         Next
 
         ' Mirrors the mapping in LoadControls, with values trimmed here.
-        searchCriteria.QueryText = ScopeTextBox.Text.Trim
-        searchCriteria.ResultSourceName = AllKeywordsTextBox.Text.Trim
-        searchCriteria.ScopeUrl = AnyKeywordsTextBox.Text.Trim
-        searchCriteria.SiteUrl = NoneWordsTextBox.Text.Trim
-        searchCriteria.SortOrder = ExactPhraseTextBox.Text.Trim
+        searchCriteria.ScopeName = ScopeTextBox.Text.Trim
+        searchCriteria.AllWords = AllKeywordsTextBox.Text.Trim
+        searchCriteria.AnyWords = AnyKeywordsTextBox.Text.Trim
+        searchCriteria.NoneWords = NoneWordsTextBox.Text.Trim
+        searchCriteria.ExactPhrase = ExactPhraseTextBox.Text.Trim
         searchCriteria.Flags = GetResultType()
-        ' ShowResults stores the And option, and LoadControls reads it back the same way.
-        searchCriteria.ShowResults = AndFilterOption.Checked
+        ' MatchAllRules stores the And option, and LoadControls reads it back the same way.
+        searchCriteria.MatchAllRules = AndFilterOption.Checked
     End Sub
     ''' <summary>
     ''' Setting this after construction does not refill the controls, because LoadControls runs only
@@ -890,12 +879,12 @@ Public Class AdvancedSearchForm
     End Class
 
     ''' <summary>
-    ''' ToString returns DisplayKey, so the list shows the caption while DisplayText holds the query
+    ''' ToString returns Caption, so the list shows the caption while Query holds the query
     ''' fragment.
     ''' </summary>
     Private Class RuleItem
-        Public DisplayKey As String
-        Public DisplayText As String
+        Public Caption As String
+        Public Query As String
         Public PropertyName As String
         Public OperatorName As String
         Public FilterType As String
@@ -903,24 +892,24 @@ Public Class AdvancedSearchForm
         Public ExtraText As String
         Public Details As RuleDetails = Nothing
 
-        Public Sub New(ByVal key As String, ByVal text As String)
-            DisplayKey = key
-            DisplayText = text
+        Public Sub New(ByVal captionText As String, ByVal queryText As String)
+            Caption = captionText
+            Query = queryText
         End Sub
 
-        Public Sub New(ByVal key As String, ByVal text As String, ByVal propertyText As String, ByVal operatorText As String, ByVal extra As String, ByVal typeText As String, ByVal scopeText As String)
-            DisplayKey = key
-            DisplayText = text
+        Public Sub New(ByVal captionText As String, ByVal queryText As String, ByVal propertyText As String, ByVal operatorText As String, ByVal extra As String, ByVal typeText As String, ByVal scopeText As String)
+            Caption = captionText
+            Query = queryText
             PropertyName = propertyText
             OperatorName = operatorText
             FilterType = typeText
             ScopeName = scopeText
             ExtraText = extra
-            Details = New RuleDetails(key, text, propertyText, operatorText, typeText, ScopeName)
+            Details = New RuleDetails(captionText, queryText, propertyText, operatorText, typeText, ScopeName)
         End Sub
 
         Public Overrides Function ToString() As String
-            Return DisplayKey
+            Return Caption
         End Function
     End Class
 
@@ -933,16 +922,16 @@ Public Class AdvancedSearchForm
         Public PropertyKey As String
         Public OperatorName As String
         Public ValueText As String
-        Public ScopeName As String
-        Public ExtraText As String
+        Public Category As String
+        Public LogicalOperator As String
 
-        Public Sub New(ByVal nameText As String, ByVal keyText As String, ByVal operatorText As String, ByVal valueData As String, ByVal scopeText As String, ByVal extra As String)
+        Public Sub New(ByVal nameText As String, ByVal keyText As String, ByVal operatorText As String, ByVal valueData As String, ByVal categoryText As String, ByVal logicalOperatorText As String)
             PropertyName = nameText
             PropertyKey = keyText
             OperatorName = operatorText
             ValueText = valueData
-            ScopeName = scopeText
-            ExtraText = extra
+            Category = categoryText
+            LogicalOperator = logicalOperatorText
         End Sub
     End Class
 

@@ -4,11 +4,11 @@
 ''' </summary>
 Public Class SearchSettings
 
-    Public QueryText As String
-    Public ScopeUrl As String
-    Public SiteUrl As String
-    Public ResultSourceName As String
-    Public SortOrder As String
+    Public ScopeName As String
+    Public AnyWords As String
+    Public NoneWords As String
+    Public AllWords As String
+    Public ExactPhrase As String
     Public ScopeEntries As New List(Of ScopeEntry)
     Public ResultGroups As New List(Of ResultGroup)
     Public PropertyItems As New List(Of PropertyItem)
@@ -17,7 +17,7 @@ Public Class SearchSettings
     ''' requested.
     ''' </summary>
     Public Flags As ResultType = ResultType.RelevantResults Or ResultType.HighConfidenceResults Or ResultType.SpecialTermResults
-    Public ShowResults As Boolean = True
+    Public MatchAllRules As Boolean = True
     Public Scope As SearchScope = SearchScope.CurrentSiteAndItsSubsite
     Public ResultsMode As ResultsMode = ResultsMode.ItemsMatchingAllKeywords
     Public IncludeStemming As Boolean = False
