@@ -1,4 +1,3 @@
-Imports vbnet = Pelvera.Office.SharePoint.Remoting
 Imports System.Xml
 Imports System.Web
 Imports System.Net
@@ -20,8 +19,8 @@ Namespace SharePointSync
             ''' Handles the GetListItemsCompleted event of the _listsService control.
             ''' </summary>
             ''' <param name="sender">The source of the event.</param>
-            ''' <param name="e">The <see cref="vbnet.ListManagement.GetListItemsCompletedEventArgs"/> instance containing the event data.</param>
-            Private Sub HandleListItemsCompleted(ByVal sender As Object, ByVal e As vbnet.ListManagement.GetListItemsCompletedEventArgs)
+            ''' <param name="e">The <see cref="Pelvera.Office.SharePoint.Remoting.ListManagement.GetListItemsCompletedEventArgs"/> instance containing the event data.</param>
+            Private Sub HandleListItemsCompleted(ByVal sender As Object, ByVal e As Pelvera.Office.SharePoint.Remoting.ListManagement.GetListItemsCompletedEventArgs)
                 ' Completion handler for one page request. Each path that ends the collection
                 ' calls OnEndCollect on the sink and sets _completionEvent. The paging and retry
                 ' paths instead send another request and leave both untouched.
@@ -29,7 +28,7 @@ Namespace SharePointSync
                     _isRunning = False
                     _isCollecting = False
                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.CollectCancelledText())
-                    _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByCancel)
+                    _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                     _completionEvent.Set()
                 Else
                     If e.Error IsNot Nothing Then
@@ -41,7 +40,7 @@ Namespace SharePointSync
                                 If webEx.Status = WebExceptionStatus.RequestCanceled Then
                                     _isRunning = False
                                     _isCollecting = False
-                                    _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                    _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                     _completionEvent.Set()
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RequestCancelledText())
                                     Return
@@ -61,7 +60,7 @@ Namespace SharePointSync
                                         RequestItemsAsync()
                                     Else
                                         _isCollecting = False
-                                        _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                        _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                         _completionEvent.Set()
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RetryFailedText(), webEx.Message, _collectSink.Url, _collectSink.RelativeUrl)
                                     End If
@@ -72,7 +71,7 @@ Namespace SharePointSync
                                 _isRunning = False
                                 Dim webEx As SoapException = CType(e.Error, SoapException)
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                                 ' The sink and the event are signalled before the fault detail is
                                 ' read, so a failure while reading it only affects the log.
@@ -82,7 +81,7 @@ Namespace SharePointSync
                             Else
                                 _isRunning = False
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                                 LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.CollectErrorText(), e.Error.Message, _collectSink.Url, _collectSink.RelativeUrl)
                             End If
@@ -410,7 +409,7 @@ Namespace SharePointSync
                                     ' releases the service and XML and ends the collection.
                                     If _client.IsTracking Then
                                         _isCollecting = False
-                                        _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndBySuspend)
+                                        _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndBySuspend)
                                         _completionEvent.Set()
                                     ElseIf _hasPaging Then
                                         RequestItemsAsync()
@@ -436,9 +435,9 @@ Namespace SharePointSync
                                         ' The cancel flag checked again here decides between a
                                         ' cancelled and a complete end.
                                         If _client.IsCollecting Then
-                                            _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByCancel)
+                                            _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                                         Else
-                                            _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByComplete)
+                                            _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByComplete)
                                         End If
 
                                         _completionEvent.Set()
@@ -451,7 +450,7 @@ Namespace SharePointSync
                             ' handler, and the original error is logged last.
                             Try
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                             Catch ex As Exception
                                 LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.ItemsCompletedMethodText(), StringTable.HandlerErrorText(), StringTable.EndCollectErrorText(), ex.Message)
@@ -548,8 +547,8 @@ Namespace SharePointSync
             Private _searchRequest As ISearchRequest
             Private _client As SharePointRequestClient
             Private _allowCache As Boolean
-            Private _enterpriseQuery As vbnet.EnterpriseSearchManagement.QueryService = Nothing
-            Private _standardQuery As vbnet.StandardSearchManagement.QueryService = Nothing
+            Private _enterpriseQuery As Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryService = Nothing
+            Private _standardQuery As Pelvera.Office.SharePoint.Remoting.StandardSearchManagement.QueryService = Nothing
             Private _resultSet As DataSet = Nothing
             Private _dataTable As DataTable = Nothing
             Private _queryText As String
@@ -598,11 +597,11 @@ Namespace SharePointSync
                     ' Only the service matching the request's type is cancelled, and for any other
                     ' type nothing happens. If the query object was never created, the call on
                     ' Nothing throws and is only logged.
-                    If _searchRequest.SearchServiceType = vbnet.Search.SearchServiceType.EnterpriseSearch Then
+                    If _searchRequest.SearchServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch Then
                         ' CancelAsync with Nothing targets a pending call whose user state is
                         ' Nothing.
                         _enterpriseQuery.CancelAsync(Nothing)
-                    ElseIf _searchRequest.SearchServiceType = vbnet.Search.SearchServiceType.StandardSearch Then
+                    ElseIf _searchRequest.SearchServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.StandardSearch Then
                         _standardQuery.CancelAsync(Nothing)
                     End If
                 Catch ex As Exception
