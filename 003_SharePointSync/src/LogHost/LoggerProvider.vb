@@ -23,10 +23,6 @@ Namespace LogHost
             Return _instance
         End Function
 
-        Public Shared Function eWkNW() As LoggerProvider
-            Return _instance
-        End Function
-
     End Class
 
 End Namespace

@@ -462,7 +462,7 @@ Partial Public Class FieldDefinition
                                         Me.m_AccessChecked = True
                                         Me.m_AccessAllowed = Me.CheckListItemAccess()
 
-                                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.WebId, display, isdeferred, gid, sidx)
+                                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.WebId, display, isdeferred, gid, sidx)
 
                                     Else
                                         Me.m_AccessChecked = True
@@ -474,7 +474,7 @@ Partial Public Class FieldDefinition
                                     Me.m_AccessChecked = True
                                     Me.m_AccessAllowed = False
 
-                                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), StringTable.DecodeText9316x40(), StringTable.DecodeText47650x78(), Me.ListId, Me.WebId)
+                                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), StringTable.DecodeText9316x40(), StringTable.DecodeText47650x78(), Me.ListId, Me.WebId)
 
                                 End If
 
@@ -500,7 +500,7 @@ Partial Public Class FieldDefinition
                 End If
             Catch ex As Exception
 
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), ex.Message)
                 Me.m_AccessChecked = True
                 Me.m_AccessAllowed = False
             End Try
@@ -532,7 +532,7 @@ Partial Public Class FieldDefinition
                     Me.m_RightsChecked = True
                     Me.m_RightsAllowed = Me.CheckFolderAccess()
 
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText26286x52(), _
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText26286x52(), _
                        Me.m_RightsAllowed, Me.Title, Me.IsHidden, itemlookupid, sideindex)
 
                 Else
@@ -542,7 +542,7 @@ Partial Public Class FieldDefinition
 
             Catch ex As Exception
 
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText26286x52(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText26286x52(), ex.Message)
                 Me.m_RightsChecked = True
                 Me.m_RightsAllowed = False
 
@@ -761,7 +761,7 @@ Partial Public Class FieldDefinition
                     Catch ex As Exception
                         ' If decoding throws, the untrimmed original goes on to choice matching.
                         value = fieldorval
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText39700x42(), ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText39700x42(), ex.Message)
 
                     End Try
 
@@ -771,7 +771,7 @@ Partial Public Class FieldDefinition
 
                         'check whether the value contains the separator
                         If (value.IndexOf(StringTable.Й(), StringComparison.InvariantCultureIgnoreCase) >= 0) Then
-                            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText28280x284(), Me.DisplayName, value)
+                            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText28280x284(), Me.DisplayName, value)
                         End If
 
                         ' A list match wins over fill-in, so the stored text takes the casing and
@@ -833,7 +833,7 @@ Partial Public Class FieldDefinition
 
                             'check whether the value contains the separator
                             If (singlechoice.IndexOf(StringTable.Й(), StringComparison.InvariantCultureIgnoreCase) >= 0) Then
-                                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText26964x296(), Me.DisplayName, singlechoice)
+                                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText26964x296(), Me.DisplayName, singlechoice)
                             End If
 
                             If (Me.FindChoice(Me.m_Choices, singlechoice, grouppedoutval)) Then
@@ -923,7 +923,7 @@ Partial Public Class FieldDefinition
                         ' A decoding failure clears outval but leaves value as it was, so
                         ' resolution is still tried with the raw text.
                         outval = String.Empty
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodedText345(), Me.DisplayName, value, ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodedText345(), Me.DisplayName, value, ex.Message)
                     End Try
                 End If
 
@@ -1064,7 +1064,7 @@ Partial Public Class FieldDefinition
 
                     Catch ex As Exception
                         outval = String.Empty
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.Ц(), Me.DisplayName, value, ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.Ц(), Me.DisplayName, value, ex.Message)
 
                     End Try
 
@@ -1202,7 +1202,7 @@ Partial Public Class FieldDefinition
                         value = outval
                     Catch ex As Exception
                         outval = value
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText3702x8(), StringTable.DecodeText49300x60(), ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText3702x8(), StringTable.DecodeText49300x60(), ex.Message)
                     End Try
                 End If
 
@@ -1292,7 +1292,7 @@ Partial Public Class FieldDefinition
                 End If
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText44692x40(), value, ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText44692x40(), value, ex.Message)
             End Try
 
         End If
@@ -1336,7 +1336,7 @@ Partial Public Class FieldDefinition
                 End If
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText43070x38(), value, ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText43070x38(), value, ex.Message)
             End Try
 
             Return markboolvalue
@@ -1428,7 +1428,7 @@ Partial Public Class FieldDefinition
             End Select
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41668x22(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41668x22(), ex.Message)
         End Try
 
         Return markvalue
@@ -1447,7 +1447,7 @@ Partial Public Class FieldDefinition
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10064x36(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10064x36(), ex.Message)
 
         End Try
     End Sub
@@ -1466,12 +1466,12 @@ Partial Public Class FieldDefinition
 
             Else
                 'could not accept the field for lookup
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40434x42(), StringTable.DecodeText39524x176())
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40434x42(), StringTable.DecodeText39524x176())
 
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40434x42(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40434x42(), ex.Message)
 
         End Try
     End Sub
@@ -1486,7 +1486,7 @@ Partial Public Class FieldDefinition
 
         Try
             If Not (Me.m_ChangeCollector Is Nothing) Then
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText2926x74())
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText2926x74())
 
                 Me.RequestManager.RequestCollector.ReleaseEntry(Me.m_ChangeCollector.CollectionId)
 
@@ -1496,7 +1496,7 @@ Partial Public Class FieldDefinition
             End If
 
             If Not (Me.m_SecondaryCollector Is Nothing) Then
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText1268x80())
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), StringTable.DecodeText1268x80())
 
                 Me.RequestManager.RequestCollector.ReleaseEntry(Me.m_SecondaryCollector.CollectionId)
 
@@ -1506,7 +1506,7 @@ Partial Public Class FieldDefinition
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText35588x40(), ex.Message)
         End Try
 
     End Function
@@ -1583,7 +1583,7 @@ Partial Public Class FieldDefinition
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText11396x42(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText11396x42(), ex.Message)
         End Try
     End Sub
 
@@ -1669,7 +1669,7 @@ Partial Public Class FieldDefinition
             Next
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10536x58(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10536x58(), ex.Message)
 
         End Try
 
@@ -1724,7 +1724,7 @@ Partial Public Class FieldDefinition
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText11396x42(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText11396x42(), ex.Message)
 
         End Try
 
@@ -1793,7 +1793,7 @@ Partial Public Class FieldDefinition
             End If
 
         Catch ex As Exception
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText9136x52(), attribute, ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText9136x52(), attribute, ex.Message)
         End Try
         Return attrvalue
     End Function
@@ -1936,11 +1936,11 @@ Partial Public Class FieldDefinition
             'check for error messages
             univaloutput = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
 
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
 
         Catch ex As Exception
             univaloutput = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
 
         Finally
 
@@ -2009,7 +2009,7 @@ Partial Public Class FieldDefinition
                         fileflag = (resultitem.Name = String.Empty)
                     Catch ex As Exception
                         fileflag = True
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41338x50(), StringTable.DecodeText23826x30(), ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41338x50(), StringTable.DecodeText23826x30(), ex.Message)
                     End Try
 
                     Try
@@ -2026,7 +2026,7 @@ Partial Public Class FieldDefinition
 
                         End If
                     Catch ex As Exception
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41338x50(), ex.Message)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41338x50(), ex.Message)
 
                     End Try
 
@@ -2155,11 +2155,11 @@ Partial Public Class FieldDefinition
             'check for error messages
             outstr = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
 
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
 
         Catch ex As Exception
             outstr = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
 
         Finally
 
@@ -2313,11 +2313,11 @@ Partial Public Class FieldDefinition
 
             'check for error messages
             outstr = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
 
         Catch ex As Exception
             outstr = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText24778x56(), outstr)
 
         Finally
 
@@ -2467,11 +2467,11 @@ Partial Public Class FieldDefinition
         Catch ex2 As Web.Services.Protocols.SoapException
             'check for error messages
             message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Catch ex As Exception
             message = String.Concat(ex.Message, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Finally
             If (lists IsNot Nothing) Then
@@ -2610,11 +2610,11 @@ Partial Public Class FieldDefinition
         Catch ex2 As Web.Services.Protocols.SoapException
             'check for error messages
             message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), value, StringTable.Е())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Catch ex As Exception
             message = String.Concat(ex.Message, StringTable.DecodeText52x4(), value, StringTable.Е())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Finally
 
@@ -2666,13 +2666,13 @@ Partial Public Class FieldDefinition
 
             'check for error messages
             messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText878x8(), ex2.Detail.InnerText, StringTable.DecodeText14x2(), Hashing.Encode(value))
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), messageout)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), messageout)
 
         Catch ex As Exception
             ' Other failures reuse the not-found text, and the exception text goes only to the
             ' log.
             messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value))
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), StringTable.DecodeText13688x22(), messageout, ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText14358x34(), StringTable.DecodeText13688x22(), messageout, ex.Message)
 
         End Try
 
@@ -2775,12 +2775,12 @@ Partial Public Class FieldDefinition
             Catch expidsoap As Web.Services.Protocols.SoapException
                 'check for error messages
                 message = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText8484x38(), message, value, Me.ListId)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText8484x38(), message, value, Me.ListId)
 
             Catch ex As Exception
 
                 message = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText8484x38(), message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText8484x38(), message)
             Finally
 
                 If (lists IsNot Nothing) Then
@@ -2875,7 +2875,7 @@ Partial Public Class FieldDefinition
         Catch expidsoap As Web.Services.Protocols.SoapException
             'check for error messages
             errortext = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), errortext)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), errortext)
 
             Dim expidnodei As XmlElement = expidsoap.Detail.LastChild
 
@@ -2893,7 +2893,7 @@ Partial Public Class FieldDefinition
         Catch ex As Exception
             oppUserFlag = False
 
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), ex.Message)
         Finally
 
             If (lists IsNot Nothing) Then
@@ -2979,7 +2979,7 @@ Partial Public Class FieldDefinition
         Catch expidsoap As Web.Services.Protocols.SoapException
             'check for error messages
             errortext = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), errortext)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), errortext)
 
             Dim expidnodei As XmlElement = expidsoap.Detail.LastChild
 
@@ -2996,7 +2996,7 @@ Partial Public Class FieldDefinition
 
         Catch ex As Exception
             oppUserFlag = False
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), ex.Message)
+            LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), ex.Message)
 
         Finally
 
@@ -3125,12 +3125,12 @@ Partial Public Class FieldDefinition
                         Me.m_Query.IncludeContentTypeID = True
 
                     Else
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText7674x20(), StringTable.DecodeText27352x94())
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText7674x20(), StringTable.DecodeText27352x94())
 
                     End If
 
                 Catch ex As Exception
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText7674x20(), ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText7674x20(), ex.Message)
                 End Try
 
                 Dim listfolder As String = String.Empty
@@ -3164,11 +3164,11 @@ Partial Public Class FieldDefinition
                     Me.WriteIndexDocument()
 
                 Catch ex As Exception
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText44760x32(), ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText44760x32(), ex.Message)
 
                 Finally
                     ' Logged in Finally, so the folder is reported even when setup failed.
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText44760x32(), StringTable.DecodeText44184x34(), Me.m_CacheFolder, Me.m_Field.Title)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText44760x32(), StringTable.DecodeText44184x34(), Me.m_CacheFolder, Me.m_Field.Title)
                 End Try
 
             End If
@@ -3191,7 +3191,7 @@ Partial Public Class FieldDefinition
                 Me.m_ItemPath = IO.Path.Combine(Me.m_CacheFolder, String.Format(StringTable.DecodeText42508x32(), Me.m_FileNumber))
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText35480x34(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText35480x34(), ex.Message)
 
             End Try
 
@@ -3221,7 +3221,7 @@ Partial Public Class FieldDefinition
 
                 Me.m_IndexWriter = Nothing
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText38846x32(), StringTable.DecodeText38430x74(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText38846x32(), StringTable.DecodeText38430x74(), ex.Message)
 
             End Try
         End Sub
@@ -3261,7 +3261,7 @@ Partial Public Class FieldDefinition
                 End If
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText33386x26(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText33386x26(), ex.Message)
 
             End Try
 
@@ -3282,7 +3282,7 @@ Partial Public Class FieldDefinition
                 Me.m_ItemWriter.Flush()
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText32604x38(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText32604x38(), ex.Message)
 
             End Try
         End Sub
@@ -3308,7 +3308,7 @@ Partial Public Class FieldDefinition
                     Me.AppendEntityReference()
                 End If
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText31788x38(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText31788x38(), ex.Message)
             End Try
 
         End Sub
@@ -3342,7 +3342,7 @@ Partial Public Class FieldDefinition
                 End If
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText30940x40(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText30940x40(), ex.Message)
 
             End Try
         End Sub
@@ -3364,7 +3364,7 @@ Partial Public Class FieldDefinition
                 Next
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText43692x26(), StringTable.DecodeText29238x44(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText43692x26(), StringTable.DecodeText29238x44(), ex.Message)
             End Try
 
             Return youtilsb
@@ -3397,20 +3397,20 @@ Partial Public Class FieldDefinition
 
                     If (Me.m_Complete) Then
 
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x26(), StringTable.DecodeText24696x28())
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x26(), StringTable.DecodeText24696x28())
 
                         Me.OpenItemWriter()
                         Me.m_RequestClient.EndTracking(Me.m_CollectionId)
 
                     Else
-                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x26(), StringTable.DecodeText23856x30())
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x26(), StringTable.DecodeText23856x30())
 
                     End If
 
                 End If
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x28(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22958x28(), ex.Message)
 
             End Try
 
@@ -3445,7 +3445,7 @@ Partial Public Class FieldDefinition
                     Me.m_DtdWriter = Nothing
                 End If
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText30378x28(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText30378x28(), ex.Message)
 
             End Try
 
@@ -3513,14 +3513,14 @@ Partial Public Class FieldDefinition
                 Catch ex As Exception
 
                     foundvalue = StringTable.Ш()
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText46092x38(), cachefile, value, ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText46092x38(), cachefile, value, ex.Message)
 
                 End Try
 
             Catch ex As Exception
 
                 foundvalue = StringTable.Ш()
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText46092x38(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText46092x38(), ex.Message)
 
             End Try
 
@@ -3597,7 +3597,7 @@ Partial Public Class FieldDefinition
 
                     resultitem = New ResultItem()
 
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText24778x56(), cachefile, value, ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText24778x56(), cachefile, value, ex.Message)
 
                 End Try
 
@@ -3605,7 +3605,7 @@ Partial Public Class FieldDefinition
 
                 resultitem = New ResultItem()
 
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText24778x56(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText24778x56(), ex.Message)
 
             End Try
 
@@ -3658,7 +3658,7 @@ Partial Public Class FieldDefinition
 
             Catch ex As Exception
 
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22534x24(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22534x24(), ex.Message)
 
             End Try
 
@@ -3704,7 +3704,7 @@ Partial Public Class FieldDefinition
                 Me.RequestCollection()
 
             Catch ex As Exception
-                LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22534x46(), ex.Message)
+                LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText48500x36(), StringTable.DecodeText22534x46(), ex.Message)
             End Try
 
         End Sub
@@ -3808,7 +3808,7 @@ Partial Public Class FieldDefinition
 
                 Catch ex As Exception
 
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText21440x28(), StringTable.DecodedText372(), ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText21440x28(), StringTable.DecodedText372(), ex.Message)
 
                 Finally
 
@@ -3838,7 +3838,7 @@ Partial Public Class FieldDefinition
                     End If
 
                 Catch ex As Exception
-                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText21440x28(), StringTable.DecodedText372(), StringTable.DecodeText20514x26(), ex.Message)
+                    LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText21440x28(), StringTable.DecodedText372(), StringTable.DecodeText20514x26(), ex.Message)
                 End Try
 
             End Sub
