@@ -30,7 +30,7 @@ Namespace Hashing
         End Function
 
         ''' <summary>A file name as the quoted system literal of an external DTD entity, read beside the DTD.</summary>
-        Public Function sfiqp(ByVal fileName As String) As String
+        Public Function QuoteSystemLiteral(ByVal fileName As String) As String
             Return """" & Uri.EscapeUriString(fileName) & """"
         End Function
 

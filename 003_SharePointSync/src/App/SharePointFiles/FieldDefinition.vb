@@ -3253,7 +3253,7 @@ Partial Public Class FieldDefinition
                     Me.m_DtdWriter.WriteLine(BuildElementList(youtil, uooutil))
                     uooutil.ForEach(AddressOf WriteElementDeclaration)
 
-                    Me.m_DtdWriter.WriteLine(String.Concat(StringTable.DecodeText34198x30(), CStr(Me.m_FileNumber), StringTable.DecodeText33840x16(), Hashing.sfiqp(New IO.FileInfo(Me.m_ItemPath).Name), StringTable.DecodeText714x2()))
+                    Me.m_DtdWriter.WriteLine(String.Concat(StringTable.DecodeText34198x30(), CStr(Me.m_FileNumber), StringTable.DecodeText33840x16(), Hashing.QuoteSystemLiteral(New IO.FileInfo(Me.m_ItemPath).Name), StringTable.DecodeText714x2()))
                     Me.m_DtdWriter.Flush()
                     Me.m_DtdWriter.Close()
 
@@ -3299,7 +3299,7 @@ Partial Public Class FieldDefinition
 
                 If (Not (Me.m_DtdWriter Is Nothing)) Then
 
-                    Me.m_DtdWriter.WriteLine(String.Concat(StringTable.DecodeText34198x30(), CStr(Me.m_FileNumber), StringTable.DecodeText33840x16(), Hashing.sfiqp(New IO.FileInfo(Me.m_ItemPath).Name), StringTable.DecodeText714x2()))
+                    Me.m_DtdWriter.WriteLine(String.Concat(StringTable.DecodeText34198x30(), CStr(Me.m_FileNumber), StringTable.DecodeText33840x16(), Hashing.QuoteSystemLiteral(New IO.FileInfo(Me.m_ItemPath).Name), StringTable.DecodeText714x2()))
                     Me.m_DtdWriter.Flush()
                     Me.m_DtdWriter.Close()
 
