@@ -103,12 +103,12 @@ Public Class SiteJobTests
         Dim stopped As New ItemSink(_site.SiteUrl, Readings, ReadingsView)
         stopped.OnItem = Sub(item) If stopped.Items.Count = 1 Then kept = _client.BeginTracking(RequestType.CollectFolderContent)
         _client.ExecuteRequest(RequestType.CollectFolderContent, stopped, False)
-        _client.IsCollecting = True
+        _client.IsCancelled = True
         Dim resuming As New Threading.Thread(Sub() _client.EndTracking(kept)) With {.IsBackground = True}
         resuming.Start()
         Assert.True(resuming.Join(30000))
         Assert.Equal(New ListItemCollectState() {ListItemCollectState.EndBySuspend, ListItemCollectState.EndByCancel}, stopped.Ends.ToArray())
-        _client.IsCollecting = False
+        _client.IsCancelled = False
         _client.RequestCollector.ReleaseEntry(kept)
 
         Dim elsewhere As New ItemSink(_site.SiteUrl, Readings, ReadingsView) With {.Folder = "Shared Documents/Archive"}

@@ -448,10 +448,10 @@ Namespace SharePointSync
                 ' completion event before they are logged.
                 Try
 
-                    ' While the client reports IsCollecting, the pending call on this proxy is
+                    ' While the client reports IsCancelled, the pending call on this proxy is
                     ' cancelled and no new request is sent. No page follows, so the collection
                     ' ends here as cancelled.
-                    If Me._client.IsCollecting Then
+                    If Me._client.IsCancelled Then
                         Cancel()
                         Me._collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                         Me._completionEvent.Set()

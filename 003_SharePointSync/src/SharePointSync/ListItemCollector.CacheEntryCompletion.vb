@@ -389,12 +389,12 @@ Namespace SharePointSync
                                             i += 1
                                         End If
 
-                                        ' The client's IsCollecting flag is checked after every
+                                        ' The client's IsCancelled flag is checked after every
                                         ' item. When it is set, the loop stops and paging is
                                         ' switched off, so no further page is requested and the
                                         ' end state below becomes EndByCancel unless the client is
                                         ' tracking.
-                                        If _client.IsCollecting Then
+                                        If _client.IsCancelled Then
                                             _hasPaging = False
                                             Exit For
                                         End If
@@ -434,7 +434,7 @@ Namespace SharePointSync
                                         _isCollecting = False
                                         ' The cancel flag checked again here decides between a
                                         ' cancelled and a complete end.
-                                        If _client.IsCollecting Then
+                                        If _client.IsCancelled Then
                                             _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                                         Else
                                             _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByComplete)

@@ -111,8 +111,8 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.EndCount = _currentPage
                     _searchRequest.SearchQuery.CountStart = _pauseTicks
                     _searchRequest.SearchQuery.BuildSearchQuery()
-                    ' When IsCollecting is true, no resend is made and the run ends.
-                    If _context.IsCollecting = True Then
+                    ' When IsCancelled is true, no resend is made and the run ends.
+                    If _context.IsCancelled = True Then
                         Cancel()
                         _doneEvent.Set()
                     Else
@@ -128,7 +128,7 @@ Namespace SharePointSync
                     _searchRequest.SearchQuery.EndCount = _currentPage
                     _searchRequest.SearchQuery.CountStart = _pauseTicks
                     _searchRequest.SearchQuery.BuildSearchQuery()
-                    If _context.IsCollecting = True Then
+                    If _context.IsCancelled = True Then
                         Cancel()
                         _doneEvent.Set()
                     Else
@@ -402,7 +402,7 @@ Namespace SharePointSync
 
                                 ' Checked after each row, so the row already handed to OnCollect
                                 ' is kept.
-                                If _context.IsCollecting = True Then
+                                If _context.IsCancelled = True Then
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.StoppedMessage())
                                     Exit For
                                 End If

@@ -191,9 +191,9 @@ Namespace SharePointSync
                                     _fieldValues.Clear()
                                 End Try
 
-                                ' When IsCollecting is True, the loop stops after the current row.
+                                ' When IsCancelled is True, the loop stops after the current row.
                                 ' Rows already passed to OnCollect stay collected.
-                                If _context.IsCollecting Then
+                                If _context.IsCancelled Then
                                     LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_RetrievalStopped)
                                     Exit For
                                 End If

@@ -192,9 +192,9 @@ Partial Public Class ListItemCollector
       For Each node As XmlNode In listCollection
         Try
 
-          ' This is checked before each list, so once IsCollecting is True the remaining lists are
+          ' This is checked before each list, so once IsCancelled is True the remaining lists are
           ' skipped. Lists already passed on stay collected.
-          If _context.IsCollecting Then
+          If _context.IsCancelled Then
             LogHost.LoggerProvider.Instance.WriteToLog(StringTable.LogClassName(), StringTable.LogCollectLists(), StringTable.CollectionCancelled())
             Exit For
           End If
@@ -345,9 +345,9 @@ Partial Public Class ListItemCollector
     Try
       entry = New CacheEntry(_context, param, isDirectCall)
       _activeEntry = entry
-      ' The run executes only while IsCollecting is False. Otherwise the entry is built and
+      ' The run executes only while IsCancelled is False. Otherwise the entry is built and
       ' recorded in _activeEntry, and then disposed below unless it is registered.
-      If Not _context.IsCollecting Then
+      If Not _context.IsCancelled Then
         entry.ExecuteAndWait()
       End If
     Catch ex As Exception

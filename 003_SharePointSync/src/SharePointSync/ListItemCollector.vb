@@ -137,7 +137,7 @@ Namespace SharePointSync
         Me._activeJob = remoteSearchRequest
         ' The job is always stored in _activeJob, replacing any earlier one, but it runs here only
         ' when the context is not collecting. Errors are logged, not thrown.
-        If Not _context.IsCollecting Then
+        If Not _context.IsCancelled Then
           remoteSearchRequest.Run()
         End If
       Catch ex As Exception

@@ -92,7 +92,7 @@ Namespace SharePointSync
         ''' Set to stop: running collections end after the current page and searches after the
         ''' current row, and no new collection or search starts while it is set.
         ''' </summary>
-        Public Property IsCollecting() As Boolean
+        Public Property IsCancelled() As Boolean
 
         ''' <summary>True between BeginTracking and EndTracking: the running folder crawl suspends.</summary>
         Public ReadOnly Property IsTracking() As Boolean
