@@ -128,8 +128,8 @@ Namespace SharePointSync
                         permission.Credentials = Credentials
 
                         _context.ApplyFormsCookie(permission)
-                        Dim klist As XmlNode = permission.GetPermissionCollection(StringTable.DecodeText190x2(), StringTable.PermissionObjectType())
-                        Dim list As XmlNode = klist.FirstChild
+                        Dim permissionCollection As XmlNode = permission.GetPermissionCollection(StringTable.DecodeText190x2(), StringTable.PermissionObjectType())
+                        Dim list As XmlNode = permissionCollection.FirstChild
                         For Each permissionElement As XmlElement In list.ChildNodes
                             Dim permissionID As Long
                             Dim permissionFlag As SPRights

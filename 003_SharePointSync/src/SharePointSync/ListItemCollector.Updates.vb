@@ -135,17 +135,17 @@ Namespace SharePointSync
         ''' </summary>
         Public Function UpdateListFromMethod(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.MethodDescriptor) As Schema.ListResultSchema
 
-            Dim listsElement As Lists = Nothing
+            Dim listService As Lists = Nothing
             Dim rowElement As XmlElement = Nothing
             Dim updateListsElement As XmlElement = Nothing
             Dim updateListSchema As Schema.ListResultSchema = Nothing
             Try
-                listsElement = New Lists()
-                listsElement.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
-                listsElement.Credentials = Me.Credentials
-                _context.ApplyFormsCookie(listsElement)
+                listService = New Lists()
+                listService.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
+                listService.Credentials = Me.Credentials
+                _context.ApplyFormsCookie(listService)
                 rowElement = XmlConverter(Of Schema.MethodDescriptor).ToXmlElement(element, StringTable.MethodElementName())
-                updateListsElement = listsElement.UpdateList(listId, Nothing, rowElement, Nothing, Nothing, rootFolder)
+                updateListsElement = listService.UpdateList(listId, Nothing, rowElement, Nothing, Nothing, rootFolder)
                 updateListSchema = XmlConverter(Of Schema.ListResultSchema).ToObject(updateListsElement)
             Catch soapEx As System.Web.Services.Protocols.SoapException
 
@@ -153,9 +153,9 @@ Namespace SharePointSync
                 Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
 
-                If Not listsElement Is Nothing Then
-                    listsElement.Dispose()
-                    listsElement = Nothing
+                If Not listService Is Nothing Then
+                    listService.Dispose()
+                    listService = Nothing
                 End If
             End Try
 
@@ -167,25 +167,25 @@ Namespace SharePointSync
         ''' under its own element name and sent in the fourth argument.
         ''' </summary>
         Public Function UpdateListFields(ByVal siteUrl As String, ByVal listId As String, ByVal rootFolder As String, ByVal element As Schema.FieldUpdateMethodDescriptor) As Schema.ListResultSchema
-            Dim listsElement As Lists = Nothing
+            Dim listService As Lists = Nothing
             Dim rowElement As XmlElement = Nothing
             Dim updateListsElement As XmlElement = Nothing
             Dim updateListSchema As Schema.ListResultSchema = Nothing
             Try
-                listsElement = New Lists()
-                listsElement.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
-                listsElement.Credentials = Me.Credentials
-                _context.ApplyFormsCookie(listsElement)
+                listService = New Lists()
+                listService.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
+                listService.Credentials = Me.Credentials
+                _context.ApplyFormsCookie(listService)
                 rowElement = XmlConverter(Of Schema.FieldUpdateMethodDescriptor).ToXmlElement(element, StringTable.FieldMethodElementName())
-                updateListsElement = listsElement.UpdateList(listId, Nothing, Nothing, rowElement, Nothing, rootFolder)
+                updateListsElement = listService.UpdateList(listId, Nothing, Nothing, rowElement, Nothing, rootFolder)
                 updateListSchema = XmlConverter(Of Schema.ListResultSchema).ToObject(updateListsElement)
             Catch soapEx As System.Web.Services.Protocols.SoapException
                 LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.LogMessage4(), soapEx.Message, soapEx.Detail.InnerText, siteUrl, listId, rootFolder)
                 Throw New AreaException(soapEx.Detail.InnerText)
             Finally
-                If Not listsElement Is Nothing Then
-                    listsElement.Dispose()
-                    listsElement = Nothing
+                If Not listService Is Nothing Then
+                    listService.Dispose()
+                    listService = Nothing
                 End If
             End Try
             Return updateListSchema
@@ -196,14 +196,14 @@ Namespace SharePointSync
         ''' batch element, not as a separate argument.
         ''' </summary>
         Friend Function ExecuteListBatch(ByVal siteUrl As String, ByVal webUrl As String, ByVal listId As String, ByVal version As String, ByVal element As Schema.XMethodListItem) As Xml.XmlElement
-            Dim listsElement As Lists = Nothing
+            Dim listService As Lists = Nothing
             Dim batchSchema As Schema.XBatchListItem = Nothing
             Dim updateListElement As XmlElement = Nothing
             Try
-                listsElement = New Lists()
-                listsElement.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
-                listsElement.Credentials = Me.Credentials
-                _context.ApplyFormsCookie(listsElement)
+                listService = New Lists()
+                listService.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
+                listService.Credentials = Me.Credentials
+                _context.ApplyFormsCookie(listService)
                 batchSchema = New Schema.XBatchListItem()
                 batchSchema.ListVersion = version
                 batchSchema.Method = element
@@ -215,14 +215,14 @@ Namespace SharePointSync
                 ' An empty element name is passed here, unlike the calls that name their root
                 ' explicitly.
                 Dim batchElement As XmlElement = XmlConverter(Of Schema.XBatchListItem).ToXmlElement(batchSchema, "")
-                updateListElement = listsElement.UpdateListItems(listId, batchElement)
+                updateListElement = listService.UpdateListItems(listId, batchElement)
             Catch soapEx As System.Web.Services.Protocols.SoapException
                 LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.LogMessage5(), soapEx.Message, soapEx.Detail.InnerText, siteUrl, webUrl, listId, version)
                 Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
-                If Not listsElement Is Nothing Then
-                    listsElement.Dispose()
-                    listsElement = Nothing
+                If Not listService Is Nothing Then
+                    listService.Dispose()
+                    listService = Nothing
                 End If
             End Try
             Return updateListElement
@@ -234,14 +234,14 @@ Namespace SharePointSync
         ''' the same as the single-item overload.
         ''' </summary>
         Friend Function ExecuteListBatch(ByVal siteUrl As String, ByVal webUrl As String, ByVal listId As String, ByVal version As String, ByVal element As List(Of Schema.XMethodListItem)) As Xml.XmlElement
-            Dim listsElement As Lists = Nothing
+            Dim listService As Lists = Nothing
             Dim batchSchema As Schema.XBatchListItemEx = Nothing
             Dim updateListElement As XmlElement = Nothing
             Try
-                listsElement = New Lists()
-                listsElement.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
-                listsElement.Credentials = Me.Credentials
-                _context.ApplyFormsCookie(listsElement)
+                listService = New Lists()
+                listService.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
+                listService.Credentials = Me.Credentials
+                _context.ApplyFormsCookie(listService)
                 batchSchema = New Schema.XBatchListItemEx
                 batchSchema.ListVersion = version
                 batchSchema.Method = element
@@ -249,14 +249,14 @@ Namespace SharePointSync
                     batchSchema.RootFolder = webUrl
                 End If
                 Dim batchElement As XmlElement = XmlConverter(Of Schema.XBatchListItemEx).ToXmlElement(batchSchema, "")
-                updateListElement = listsElement.UpdateListItems(listId, batchElement)
+                updateListElement = listService.UpdateListItems(listId, batchElement)
             Catch soapEx As System.Web.Services.Protocols.SoapException
                 LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.LogMessage6(), soapEx.Message, soapEx.Detail.InnerText, siteUrl, webUrl, listId, version)
                 Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
-                If Not listsElement Is Nothing Then
-                    listsElement.Dispose()
-                    listsElement = Nothing
+                If Not listService Is Nothing Then
+                    listService.Dispose()
+                    listService = Nothing
                 End If
             End Try
             Return updateListElement
@@ -267,14 +267,14 @@ Namespace SharePointSync
         ''' sending. No RootFolder is set here, unlike ExecuteListBatch.
         ''' </summary>
         Public Function ExecuteListItemCommand(ByVal siteUrl As String, ByVal listId As String, ByVal version As String, ByVal element As Schema.XMethodListItem) As Object
-            Dim listsElement As Lists = Nothing
+            Dim listService As Lists = Nothing
             Dim deletedRowElement As XmlElement = Nothing
             Dim batchElement As Schema.XBatchListItem = Nothing
             Try
-                listsElement = New Lists()
-                listsElement.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
-                listsElement.Credentials = Me.Credentials
-                _context.ApplyFormsCookie(listsElement)
+                listService = New Lists()
+                listService.Url = SharePointRequestClient.BuildManagementUrl(siteUrl, SharePointRequestClient.ManagementType.List)
+                listService.Credentials = Me.Credentials
+                _context.ApplyFormsCookie(listService)
                 batchElement = New Schema.XBatchListItem()
                 batchElement.ListVersion = version
                 batchElement.Method = element
@@ -282,14 +282,14 @@ Namespace SharePointSync
                 ' so the caller's object can carry the new Cmd after the call.
                 batchElement.Method.Cmd = StringTable.DecodedText422()
                 Dim XbatchElement As XmlElement = XmlConverter(Of Schema.XBatchListItem).ToXmlElement(batchElement, "")
-                deletedRowElement = listsElement.UpdateListItems(listId, XbatchElement)
+                deletedRowElement = listService.UpdateListItems(listId, XbatchElement)
             Catch soapEx As System.Web.Services.Protocols.SoapException
                 LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.LogMessage7(), soapEx.Detail.InnerText, siteUrl, listId, version)
                 Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
-                If Not listsElement Is Nothing Then
-                    listsElement.Dispose()
-                    listsElement = Nothing
+                If Not listService Is Nothing Then
+                    listService.Dispose()
+                    listService = Nothing
                 End If
             End Try
             Return deletedRowElement

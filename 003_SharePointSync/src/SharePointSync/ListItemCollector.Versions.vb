@@ -510,21 +510,21 @@ Partial Public Class ListItemCollector
     ''' case. Returns areaGuid itself for an empty Weburl, and Guid.Empty when no match is found or
     ''' the top-level lookup fails.
     ''' </summary>
-    Friend Function FindAreaGuidByUrl(ByVal listAsmxInstance As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaService, ByVal areaGuid As Guid, ByVal Weburl As String) As Guid
+    Friend Function FindAreaGuidByUrl(ByVal areaService As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaService, ByVal areaGuid As Guid, ByVal Weburl As String) As Guid
         If Weburl = String.Empty Then
             Return areaGuid
         Else
             Try
-                Dim _subAreas() As Guid = listAsmxInstance.GetSubAreas(areaGuid)
+                Dim _subAreas() As Guid = areaService.GetSubAreas(areaGuid)
                 For Each _subareaItems As Guid In _subAreas
                     Try
                         ' Each visited sub-area costs one GetAreaData call, plus one GetSubAreas
                         ' call when the search goes down into it.
-                        Dim _areainfo As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaData = listAsmxInstance.GetAreaData(_subareaItems)
+                        Dim _areainfo As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaData = areaService.GetAreaData(_subareaItems)
                         If String.Compare(Weburl, _areainfo.WebUrl, True) = 0 Then
                             Return _subareaItems
                         Else
-                            Dim _areaguid As Guid = FindAreaGuidByUrl(listAsmxInstance, _subareaItems, Weburl)
+                            Dim _areaguid As Guid = FindAreaGuidByUrl(areaService, _subareaItems, Weburl)
                             ' Guid.Empty marks "not found in this branch", so the search moves on
                             ' to the next sibling.
                             If Not _areaguid.Equals(Guid.Empty) Then

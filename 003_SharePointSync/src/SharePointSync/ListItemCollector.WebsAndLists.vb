@@ -25,12 +25,12 @@ Partial Public Class ListItemCollector
     Dim siteDataServer As Pelvera.Office.SharePoint.Remoting.SiteDataManagement.SiteData = Nothing
     Dim Web As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebMetadata = Nothing
 
-    Dim arrWNT() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebWithTime = Nothing
-    Dim arrHNT() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sListWithTime = Nothing
-    Dim arrFPU() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sFPUrl = Nothing
-    Dim strWebId As String = Nothing
-    Dim arrId() As String = Nothing
-    Dim arrMeetingId() As String = Nothing
+    Dim arrWebs() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebWithTime = Nothing
+    Dim arrLists() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sListWithTime = Nothing
+    Dim arrFPUrls() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sFPUrl = Nothing
+    Dim strRoles As String = Nothing
+    Dim arrRolesUsers() As String = Nothing
+    Dim arrRolesGroups() As String = Nothing
 
     Try
 
@@ -39,7 +39,7 @@ Partial Public Class ListItemCollector
       siteDataServer.Credentials = Me.Credentials
 
       _context.ApplyFormsCookie(siteDataServer)
-      siteDataServer.GetWeb(Web, arrWNT, arrHNT, arrFPU, strWebId, arrId, arrMeetingId)
+      siteDataServer.GetWeb(Web, arrWebs, arrLists, arrFPUrls, strRoles, arrRolesUsers, arrRolesGroups)
 
     Catch ex As Exception
 

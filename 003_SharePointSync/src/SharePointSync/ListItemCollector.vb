@@ -28,7 +28,7 @@ Namespace SharePointSync
     Friend Function GetSearchServiceInfo(ByVal request As SearchRequest) As SearchServiceInfo
       Dim message As String
       Dim service As Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryService = Nothing
-      Dim saveManualStatus As String = String.Empty
+      Dim serviceStatus As String = String.Empty
       Dim serviceType As SearchServiceType = SearchServiceType.None
 
       ' The cast sits outside the Try, so a request of another type throws InvalidCastException to
@@ -40,7 +40,7 @@ Namespace SharePointSync
         service.Url = searchRequest.Url + StringTable.buv()
         service.Credentials = Credentials
         _context.ApplyFormsCookie(service)
-        saveManualStatus = service.Status()
+        serviceStatus = service.Status()
         serviceType = SearchServiceType.EnterpriseSearch
       Catch exp As Exception
         'During migration there may be Enterprise Search service not running,
@@ -51,7 +51,7 @@ Namespace SharePointSync
           ' Only the URL changes, to the standard search endpoint. Reaching here means enterprise
           ' search did not answer.
           service.Url = searchRequest.Url + StringTable.buw()
-          saveManualStatus = service.Status()
+          serviceStatus = service.Status()
           serviceType = SearchServiceType.StandardSearch
         Catch ex As Exception
           message = ex.Message
@@ -71,7 +71,7 @@ Namespace SharePointSync
 
       ' message stays Nothing whenever the enterprise check succeeded. serviceType stays None when
       ' both checks failed. The status match ignores case.
-      Return New Search.SearchServiceResult(_context, searchRequest.Url, serviceType, String.Compare(saveManualStatus, StringTable.cbw(), True) = 0, message)
+      Return New Search.SearchServiceResult(_context, searchRequest.Url, serviceType, String.Compare(serviceStatus, StringTable.cbw(), True) = 0, message)
     End Function
 
     Friend Sub CollectSearchProperties(ByVal request As MetadataRequest)
@@ -220,7 +220,7 @@ Namespace SharePointSync
       End Try
     End Sub
 
-    Public Sub AddUsersToGroup(ByVal web As String, ByVal roleDef As String, ByVal strObjType As DefinitionType, ByVal users As Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor)
+    Public Sub AddUsersToGroup(ByVal web As String, ByVal roleDef As String, ByVal objectType As DefinitionType, ByVal users As Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor)
       Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
@@ -230,11 +230,11 @@ Namespace SharePointSync
         _context.ApplyFormsCookie(userGroupManagement)
         ' Serialization errors are not SoapException, so they propagate unwrapped.
         userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).ToXmlElement(users, StringTable.cbk()), XmlElement)
-        ' The user collection is serialized before this branch. For any other strObjType nothing
+        ' The user collection is serialized before this branch. For any other objectType nothing
         ' is sent and no error is raised.
-        If strObjType = DefinitionType.SharePointGroup Then
+        If objectType = DefinitionType.SharePointGroup Then
           userGroupManagement.AddUserCollectionToGroup(roleDef, userElement)
-        ElseIf strObjType = DefinitionType.RoleDefinition Then
+        ElseIf objectType = DefinitionType.RoleDefinition Then
           userGroupManagement.AddUserCollectionToRole(roleDef, userElement)
         End If
       Catch ex As SoapException
@@ -415,8 +415,8 @@ Namespace SharePointSync
     End Function
 
     Public Function ResolveObjectByUrl(ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
-      Dim objectType As ServerConnection.ObjectSearcher = Nothing
-      Dim webURL As ServerConnection = Nothing
+      Dim searcher As ServerConnection.ObjectSearcher = Nothing
+      Dim connection As ServerConnection = Nothing
 
       Dim objectLoc As String = ""
 
@@ -425,32 +425,32 @@ Namespace SharePointSync
       type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
       Try
         '1.Must be accessible
-        webURL = _context.ResolveSiteUrl(location, objectLoc)
+        connection = _context.ResolveSiteUrl(location, objectLoc)
 
         ' A location that matches the web URL ignoring case, or that leaves no object path after
         ' site resolution, is treated as the web itself.
-        If String.Compare(location, webURL.WebUrl, True, CultureInfo.InvariantCulture) = 0 OrElse objectLoc = "" Then ' Check for the Web location
+        If String.Compare(location, connection.WebUrl, True, CultureInfo.InvariantCulture) = 0 OrElse objectLoc = "" Then ' Check for the Web location
           type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Web
         Else
           'Check the Type of Objects
-          objectType = New ServerConnection.ObjectSearcher(webURL, location)
-          objectType.Search(Pelvera.Office.SharePoint.Remoting.RequestManagement.SearchType.Any)
-          type = objectType.ObjectType
+          searcher = New ServerConnection.ObjectSearcher(connection, location)
+          searcher.Search(Pelvera.Office.SharePoint.Remoting.RequestManagement.SearchType.Any)
+          type = searcher.ObjectType
         End If
 
         Select Case type
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
             Return Nothing
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Web
-            Return webURL
+            Return connection
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.File
-            Return objectType.File
+            Return searcher.File
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Folder
-            Return objectType.Folder
+            Return searcher.Folder
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.List
-            Return objectType.List
+            Return searcher.List
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.ListItem
-            Return objectType.ListItem
+            Return searcher.ListItem
           Case Else
             Return Nothing
         End Select
@@ -459,12 +459,12 @@ Namespace SharePointSync
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.bvb(), StringTable.п(), location, exp.Message)
       Finally
         ' The web is released only when nothing is returned; a returned object keeps using it.
-        If Not webURL Is Nothing AndAlso type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown Then
-          webURL.CloseConnection()
-          webURL.Dispose()
-          webURL = Nothing
+        If Not connection Is Nothing AndAlso type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown Then
+          connection.CloseConnection()
+          connection.Dispose()
+          connection = Nothing
         End If
-        objectType = Nothing
+        searcher = Nothing
       End Try
 
       Return Nothing
@@ -474,34 +474,34 @@ Namespace SharePointSync
 
     ''' <summary>
     ''' No site resolution happens here; the search runs against the given context. A Web match
-    ''' returns webOrType.Connection rather than a new connection. Errors are logged and Nothing is
+    ''' returns listContext.Connection rather than a new connection. Errors are logged and Nothing is
     ''' returned.
     ''' </summary>
-    Public Function ResolveObjectByReference(ByVal webOrType As ListContext, ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
+    Public Function ResolveObjectByReference(ByVal listContext As ListContext, ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
 
       Dim objectPath As String = ""
-      Dim objectType As ServerConnection.ObjectSearcher = Nothing
+      Dim searcher As ServerConnection.ObjectSearcher = Nothing
 
       type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
       Try
         'Check the Type of Objects
-        objectType = New ServerConnection.ObjectSearcher(webOrType, location)
-        objectType.Search(Pelvera.Office.SharePoint.Remoting.RequestManagement.SearchType.Any)
-        type = objectType.ObjectType
+        searcher = New ServerConnection.ObjectSearcher(listContext, location)
+        searcher.Search(Pelvera.Office.SharePoint.Remoting.RequestManagement.SearchType.Any)
+        type = searcher.ObjectType
 
         Select Case type
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown
             Return Nothing
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Web
-            Return webOrType.Connection
+            Return listContext.Connection
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.File
-            Return objectType.File
+            Return searcher.File
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Folder
-            Return objectType.Folder
+            Return searcher.Folder
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.List
-            Return objectType.List
+            Return searcher.List
           Case Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.ListItem
-            Return objectType.ListItem
+            Return searcher.ListItem
           Case Else
             Return Nothing
         End Select
@@ -509,7 +509,7 @@ Namespace SharePointSync
       Catch exp As Exception
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.bvb(), StringTable.cbb(), location, exp.Message)
       Finally
-        objectType = Nothing
+        searcher = Nothing
       End Try
       Return Nothing
     End Function
