@@ -112,7 +112,7 @@ Namespace SharePointSync
             Private _fieldsElement As XmlElement = Nothing
             Private _countsElement As XmlElement = Nothing
             Private _metaElement As XmlElement = Nothing
-            Private _firstRow As Integer
+            Private _localeId As Integer
             Private _lastRow As Integer
             Private _dataSet As DataSet
             Private metadataSchemaTable As DataTable
@@ -126,10 +126,10 @@ Namespace SharePointSync
             Private _cachedValue As String
             Private _batchRowCount As Integer
             Private _rowsRead As Integer
-            Private _listFlags As Integer
-            Private _columnOffset As Integer
+            Private _baseTemplate As Integer
+            Private _baseType As Integer
             Private _columnKey As String
-            Private _isRunning As Boolean = False
+            Private _isRetrying As Boolean = False
             Private _queryFilter As String = String.Empty
             Private _hasPaging As Boolean
             Private _startTime As DateTime
@@ -292,8 +292,8 @@ Namespace SharePointSync
                         ' either way the outer Catch ends the collection.
                         Me._listUrlSuffix = listElement.Attributes(StringTable.DecodeText7966x20()).Value
 
-                        Me._listFlags = listElement.Attributes(StringTable.DecodeText35400x28()).Value
-                        Me._columnOffset = listElement.Attributes(StringTable.DecodeText29572x16()).Value
+                        Me._baseTemplate = listElement.Attributes(StringTable.DecodeText35400x28()).Value
+                        Me._baseType = listElement.Attributes(StringTable.DecodeText29572x16()).Value
 
                         If sink.RelativeUrl = String.Empty Then
                             Me._listTitle = Me._listUrlSuffix
@@ -357,7 +357,7 @@ Namespace SharePointSync
 
                         ' Takes the first element of each name. An absent element or non-numeric
                         ' text throws and ends the collection.
-                        Me._firstRow = Convert.ToInt32(Me._countsElement.GetElementsByTagName(StringTable.DecodeText7064x12())(0).InnerXml)
+                        Me._localeId = Convert.ToInt32(Me._countsElement.GetElementsByTagName(StringTable.DecodeText7064x12())(0).InnerXml)
                         Me._lastRow = Convert.ToInt32(Me._countsElement.GetElementsByTagName(StringTable.DecodeText6940x16())(0).InnerXml)
 
                         Me._metaElement = listElement(StringTable.DecodeText14520x28())

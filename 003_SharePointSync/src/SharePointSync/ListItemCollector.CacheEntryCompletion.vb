@@ -25,7 +25,7 @@ Namespace SharePointSync
                 ' calls OnEndCollect on the sink and sets _completionEvent. The paging and retry
                 ' paths instead send another request and leave both untouched.
                 If e.Cancelled = True Then
-                    _isRunning = False
+                    _isRetrying = False
                     _isCollecting = False
                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.CollectCancelledText())
                     _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
@@ -38,24 +38,24 @@ Namespace SharePointSync
                                 ' A cancelled request ends as EndByError, not EndByCancel, and is
                                 ' never retried.
                                 If webEx.Status = WebExceptionStatus.RequestCanceled Then
-                                    _isRunning = False
+                                    _isRetrying = False
                                     _isCollecting = False
                                     _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                     _completionEvent.Set()
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RequestCancelledText())
                                     Return
                                 Else
-                                    ' _isRunning doubles as the retry marker here. False means
+                                    ' _isRetrying is the retry marker. False means
                                     ' this is the first network failure since the last good page,
                                     ' so the request is sent once more. A second failure in a row
                                     ' ends the collection with EndByError. A good page resets the
                                     ' marker, so every page gets one retry.
-                                    If Not _isRunning Then
+                                    If Not _isRetrying Then
                                         ' The retry waits 10,000 ms, 10 seconds, on the thread
                                         ' that raised the completion event before sending the
                                         ' request again.
                                         System.Threading.Thread.Sleep(10000)
-                                        _isRunning = True
+                                        _isRetrying = True
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RetryRequestText(), webEx.Message, _collectSink.Url, _collectSink.RelativeUrl)
                                         RequestItemsAsync()
                                     Else
@@ -68,7 +68,7 @@ Namespace SharePointSync
                                     Return
                                 End If
                             ElseIf TypeOf (e.Error) Is SoapException Then
-                                _isRunning = False
+                                _isRetrying = False
                                 Dim webEx As SoapException = CType(e.Error, SoapException)
                                 _isCollecting = False
                                 _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
@@ -79,7 +79,7 @@ Namespace SharePointSync
                                 LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapStackTraceText(), webEx.StackTrace)
                                 Return
                             Else
-                                _isRunning = False
+                                _isRetrying = False
                                 _isCollecting = False
                                 _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
@@ -119,7 +119,7 @@ Namespace SharePointSync
                             If e.Result IsNot Nothing Then
                                 ' A good result clears the retry marker so a later network failure
                                 ' is retried again.
-                                _isRunning = False
+                                _isRetrying = False
                                 Dim rootNode As XmlElement = Nothing
                                 Try
                                     ' The reused response document is replaced by each page's
@@ -324,7 +324,7 @@ Namespace SharePointSync
                                                                 End If
 
                                                                 If attributeType = StringTable.DecodedText344() Then
-                                                                    ' _firstRow is the culture identifier for the
+                                                                    ' _localeId is the culture identifier for the
                                                                     ' output. useUserOverride False keeps the culture's
                                                                     ' default patterns whatever the machine user's
                                                                     ' settings, and ToString with a DateTimeFormat gives
@@ -333,7 +333,7 @@ Namespace SharePointSync
                                                                     ' the field catch logs it, and the field keeps the
                                                                     ' raw value stored above.
                                                                     Dim targetDate As DateTime = RemoteApiClient.ParseTimestamp(parsingValue)
-                                                                    Dim currentCulture As CultureInfo = New CultureInfo(_firstRow, False)
+                                                                    Dim currentCulture As CultureInfo = New CultureInfo(_localeId, False)
                                                                     _resultRow(attributeValue) = targetDate.ToString(currentCulture.DateTimeFormat)
                                                                 End If
                                                             Else
@@ -374,8 +374,8 @@ Namespace SharePointSync
                                                 ' the list-level values copied onto it. _isFlagged
                                                 ' carries whether this page announced another page.
                                                 Dim collectedItem As SchemaInfo = New SchemaInfo(nodeLinkValue, sourceUrlValue, linkUrl, indexStr, isFile, _dataSet)
-                                                collectedItem.MajorVersion = _listFlags
-                                                collectedItem.Order = _columnOffset
+                                                collectedItem.MajorVersion = _baseTemplate
+                                                collectedItem.Order = _baseType
                                                 collectedItem.Category = _columnKey
                                                 ' i counts the items of this batch skipped so far,
                                                 ' so _kind is the batch count less those skips. With
@@ -560,14 +560,14 @@ Namespace SharePointSync
             Private _responseDocument As XmlDocument = Nothing
             Private _nextPageToken As String = String.Empty
             Private _resultCount As Long = 1
-            Private _pauseTicks As Long = 100
-            Private _currentPage As Long = 1
+            Private _countStart As Long = 100
+            Private _endCount As Long = 1
             Private _doneEvent As AutoResetEvent
             Private _retryCount As Integer = 0
             Private _responseXml As XmlDocument
             Private _resultElements As XmlNodeList
             Private _fieldValues As Dictionary(Of String, String)
-            Private _fetchedCount As Integer = 0
+            Private _restartCount As Integer = 0
 
             Public Sub New(ByVal client As SharePointRequestClient, ByVal searchRequest As ISearchRequest, Optional ByVal allowCache As Boolean = False)
                 _client = client

@@ -31,9 +31,9 @@ Namespace SharePointSync
                 Try
                     ' The paging values are saved here so a retry can restore them into the query
                     ' before rebuilding it.
-                    _pauseTicks = request.SearchQuery.CountStart
+                    _countStart = request.SearchQuery.CountStart
 
-                    _currentPage = request.SearchQuery.EndCount
+                    _endCount = request.SearchQuery.EndCount
 
                     request.SearchQuery.BuildSearchQuery()
 
@@ -108,8 +108,8 @@ Namespace SharePointSync
                 ' Restores the saved paging values and rebuilds MainQuery, so the resend asks for
                 ' the same window.
                 Try
-                    _searchRequest.SearchQuery.EndCount = _currentPage
-                    _searchRequest.SearchQuery.CountStart = _pauseTicks
+                    _searchRequest.SearchQuery.EndCount = _endCount
+                    _searchRequest.SearchQuery.CountStart = _countStart
                     _searchRequest.SearchQuery.BuildSearchQuery()
                     ' When IsCancelled is true, no resend is made and the run ends.
                     If _context.IsCancelled = True Then
@@ -125,8 +125,8 @@ Namespace SharePointSync
 
             Private Sub RetryStandardSearch()
                 Try
-                    _searchRequest.SearchQuery.EndCount = _currentPage
-                    _searchRequest.SearchQuery.CountStart = _pauseTicks
+                    _searchRequest.SearchQuery.EndCount = _endCount
+                    _searchRequest.SearchQuery.CountStart = _countStart
                     _searchRequest.SearchQuery.BuildSearchQuery()
                     If _context.IsCancelled = True Then
                         Cancel()
@@ -243,17 +243,17 @@ Namespace SharePointSync
                             _retryCount = 0
                             Thread.Sleep(120000)
                             RemoveHandler _enterpriseQuery.QueryCompleted, New Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryCompletedEventHandler(AddressOf Me.OnEnterpriseQueryCompleted)
-                            _currentPage = _currentPage + 100
-                            _fetchedCount = _fetchedCount + 1
+                            _endCount = _endCount + 100
+                            _restartCount = _restartCount + 1
                             ' StartQuery reads the page back from the query, so it is written there.
-                            _searchRequest.SearchQuery.EndCount = _currentPage
-                            ' Restarts happen while _fetchedCount is 1 to 4. Above 5 the run ends.
+                            _searchRequest.SearchQuery.EndCount = _endCount
+                            ' Restarts happen while _restartCount is 1 to 4. Above 5 the run ends.
                             ' At exactly 5 neither branch runs, and the current response is parsed
                             ' below.
-                            If _fetchedCount < 5 Then
+                            If _restartCount < 5 Then
                                 StartQuery(_searchRequest)
                                 Exit Sub
-                            ElseIf _fetchedCount > 5 Then
+                            ElseIf _restartCount > 5 Then
                                 _doneEvent.Set()
                                 Exit Sub
                             End If
@@ -303,16 +303,16 @@ Namespace SharePointSync
                                 ' Declared in the row loop, so a row missing a field, or with an
                                 ' unparsable date, has it empty and not the previous row's value.
                                 Dim sFileExtension As String = String.Empty
-                                Dim fileUIVersionstring As String = String.Empty
+                                Dim fileUrl As String = String.Empty
                                 Dim docListItemID As String = String.Empty
                                 Dim created, modified As Date
                                 created = Nothing
                                 modified = Nothing
                                 Try
-                                    Dim xe As XmlElement = CType(_resultElements.Item(j), XmlElement)
+                                    Dim resultElement As XmlElement = CType(_resultElements.Item(j), XmlElement)
                                     Dim temp As XmlNode
-                                    If Not xe Is Nothing Then
-                                        For Each temp In xe
+                                    If Not resultElement Is Nothing Then
+                                        For Each temp In resultElement
                                             Try
                                                 ' Child 0 holds the property name, stored
                                                 ' upper-cased, and child 2 holds its value. A
@@ -330,7 +330,7 @@ Namespace SharePointSync
                                     End If
 
                                     If _fieldValues.ContainsKey(StringTable.FileUrlKey()) AndAlso Not String.IsNullOrEmpty(_fieldValues(StringTable.FileUrlKey())) Then
-                                        fileUIVersionstring = _fieldValues(StringTable.FileUrlKey())
+                                        fileUrl = _fieldValues(StringTable.FileUrlKey())
                                     End If
 
                                     If _fieldValues.ContainsKey(StringTable.ItemIdKey()) AndAlso Not String.IsNullOrEmpty(_fieldValues(StringTable.ItemIdKey())) Then
@@ -348,14 +348,14 @@ Namespace SharePointSync
                                             If tempstr.Length > 0 Then
                                                 samplestring = tempstr(0)
                                             End If
-                                        Catch x As Exception
-                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.CreatedSplitError(), samplestring, x.Message)
+                                        Catch ex As Exception
+                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.CreatedSplitError(), samplestring, ex.Message)
                                         End Try
 
                                         Try
                                             created = Convert.ToDateTime(samplestring)
-                                        Catch y As Exception
-                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.CreatedDateError(), samplestring, y.Message)
+                                        Catch ex As Exception
+                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.CreatedDateError(), samplestring, ex.Message)
                                         End Try
                                     End If
 
@@ -366,32 +366,32 @@ Namespace SharePointSync
                                             If tempstr.Length > 0 Then
                                                 samplestring = tempstr(0)
                                             End If
-                                        Catch x As Exception
-                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ModifiedSplitError(), samplestring, x.Message)
+                                        Catch ex As Exception
+                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ModifiedSplitError(), samplestring, ex.Message)
                                         End Try
 
                                         Try
                                             modified = Convert.ToDateTime(samplestring)
 
-                                        Catch y As Exception
-                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ModifiedDateError(), samplestring, y.Message)
+                                        Catch ex As Exception
+                                            LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ModifiedDateError(), samplestring, ex.Message)
                                         End Try
                                     End If
 
-                                    Dim sc As New SearchResult(fileUIVersionstring, sFileExtension, created, modified, docListItemID)
+                                    Dim result As New SearchResult(fileUrl, sFileExtension, created, modified, docListItemID)
 
                                     ' Cuts the path at its last separator, dropping the file name.
                                     ' Without a separator, LastIndexOf gives -1 and Substring
                                     ' throws. The row is then logged and skipped.
-                                    If fileUIVersionstring.Contains(StringTable.FolderMarker()) = True Then
-                                        sc.RelativeFilePath = fileUIVersionstring.Substring(0, fileUIVersionstring.LastIndexOf(StringTable.FolderSeparator()))
+                                    If fileUrl.Contains(StringTable.FolderMarker()) = True Then
+                                        result.RelativeFilePath = fileUrl.Substring(0, fileUrl.LastIndexOf(StringTable.FolderSeparator()))
                                     End If
 
                                     ' Every row of one response gets the same value, the TotalRows
                                     ' count.
-                                    sc.RowLoc = _resultCount
+                                    result.RowLoc = _resultCount
 
-                                    _searchRequest.OnCollect(sc)
+                                    _searchRequest.OnCollect(result)
                                 Catch Ex As Exception
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ResultLogCategory(), StringTable.ProcessResultSource(), StringTable.ItemError(), Ex.Message)
                                 Finally
@@ -413,14 +413,14 @@ Namespace SharePointSync
                         _doneEvent.Set()
                     Else
                         ' A resend was already issued above. These values only reach the query
-                        ' through the next RetryEnterpriseSearch, which copies _pauseTicks into
+                        ' through the next RetryEnterpriseSearch, which copies _countStart into
                         ' CountStart.
                         If _retryCount = 3 Then
-                            _pauseTicks = 10
+                            _countStart = 10
                             Exit Sub
                         End If
                         If _retryCount = 5 Then
-                            _pauseTicks = 5
+                            _countStart = 5
                             Exit Sub
                         End If
 

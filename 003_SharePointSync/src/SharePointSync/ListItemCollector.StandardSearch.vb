@@ -10,36 +10,36 @@ Namespace SharePointSync
             ''' _searchRequest.OnCollect. _doneEvent is not set on the paths that issue a retry or
             ''' start a new query.
             ''' </summary>
-            Private Sub ProcessResponse(ByVal e As String)
+            Private Sub ProcessResponse(ByVal response As String)
 
                 Try
 
                     ' The check is <= 5, so up to six retries are made, and both retryable codes
                     ' share one counter. Sleep blocks this thread for 10 s before retrying. Once
                     ' the counter passes 5, these codes fall to the Else branch.
-                    If e.Contains(My.Resources.EnterpriseSearchWCFModule_FaultCodeSearchFailure) And _retryCount <= 5 Then
+                    If response.Contains(My.Resources.EnterpriseSearchWCFModule_FaultCodeSearchFailure) And _retryCount <= 5 Then
                         _retryCount += 1
-                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, e)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, response)
                         Threading.Thread.Sleep(10000)
                         RetryStandardSearch()
                         ' ConnectionString validation failure
-                    ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeConnStringValidationFailure) And _retryCount <= 5 Then
+                    ElseIf response.Contains(My.Resources.SearchWCFModule_FaultCodeConnStringValidationFailure) And _retryCount <= 5 Then
                         _retryCount += 1
-                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, e)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, response)
                         Threading.Thread.Sleep(10000)
                         RetryStandardSearch()
-                    ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeInvalidFAST) Then
+                    ElseIf response.Contains(My.Resources.SearchWCFModule_FaultCodeInvalidFAST) Then
                         ' This branch does not exit. No retry is made, so the counter starts over
                         ' and the response text still goes through the parse below.
                         _searchRequest.SearchQuery.Status = "ERR"
-                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, e)
+                        LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, response)
                         _retryCount = 0
-                    ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeServerTooBusy) Then
+                    ElseIf response.Contains(My.Resources.SearchWCFModule_FaultCodeServerTooBusy) Then
                         ' A busy server or an incomplete crawl ends the run at once, with no
                         ' parsing and no retry.
                         _doneEvent.Set()
                         Exit Sub
-                    ElseIf e.Contains(My.Resources.SearchWCFModule_FaultCodeCrawlIncomplete) Then
+                    ElseIf response.Contains(My.Resources.SearchWCFModule_FaultCodeCrawlIncomplete) Then
                         _doneEvent.Set()
                         Exit Sub
                     Else
@@ -50,12 +50,12 @@ Namespace SharePointSync
                             _retryCount = 0
                             Threading.Thread.Sleep(120000)
                             RemoveHandler _enterpriseQuery.QueryCompleted, AddressOf OnEnterpriseQueryCompleted
-                            _currentPage += 100
-                            _fetchedCount += 1
-                            If _fetchedCount < 5 Then
+                            _endCount += 100
+                            _restartCount += 1
+                            If _restartCount < 5 Then
                                 StartQuery(_searchRequest)
                                 Exit Sub
-                            ElseIf _fetchedCount > 5 Then
+                            ElseIf _restartCount > 5 Then
                                 _doneEvent.Set()
                                 Exit Sub
                             End If
@@ -67,7 +67,7 @@ Namespace SharePointSync
                     If _retryCount = 0 Then
                         Try
                             _responseXml = New Xml.XmlDocument
-                            _responseXml.LoadXml(Pelvera.Office.SharePoint.Remoting.Constants.MethodXmlDeclaration & e)
+                            _responseXml.LoadXml(Pelvera.Office.SharePoint.Remoting.Constants.MethodXmlDeclaration & response)
                             _resultElements = _responseXml.GetElementsByTagName(My.Resources.EnterpriseSearchWCFModule_RowsXMLTag)
                             _countNodes = _responseXml.GetElementsByTagName(My.Resources.EnterpriseSearchWCFModule_RowTag)
                             _resultCount = 0
@@ -97,8 +97,8 @@ Namespace SharePointSync
                                 Dim path As String = String.Empty
                                 Dim author As String = String.Empty
                                 ' MinValue marks a date that was never parsed.
-                                Dim dts As Date = Date.MinValue
-                                Dim dta As Date = Date.MinValue
+                                Dim modified As Date = Date.MinValue
+                                Dim created As Date = Date.MinValue
                                 Try
 
                                     Dim searchRow As Xml.XmlElement = CType(_resultElements.Item(row), Xml.XmlElement)
@@ -145,9 +145,9 @@ Namespace SharePointSync
                                         End Try
 
                                         Try
-                                            ' On failure dts stays MinValue, and the row is still
+                                            ' On failure modified stays MinValue, and the row is still
                                             ' collected.
-                                            dts = Convert.ToDateTime(tempdate)
+                                            modified = Convert.ToDateTime(tempdate)
                                         Catch ex As Exception
                                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_LastModifiedDateStringDateFailure, tempdate, ex.Message)
                                         End Try
@@ -170,13 +170,13 @@ Namespace SharePointSync
                                         End Try
 
                                         Try
-                                            dta = Convert.ToDateTime(tempCreateDate)
+                                            created = Convert.ToDateTime(tempCreateDate)
                                         Catch ex As Exception
                                             LogHost.LoggerProvider.GetLogger().WriteToLog(My.Resources.SearchWCFModule_Log, My.Resources.Title, My.Resources.SearchWCFModule_CreatedDateStringDateFailure, tempCreateDate, ex.Message)
                                         End Try
                                     End If
 
-                                    Dim oSearchData As New Search.SearchResult(path, title, dts, dta, author)
+                                    Dim oSearchData As New Search.SearchResult(path, title, modified, created, author)
                                     ' Every record carries the total count from the response, not
                                     ' its own position.
                                     oSearchData.ResultCount = _resultCount
@@ -206,10 +206,10 @@ Namespace SharePointSync
                         _doneEvent.Set()
                         Exit Sub
                     ElseIf _retryCount = 3 Then
-                        _pauseTicks = 10
+                        _countStart = 10
                         Exit Sub
                     ElseIf _retryCount = 5 Then
-                        _pauseTicks = 5
+                        _countStart = 5
                     End If
 
                 Catch ex As Exception
