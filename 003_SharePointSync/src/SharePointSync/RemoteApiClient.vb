@@ -234,7 +234,7 @@ Namespace SharePointSync
 
             Dim sb As New StringBuilder()
 
-            Dim bln As Boolean = True
+            Dim hasKey As Boolean = True
 
             sb.AppendFormat(StringTable.UploadTemplate(), StringTable.UploadMethodName(), StringTable.DecodeText5412x10(), SharePointRequestClient.EncodeForSharePoint(fileName))
             sb.AppendFormat(StringTable.UploadListTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
@@ -256,18 +256,18 @@ Namespace SharePointSync
                 itemKey = oOutput(StringTable.DecodedText359())
             Else
                 itemKey = StringTable.MissingValueText()
-                bln = False
+                hasKey = False
             End If
 
             oOutput.Clear() : oOutput = Nothing
-            Return bln
+            Return hasKey
         End Function
 
         Friend Function UploadFileAndReadValue(ByVal siteUrl As String, ByVal listName As String, ByVal fileStream As Stream, ByVal fileName As String, ByRef properties As NameValueCollection, ByRef itemKey As String) As Boolean
 
             Dim sb As New StringBuilder()
 
-            Dim bln As Boolean = True
+            Dim hasKey As Boolean = True
             sb.AppendFormat(StringTable.UploadTemplate(), StringTable.UploadMethodName(), StringTable.DecodeText5412x10(), SharePointRequestClient.EncodeForSharePoint(fileName))
             sb.AppendFormat(StringTable.UploadListTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
             Dim strparamXML As String = GetParamXML(properties)
@@ -290,10 +290,10 @@ Namespace SharePointSync
                 If (itemKey(2) = "|"c) Then itemKey = itemKey.Substring(3)
             Else
                 itemKey = StringTable.MissingValueText()
-                bln = False
+                hasKey = False
             End If
 
-            Return bln
+            Return hasKey
         End Function
 
         Friend Function DownloadFileToStream(ByVal siteUrl As String, ByVal fileUrl As String, ByRef properties As NameValueCollection, ByRef fileStream As Stream, ByRef itemKey As String) As Boolean
@@ -596,12 +596,12 @@ Namespace SharePointSync
         ''' </summary>
         Friend Shared Function ParseRecordFields(ByVal source As String, ByRef fields As Hashtable) As Object
             Dim position As Integer
-            Dim rc As String = StringTable.ResultStartTag()
-            position = source.IndexOf(rc)
+            Dim startTag As String = StringTable.ResultStartTag()
+            position = source.IndexOf(startTag)
             If -1 = position Then
                 Return Nothing
             End If
-            source = source.Substring(position + rc.Length)
+            source = source.Substring(position + startTag.Length)
             If source.IndexOf(StringTable.AttributeMarker()) = -1 Then
                 Return Nothing
             End If
@@ -609,7 +609,7 @@ Namespace SharePointSync
             source = source.Substring(1, source.LastIndexOf(StringTable.ElementEnd()) - 1)
 
             Dim text As String
-            Dim slt As String
+            Dim typeCode As String
             While source <> ""
                 Try
                     position = source.IndexOf(StringTable.AttributeMarker(), 2)
@@ -639,12 +639,12 @@ Namespace SharePointSync
                     End If
 
                     If Not String.IsNullOrEmpty(value) Then
-                        slt = value.Substring(0, 1)
+                        typeCode = value.Substring(0, 1)
                         If (value.Length > 2 AndAlso value.ToString()(2) = "|"c) Then
                             value = HttpUtility.HtmlDecode(value.Substring(3))
                         End If
                     End If
-                    If slt = StringTable.SpecialTypeText() Then
+                    If typeCode = StringTable.SpecialTypeText() Then
                         Dim currentlen As Integer = value.Length - 6
                         If (currentlen < 0) Then currentlen = 0
 
@@ -982,10 +982,10 @@ Namespace SharePointSync
                     ' For this type the last 6 characters are cut off. A 10-character value keeps
                     ' 4, and a value of 6 or fewer characters becomes empty.
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen)
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen)
 
                     End If
 
@@ -1060,10 +1060,10 @@ Namespace SharePointSync
                         End If
                     End If
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen).Trim()
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen).Trim()
 
                     End If
 
@@ -1142,10 +1142,10 @@ Namespace SharePointSync
                         End If
                     End If
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen)
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen)
 
                     End If
                     nvcResult.Add(attributeName.Trim(), attributeValue.Trim())
@@ -1262,7 +1262,7 @@ Namespace SharePointSync
 
         Private Function GetParamXML(ByVal oParam As NameValueCollection) As String
 
-            Dim IsSingle As Boolean = True
+            Dim isFirst As Boolean = True
             Dim sbParamXML As New StringBuilder()
 
             sbParamXML.Append(StringTable.DecodeText54x2())
@@ -1270,8 +1270,8 @@ Namespace SharePointSync
             If oParam IsNot Nothing Then
                 For Each sParam As String In oParam.Keys
                     Try
-                        If IsSingle Then
-                            IsSingle = False
+                        If isFirst Then
+                            isFirst = False
                         Else
                             sbParamXML.Append(StringTable.DecodedText341())
                         End If
@@ -1287,7 +1287,7 @@ Namespace SharePointSync
 
             End If
             ' A separator follows the last pair only when at least one pair was started.
-            If Not (IsSingle) Then
+            If Not (isFirst) Then
                 sbParamXML.Append(StringTable.DecodedText341())
             End If
             ' The current user name is always sent twice, under two prefixes, with DecodedText378
@@ -1302,7 +1302,7 @@ Namespace SharePointSync
 
         Private Function GetUserParamXML(ByVal oParam As NameValueCollection) As String
 
-            Dim IsSingle As Boolean = True
+            Dim isFirst As Boolean = True
             Dim sbParamXML As New StringBuilder()
 
             sbParamXML.Append(StringTable.DecodeText54x2())
@@ -1310,8 +1310,8 @@ Namespace SharePointSync
             If oParam IsNot Nothing Then
                 For Each sParam As String In oParam.Keys
                     Try
-                        If IsSingle Then
-                            IsSingle = False
+                        If isFirst Then
+                            isFirst = False
                         Else
                             sbParamXML.Append(StringTable.DecodedText341())
                         End If
@@ -1331,7 +1331,7 @@ Namespace SharePointSync
 
                 Next
             End If
-            If Not (IsSingle) Then
+            If Not (isFirst) Then
                 sbParamXML.Append(StringTable.DecodedText341())
             End If
             sbParamXML.Append(StringTable.UserParamPrefix() + SharePointRequestClient.EncodeForSharePoint(Environment.UserName.Replace(StringTable.DecodedText378(), StringTable.UserNameSeparator())))
@@ -2039,18 +2039,18 @@ Namespace SharePointSync
         End Function
 
         Private Function CreateRequest(ByVal strUrl As String, ByVal params As NameValueCollection) As HttpWebRequest
-            Dim InlineVar As HttpWebRequest = Nothing
+            Dim request As HttpWebRequest = Nothing
 
             Try
                 Dim url As New StringBuilder()
                 BuildQueryString(url, params)
-                InlineVar = DirectCast(WebRequest.Create(url.ToString()), HttpWebRequest)
-                InlineVar.Credentials = _credentials
-                _requestClient.ApplyFormsCookie(InlineVar)
+                request = DirectCast(WebRequest.Create(url.ToString()), HttpWebRequest)
+                request.Credentials = _credentials
+                _requestClient.ApplyFormsCookie(request)
             Catch ex As Exception
                 LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.CreateRequestLogSource(), ex.Message)
             End Try
-            Return InlineVar
+            Return request
         End Function
 
         ''' <summary>
@@ -2059,12 +2059,12 @@ Namespace SharePointSync
         ''' </summary>
         Private Sub BuildQueryString(ByVal sb As StringBuilder, ByVal params As NameValueCollection)
             Try
-                Dim isSingle As Boolean = True
+                Dim isFirst As Boolean = True
                 ' For Each over a NameValueCollection yields its keys in insertion order.
                 For Each sParam As String In params
-                    If isSingle Then
+                    If isFirst Then
                         sb.AppendFormat(StringTable.QueryStringFirstTemplate(), sParam, params(sParam))
-                        isSingle = False
+                        isFirst = False
                     Else
                         sb.AppendFormat(StringTable.QueryStringNextTemplate(), sParam, params(sParam))
                     End If
