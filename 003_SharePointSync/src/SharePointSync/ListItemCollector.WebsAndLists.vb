@@ -202,9 +202,9 @@ Partial Public Class ListItemCollector
           baseType = CInt(node.Attributes.ItemOf(StringTable.DecodeText29572x16()).Value)
           isHidden = CBool(node.Attributes.ItemOf(StringTable.HiddenAttribute()).Value)
 
-          ' With CollectLibrariesOnly set, only lists whose base type is 1 pass. The same
+          ' With CollectLibrariesOnly set, only document libraries pass. The same
           ' comparison fills the library flag of the entry.
-          If Not param.CollectLibrariesOnly OrElse baseType = 1 Then
+          If Not param.CollectLibrariesOnly OrElse baseType = Pelvera.Office.SharePoint.Remoting.SPBaseType.DocumentLibrary Then
             Dim xmlListElement As XmlElement = Nothing
 
             Try
@@ -235,7 +235,7 @@ Partial Public Class ListItemCollector
                       node.Attributes.ItemOf(StringTable.IdAttribute()).Value, _
                       xmlListElement.Attributes.ItemOf(StringTable.CreatedAttribute()).Value, _
                       xmlListElement.Attributes.ItemOf(StringTable.DecodeText7966x20()).Value, _
-                      listUrl, baseType = 1, baseTemplate, baseType))
+                      listUrl, baseType = Pelvera.Office.SharePoint.Remoting.SPBaseType.DocumentLibrary, baseTemplate, baseType))
             End If
           End If
 

@@ -664,8 +664,8 @@ Namespace SharePointSync
         Friend ReadOnly Property IsVersionSupported() As Boolean
             Get
                 ' The property returns True until a version has been read. It returns False only
-                ' once the server reports a VersionFamily of 2 or more.
-                If _siteInfo IsNot Nothing AndAlso CInt(_siteInfo.VersionFamily) >= 2 Then
+                ' once the server reports a VersionFamily of SharePoint2010 or later.
+                If _siteInfo IsNot Nothing AndAlso _siteInfo.VersionFamily >= Pelvera.Office.SharePoint.Remoting.SPVersionFamily.SharePoint2010 Then
                     Return False
                 End If
                 Return True
