@@ -428,9 +428,6 @@ Namespace SharePointSync
                                         _extraElement = Nothing
                                         _queryOptionsElement = Nothing
 
-                                        Dim MetaDataCollectorEndTime As System.DateTime = System.DateTime.Now
-                                        Dim TotalCollectTime As System.TimeSpan = MetaDataCollectorEndTime.Subtract(_startTime)
-
                                         _isCollecting = False
                                         ' The cancel flag checked again here decides between a
                                         ' cancelled and a complete end.

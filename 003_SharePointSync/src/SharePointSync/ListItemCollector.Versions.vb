@@ -73,8 +73,6 @@ Partial Public Class ListItemCollector
                                                                                                              para.ListGuid.ToString, _
                                                                                                              para.ItemID)
                 Dim versionList As XmlNodeList = versionsNode.GetElementsByTagName(StringTable.RowTagText())
-                Dim success As Boolean = True
-                Dim upperBound As Integer = 0
                 For Each versionRow As XmlElement In versionList
                     Try
                         Dim propertyCollection As Hashtable = Nothing
@@ -173,8 +171,6 @@ Partial Public Class ListItemCollector
                 ' A count mismatch means the records cannot be paired one-to-one with the rows.
                 ' The fallback then delivers every row with only its timestamp and file reference.
                 If property_collection.Count = versionList.Count Then
-                    Dim success As Boolean = True
-                    Dim upperBound As Integer = 0
 
                     For Each versionRow As XmlElement In versionList
                         Try
@@ -271,7 +267,6 @@ Partial Public Class ListItemCollector
 
                         Dim hashResult As Hashtable
                         Dim NewNode As XmlElement = _doc.CreateElement(StringTable.CustomNodeText())
-                        Dim SubNewNode As XmlElement = _doc.CreateElement(StringTable.SubCustomNodeText())
 
 
                         For i As Integer = ResultList.Count To 1 Step -1
@@ -359,7 +354,6 @@ Partial Public Class ListItemCollector
                     _doc.LoadXml(StringTable.EmptyDocumentText())
 
                     Dim NewNode As Xml.XmlElement = _doc.CreateElement(StringTable.CustomNodeText())
-                    Dim SubNewNode As Xml.XmlElement = _doc.CreateElement(StringTable.SubCustomNodeText())
 
                     For i As Integer = resultListDocChanges.Count - 1 To 1 Step -1
                         Dim rowsResult As Xml.XmlElement = Nothing
@@ -466,7 +460,6 @@ Partial Public Class ListItemCollector
     ''' </summary>
     Friend Sub CollectListItems(ByVal para As ListRequest)
         Dim listNode As XmlElement
-        Dim listsWs As Pelvera.Office.SharePoint.Remoting.ListManagement.Lists = Nothing
         Dim webRelatedListNode As XmlElement = Nothing
         listNode = Nothing
 

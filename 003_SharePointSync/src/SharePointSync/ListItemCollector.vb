@@ -31,13 +31,9 @@ Namespace SharePointSync
       Dim serviceStatus As String = String.Empty
       Dim serviceType As SearchServiceType = SearchServiceType.None
 
-      ' The cast sits outside the Try, so a request of another type throws InvalidCastException to
-      ' the caller.
-      Dim searchRequest As Search.SiteSearchTarget = CType(request, Search.SiteSearchTarget)
-
       Try
         service = New Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryService()
-        service.Url = searchRequest.Url + StringTable.buv()
+        service.Url = request.Url + StringTable.buv()
         service.Credentials = Credentials
         _context.ApplyFormsCookie(service)
         serviceStatus = service.Status()
@@ -50,7 +46,7 @@ Namespace SharePointSync
           ' This reuses the proxy built above, so its credentials and forms cookie still apply.
           ' Only the URL changes, to the standard search endpoint. Reaching here means enterprise
           ' search did not answer.
-          service.Url = searchRequest.Url + StringTable.buw()
+          service.Url = request.Url + StringTable.buw()
           serviceStatus = service.Status()
           serviceType = SearchServiceType.StandardSearch
         Catch ex As Exception
@@ -71,7 +67,7 @@ Namespace SharePointSync
 
       ' message stays Nothing whenever the enterprise check succeeded. serviceType stays None when
       ' both checks failed. The status match ignores case.
-      Return New Search.SearchServiceResult(_context, searchRequest.Url, serviceType, String.Compare(serviceStatus, StringTable.cbw(), True) = 0, message)
+      Return New Search.SearchServiceResult(_context, request.Url, serviceType, String.Compare(serviceStatus, StringTable.cbw(), True) = 0, message)
     End Function
 
     Friend Sub CollectSearchProperties(ByVal request As MetadataRequest)
@@ -156,8 +152,6 @@ Namespace SharePointSync
     ''' methods below follow the same rule.
     ''' </summary>
     Public Sub AddRoleDefinition(ByVal web As String, ByVal roleDef As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
-      Dim roleDefElement As XmlElement = Nothing
-      Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
         userGroupManagement = New Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup()
@@ -177,8 +171,6 @@ Namespace SharePointSync
     End Sub
 
     Public Sub RemoveRoleFromGroup(ByVal web As String, ByVal roleDefinitionName As String)
-      Dim roleDefElement As XmlElement = Nothing
-      Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
         userGroupManagement = New Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup()
@@ -198,8 +190,6 @@ Namespace SharePointSync
     End Sub
 
     Public Sub UpdateRoleDefinition(ByVal web As String, ByVal roleDef As String, ByVal roleDefinition As Pelvera.Office.SharePoint.Remoting.Schema.XRoleDef)
-      Dim roleDefElement As XmlElement = Nothing
-      Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
       Try
         userGroupManagement = New Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup()
@@ -229,7 +219,7 @@ Namespace SharePointSync
         userGroupManagement.Credentials = Credentials
         _context.ApplyFormsCookie(userGroupManagement)
         ' Serialization errors are not SoapException, so they propagate unwrapped.
-        userElement = CType(SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).ToXmlElement(users, StringTable.cbk()), XmlElement)
+        userElement = SerializationHelpers.XmlConverter(Of Pelvera.Office.SharePoint.Remoting.Schema.AddUserDescriptor).ToXmlElement(users, StringTable.cbk())
         ' The user collection is serialized before this branch. For any other objectType nothing
         ' is sent and no error is raised.
         If objectType = DefinitionType.SharePointGroup Then
@@ -249,7 +239,6 @@ Namespace SharePointSync
     End Sub
 
     Public Sub CreateGroup(ByVal web As String, ByVal group As Pelvera.Office.SharePoint.Remoting.Schema.XGroupAdd)
-      Dim userElement As XmlElement = Nothing
       Dim userGroupManagement As Pelvera.Office.SharePoint.Remoting.UserGroupManagement.UserGroup = Nothing
 
       Try
@@ -479,7 +468,6 @@ Namespace SharePointSync
     ''' </summary>
     Public Function ResolveObjectByReference(ByVal listContext As ListContext, ByVal location As String, ByRef type As Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType) As IRemoteItem
 
-      Dim objectPath As String = ""
       Dim searcher As ServerConnection.ObjectSearcher = Nothing
 
       type = Pelvera.Office.SharePoint.Remoting.RequestManagement.RemoteObjectType.Unknown

@@ -357,7 +357,6 @@ Namespace SharePointSync
         Friend Function DownloadToWriter(ByVal fileUrl As String, ByVal writer As BinaryWriter) As Boolean
 
             Dim bReturn As Boolean
-            Dim strListName As String = ""
             bReturn = True
             If Not SendRequest(fileUrl, writer) Then _
                 Throw New Exception(outputMessage)
@@ -724,7 +723,6 @@ Namespace SharePointSync
         End Sub
 
         Private Sub CollectBooleanFields(ByVal fieldNodes As XmlNodeList)
-            Dim fieldName As String = String.Empty
             Try
                 If fieldNodes.Count > 0 Then
                     For Each fieldElement As XmlElement In fieldNodes
@@ -745,7 +743,6 @@ Namespace SharePointSync
         ''' _records must have been created before this is called.
         ''' </summary>
         Private Sub ReadRows(ByVal xmlDoc As XmlDocument)
-            Dim HashItems As New Hashtable()
             Dim oFieldAttributes As New Hashtable()
             Dim oFieldName As String
             Dim oFieldValue As String
@@ -796,7 +793,6 @@ Namespace SharePointSync
         ''' only in later rows.
         ''' </summary>
         Private Sub ReadRows(ByVal xmlDoc As XmlDocument, ByRef out As Hashtable)
-            Dim oFieldAttributes As New Hashtable()
             Dim oFieldName As String
             Dim oFieldValue As String
 
@@ -1876,7 +1872,6 @@ Namespace SharePointSync
             Dim Success As Boolean = False
             Dim request As HttpWebRequest = Nothing
             Dim response As HttpWebResponse = Nothing
-            Dim requestStream As Stream = Nothing
             Dim responseStream As Stream = Nothing
             Dim reader As StreamReader = Nothing
 
@@ -2348,7 +2343,6 @@ Namespace SharePointSync
         End Function
 
         Public Function LoadRecordDictionary(ByVal siteUrl As String, ByVal listTitle As String, ByVal listName As String, ByVal pagingInfo As String, ByVal viewName As String, ByVal rowLimit As Integer) As Dictionary(Of String, Hashtable)
-            Dim oRecord As New Hashtable()
             Dim xmlDoc As New XmlDocument()
             xmlDoc.XmlResolver = Nothing
             ' A new dictionary is created on each call; one returned earlier is not changed
@@ -2368,7 +2362,6 @@ Namespace SharePointSync
         End Function
 
         Public Function LoadRecordDictionaryBuffered(ByVal siteUrl As String, ByVal listTitle As String, ByVal listName As String, ByVal pagingInfo As String, ByVal viewName As String, ByVal rowLimit As Integer, ByVal buffer As StringBuilder) As Dictionary(Of String, Hashtable)
-            Dim oRecord As New Hashtable()
             Dim xmlDoc As New XmlDocument()
             xmlDoc.XmlResolver = Nothing
             _records = New Dictionary(Of String, Hashtable)()
