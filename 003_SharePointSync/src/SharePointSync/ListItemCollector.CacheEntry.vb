@@ -41,9 +41,9 @@ Namespace SharePointSync
                 ret = listsWebService.UpdateList(webServiceUrl, update, Nothing, Nothing, Nothing, relativeUrl)
                 objrow = XmlConverter(Of ListResultSchema).ToObject(ret)
 
-            Catch webex As SoapException
-                LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryError(), StringTable.DecodedText014(), webex.Message, webex.Detail.InnerText, listUrl, webServiceUrl, relativeUrl)
-                Throw New AreaException(webex.Detail.InnerText, webex)
+            Catch soapEx As SoapException
+                LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryError(), StringTable.DecodedText014(), soapEx.Message, soapEx.Detail.InnerText, listUrl, webServiceUrl, relativeUrl)
+                Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
 
                 If Not listsWebService Is Nothing Then
@@ -71,9 +71,9 @@ Namespace SharePointSync
 
                 listsWebService.DeleteAttachment(listGuid, itemID, fileUrl)
 
-            Catch webex As SoapException
-                LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryError(), StringTable.DeleteAttachmentErrorMessage(), webex.Message, webex.Detail.InnerText, strListUrl, listGuid, itemID, fileUrl)
-                Throw New AreaException(webex.Detail.InnerText, webex)
+            Catch soapEx As SoapException
+                LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryError(), StringTable.DeleteAttachmentErrorMessage(), soapEx.Message, soapEx.Detail.InnerText, strListUrl, listGuid, itemID, fileUrl)
+                Throw New AreaException(soapEx.Detail.InnerText, soapEx)
             Finally
 
 
@@ -105,10 +105,10 @@ Namespace SharePointSync
             Private _document As XmlDocument
             Private _responseXml As XmlDocument
             Private _commandXml As XmlDocument
-            Private _queryElement As XmlElement
+            Private _optionsElement As XmlElement
             Private _extraElement As XmlElement
             Private _queryOptionsElement As XmlElement
-            Private _settingsElement As XmlElement
+            Private _queryElement As XmlElement
             Private _fieldsElement As XmlElement = Nothing
             Private _countsElement As XmlElement = Nothing
             Private _metaElement As XmlElement = Nothing
@@ -128,7 +128,7 @@ Namespace SharePointSync
             Private _rowsRead As Integer
             Private _baseTemplate As Integer
             Private _baseType As Integer
-            Private _columnKey As String
+            Private _listUrl As String
             Private _isRetrying As Boolean = False
             Private _queryFilter As String = String.Empty
             Private _hasPaging As Boolean
@@ -188,7 +188,7 @@ Namespace SharePointSync
             Private Sub CollectItems(ByVal sink As ICollectionLifecycle, Optional ByVal includeHidden As Boolean = True)
 
                 Me._document = New XmlDocument
-                Me._queryElement = Me._document.CreateElement(StringTable.DecodeText682x24())
+                Me._optionsElement = Me._document.CreateElement(StringTable.DecodeText682x24())
                 Me._responseXml = New XmlDocument
                 Me._commandXml = New XmlDocument
                 Me._commandXml.LoadXml(StringTable.CommandDocumentXml())
@@ -199,8 +199,8 @@ Namespace SharePointSync
                 sink.OnPrepareCollect()
 
                 Try
-                    Me._settingsElement = Me._document.CreateElement(StringTable.QueryElementName())
-                    Me._settingsElement.InnerXml = StringTable.EmptyTagXml()
+                    Me._queryElement = Me._document.CreateElement(StringTable.QueryElementName())
+                    Me._queryElement.InnerXml = StringTable.EmptyTagXml()
 
                     Me._queryFilter = String.Empty
                     Me._fieldsElement = Nothing
@@ -210,12 +210,12 @@ Namespace SharePointSync
                         Try
 
                             ' Errors in the view query only log a warning. The filter keeps the
-                            ' fragments appended before the failure, and the settings keep their
+                            ' fragments appended before the failure, and the query keeps its
                             ' empty default.
                             If sink.ViewQuery.Query Is Nothing OrElse sink.ViewQuery.Query.Trim() = String.Empty Then
-                                Me._settingsElement.InnerXml = StringTable.EmptyTagXml()
+                                Me._queryElement.InnerXml = StringTable.EmptyTagXml()
                             Else
-                                Me._settingsElement.InnerXml = sink.ViewQuery.Query
+                                Me._queryElement.InnerXml = sink.ViewQuery.Query
                             End If
 
                             If Not sink.ViewQuery.ViewFields Is Nothing AndAlso Not sink.ViewQuery.ViewFields.Trim() = String.Empty Then
@@ -383,10 +383,10 @@ Namespace SharePointSync
                             End If
                         End If
 
-                        ' The query element is created empty at the start of CollectItems, so this
+                        ' The options element is created empty at the start of CollectItems, so this
                         ' builds it from the prefix, the trimmed title (escaped for the markup), a
                         ' second table string and the filter, in that order.
-                        Me._queryElement.InnerXml = Me._queryElement.InnerXml & StringTable.QueryPrefixText() & System.Web.HttpUtility.HtmlEncode(Me._listTitle) & StringTable.DecodeText6686x18() & Me._queryFilter
+                        Me._optionsElement.InnerXml = Me._optionsElement.InnerXml & StringTable.QueryPrefixText() & System.Web.HttpUtility.HtmlEncode(Me._listTitle) & StringTable.DecodeText6686x18() & Me._queryFilter
 
                         Try
 
@@ -395,13 +395,13 @@ Namespace SharePointSync
                             ' same suffix, so only the trailing root is removed. For example, Url
                             ' "A/B/R" with root "R" gives "A/B/" followed by the list URL suffix.
                             If sink.Url.EndsWith(Me._listRootUrl, StringComparison.InvariantCulture) Then
-                                Me._columnKey = String.Concat(sink.Url.Remove(sink.Url.LastIndexOf(Me._listRootUrl, StringComparison.InvariantCultureIgnoreCase)), Me._listUrlSuffix)
+                                Me._listUrl = String.Concat(sink.Url.Remove(sink.Url.LastIndexOf(Me._listRootUrl, StringComparison.InvariantCultureIgnoreCase)), Me._listUrlSuffix)
                             Else
-                                Me._columnKey = String.Concat(sink.Url, Me._listUrlSuffix)
+                                Me._listUrl = String.Concat(sink.Url, Me._listUrlSuffix)
                             End If
 
                         Catch ex As Exception
-                            ' A failure here is only logged, and _columnKey keeps whatever value
+                            ' A failure here is only logged, and _listUrl keeps whatever value
                             ' it had before.
                             LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryFailure(), StringTable.OtherInformationMessage(), StringTable.UrlConstructionIssueText(), ex.Message)
                         End Try
@@ -428,7 +428,7 @@ Namespace SharePointSync
 
                     RequestItemsAsync()
                 Catch ex As Exception
-                    Dim msg As String = sink.Url & StringTable.MessageSeparator() & sink.RelativeUrl & StringTable.MessageSeparator() & Me._listTitle & StringTable.MessageSeparator() & Me._settingsElement.OuterXml
+                    Dim msg As String = sink.Url & StringTable.MessageSeparator() & sink.RelativeUrl & StringTable.MessageSeparator() & Me._listTitle & StringTable.MessageSeparator() & Me._queryElement.OuterXml
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryFailure(), StringTable.OtherInformationMessage(), msg)
                     System.Threading.Thread.Sleep(10000)
                     Throw New AreaException(StringTable.InvalidInputUrlText() & msg, ex)
@@ -462,9 +462,9 @@ Namespace SharePointSync
                         ' At most 50 rows are asked for per call. Without a view GUID the view
                         ' name is Nothing, so the server applies the list's default view. The user
                         ' state is Nothing, which matches what Cancel passes to CancelAsync.
-                        Me._listsService.GetListItemsAsync(Me._collectSink.ListGuid.ToString(), Nothing, Me._settingsElement, Me._fieldsElement, 50, Me._queryElement, Nothing)
+                        Me._listsService.GetListItemsAsync(Me._collectSink.ListGuid.ToString(), Nothing, Me._queryElement, Me._fieldsElement, 50, Me._optionsElement, Nothing)
                     Else
-                        Me._listsService.GetListItemsAsync(Me._collectSink.ListGuid.ToString(), Me._collectSink.ViewGuid.ToString(), Me._settingsElement, Me._fieldsElement, 50, Me._queryElement, Nothing)
+                        Me._listsService.GetListItemsAsync(Me._collectSink.ListGuid.ToString(), Me._collectSink.ViewGuid.ToString(), Me._queryElement, Me._fieldsElement, 50, Me._optionsElement, Nothing)
                     End If
 
                 Catch webex As System.Net.WebException
@@ -474,14 +474,14 @@ Namespace SharePointSync
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), webex.Message)
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), webex.Status.ToString())
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), StringTable.GetListItemsPrefix() & Me._rowsRead & StringTable.ItemCountSuffix())
-                    LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), StringTable.GetListItemsPrefix() & Me._queryElement.InnerXml & StringTable.InputSuffix())
+                    LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.GetListItemsErrorMessage(), StringTable.GetListItemsPrefix() & Me._optionsElement.InnerXml & StringTable.InputSuffix())
                 Catch ex As Exception
                     Me._hasPaging = False
                     Me._collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                     Me._completionEvent.Set()
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), ex.Message)
                     LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), StringTable.GetListItemsPrefix() & Me._rowsRead & StringTable.ItemCountSuffix())
-                    LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), StringTable.GetListItemsPrefix() & Me._queryElement.InnerXml & StringTable.InputSuffix())
+                    LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategoryRequest(), StringTable.OtherInformationMessage(), StringTable.GetListItemsPrefix() & Me._optionsElement.InnerXml & StringTable.InputSuffix())
                 End Try
 
             End Sub

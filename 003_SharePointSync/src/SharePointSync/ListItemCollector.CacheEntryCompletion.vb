@@ -69,14 +69,14 @@ Namespace SharePointSync
                                 End If
                             ElseIf TypeOf (e.Error) Is SoapException Then
                                 _isRetrying = False
-                                Dim webEx As SoapException = CType(e.Error, SoapException)
+                                Dim soapEx As SoapException = CType(e.Error, SoapException)
                                 _isCollecting = False
                                 _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                                 ' The sink and the event are signalled before the fault detail is
                                 ' read, so a failure while reading it only affects the log.
-                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapFaultText(), webEx.Detail.InnerText, _collectSink.Url, _collectSink.RelativeUrl)
-                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapStackTraceText(), webEx.StackTrace)
+                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapFaultText(), soapEx.Detail.InnerText, _collectSink.Url, _collectSink.RelativeUrl)
+                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapStackTraceText(), soapEx.StackTrace)
                                 Return
                             Else
                                 _isRetrying = False
@@ -89,8 +89,8 @@ Namespace SharePointSync
                             ' this logging, because the other branches return first.
                             If e.Error.InnerException IsNot Nothing Then
                                 If TypeOf (e.Error.InnerException) Is SoapException Then
-                                    Dim webEx As SoapException = CType(e.Error.InnerException, SoapException)
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerSoapFaultText(), webEx.Detail.InnerText)
+                                    Dim soapEx As SoapException = CType(e.Error.InnerException, SoapException)
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerSoapFaultText(), soapEx.Detail.InnerText)
                                 Else
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerErrorText(), e.Error.InnerException.Message)
                                 End If
@@ -102,8 +102,8 @@ Namespace SharePointSync
                             Try
                                 If e.Error.InnerException IsNot Nothing Then
                                     If TypeOf (e.Error.InnerException) Is SoapException Then
-                                        Dim webEx As SoapException = CType(e.Error.InnerException, SoapException)
-                                        LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerSoapFaultText(), webEx.Detail.InnerText)
+                                        Dim soapEx As SoapException = CType(e.Error.InnerException, SoapException)
+                                        LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerSoapFaultText(), soapEx.Detail.InnerText)
                                     Else
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerErrorText(), e.Error.InnerException.Message)
                                     End If
@@ -147,8 +147,8 @@ Namespace SharePointSync
                                         ' Setting InnerXml replaces the whole query, so each
                                         ' page's request carries only the newest paging value
                                         ' followed by the list title and filter.
-                                        _queryElement.InnerXml = [next]
-                                        _queryElement.InnerXml &= StringTable.QueryJoinText() & System.Web.HttpUtility.HtmlEncode(_listTitle) & StringTable.DecodeText6686x18() & _queryFilter
+                                        _optionsElement.InnerXml = [next]
+                                        _optionsElement.InnerXml &= StringTable.QueryJoinText() & System.Web.HttpUtility.HtmlEncode(_listTitle) & StringTable.DecodeText6686x18() & _queryFilter
 
                                         _hasPaging = True
 
@@ -160,12 +160,12 @@ Namespace SharePointSync
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), ex.Message)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), ex.Status.ToString)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _rowsRead & StringTable.CountSuffixText())
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _queryElement.InnerXml & StringTable.QuerySuffixText())
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _optionsElement.InnerXml & StringTable.QuerySuffixText())
                                 Catch exp As Exception
                                     _hasPaging = False
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), exp.Message)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _rowsRead & StringTable.CountSuffixText())
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _queryElement.InnerXml & StringTable.QuerySuffixText())
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _optionsElement.InnerXml & StringTable.QuerySuffixText())
                                 End Try
 
                                 Dim nodeLinkValue As String = String.Empty
@@ -376,7 +376,7 @@ Namespace SharePointSync
                                                 Dim collectedItem As SchemaInfo = New SchemaInfo(nodeLinkValue, sourceUrlValue, linkUrl, indexStr, isFile, _dataSet)
                                                 collectedItem.MajorVersion = _baseTemplate
                                                 collectedItem.Order = _baseType
-                                                collectedItem.Category = _columnKey
+                                                collectedItem.Category = _listUrl
                                                 ' i counts the items of this batch skipped so far,
                                                 ' so _kind is the batch count less those skips. With
                                                 ' 50 rows in the batch and 3 skipped before this
@@ -424,7 +424,7 @@ Namespace SharePointSync
                                         _document = Nothing
                                         _responseXml = Nothing
                                         _commandXml = Nothing
-                                        _queryElement = Nothing
+                                        _optionsElement = Nothing
                                         _extraElement = Nothing
                                         _queryOptionsElement = Nothing
 
@@ -490,10 +490,10 @@ Namespace SharePointSync
                             _document = Nothing
                             _responseXml = Nothing
                             _commandXml = Nothing
-                            _queryElement = Nothing
+                            _optionsElement = Nothing
                             _extraElement = Nothing
                             _queryOptionsElement = Nothing
-                            _settingsElement = Nothing
+                            _queryElement = Nothing
                             _fieldsElement = Nothing
                             _resultRow = Nothing
                             metadataSchemaRow = Nothing
