@@ -239,7 +239,7 @@ Partial Public Class ListItemCollector
             If nodeDocXml IsNot Nothing Then
 
                 Dim _date As DateTime = DateTime.Now
-                Dim _LastModFn As String = String.Empty
+                Dim fileRef As String = String.Empty
 
                 ' Rows are looked for only when the returned element has more than one child node.
                 If nodeDocXml.ChildNodes.Count > 1 Then
@@ -276,26 +276,26 @@ Partial Public Class ListItemCollector
                                 rowsResult = CType(ResultList(i), System.Xml.XmlElement)
                                 If rowsResult IsNot Nothing Then
                                     _date = RemoteApiClient.ParseTimestamp(rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                    _LastModFn = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
+                                    fileRef = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
 
                                     hashResult = New Hashtable
-                                    Dim keyItem As String = StringTable.DecodeText674x2() & _LastModFn
+                                    Dim keyItem As String = StringTable.DecodeText674x2() & fileRef
                                     ' Rows without a stored record still get a hashtable. It holds
                                     ' only the timestamp (DecodedText356) and the file reference
                                     ' (DecodedText359).
                                     If prop_coll.ContainsKey(keyItem) Then
 
-                                        hashResult = prop_coll(StringTable.DecodeText674x2() & _LastModFn)
+                                        hashResult = prop_coll(StringTable.DecodeText674x2() & fileRef)
                                         hashResult.Add(StringTable.VersionFlagKey(), StringTable.DecodeText22308x8())
-                                        hashResult.Add(StringTable.FileRefText(), _LastModFn)
+                                        hashResult.Add(StringTable.FileRefText(), fileRef)
 
                                     Else
                                         hashResult.Add(StringTable.DecodedText356(), rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                        hashResult.Add(StringTable.DecodedText359(), _LastModFn)
+                                        hashResult.Add(StringTable.DecodedText359(), fileRef)
                                     End If
 
                                     ' The values are escaped before they go into the markup.
-                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
+                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(fileRef), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                     ' NewNode.InnerXml is replaced for the next row, so the
                                     ' element handed to the callback is replaced too.
@@ -345,7 +345,7 @@ Partial Public Class ListItemCollector
 
                 Dim hashResult As Hashtable
                 Dim _date As DateTime = DateTime.Now
-                Dim _LastModFn As String = String.Empty
+                Dim fileRef As String = String.Empty
 
                 ' With one child node or fewer, nothing is handed on.
                 If nodeDocXml.ChildNodes.Count > 1 Then
@@ -362,15 +362,15 @@ Partial Public Class ListItemCollector
                             rowsResult = CType(resultListDocChanges(i), System.Xml.XmlElement)
                             If rowsResult IsNot Nothing Then
                                 _date = RemoteApiClient.ParseTimestamp(rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                _LastModFn = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
+                                fileRef = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
 
                                 hashResult = New Hashtable
 
                                 hashResult.Add(StringTable.DecodedText356(), rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                hashResult.Add(StringTable.DecodedText359(), _LastModFn)
+                                hashResult.Add(StringTable.DecodedText359(), fileRef)
 
                                 ' The values are escaped here as well.
-                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
+                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(fileRef), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                 para.OnCollect(New PropertyMapXml(CType(NewNode.FirstChild, System.Xml.XmlElement), hashResult))
                             End If
