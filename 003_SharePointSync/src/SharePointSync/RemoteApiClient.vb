@@ -234,7 +234,7 @@ Namespace SharePointSync
 
             Dim sb As New StringBuilder()
 
-            Dim bln As Boolean = True
+            Dim hasKey As Boolean = True
 
             sb.AppendFormat(StringTable.UploadTemplate(), StringTable.UploadMethodName(), StringTable.DecodeText5412x10(), SharePointRequestClient.EncodeForSharePoint(fileName))
             sb.AppendFormat(StringTable.UploadListTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
@@ -256,18 +256,18 @@ Namespace SharePointSync
                 itemKey = oOutput(StringTable.DecodedText359())
             Else
                 itemKey = StringTable.MissingValueText()
-                bln = False
+                hasKey = False
             End If
 
             oOutput.Clear() : oOutput = Nothing
-            Return bln
+            Return hasKey
         End Function
 
         Friend Function UploadFileAndReadValue(ByVal siteUrl As String, ByVal listName As String, ByVal fileStream As Stream, ByVal fileName As String, ByRef properties As NameValueCollection, ByRef itemKey As String) As Boolean
 
             Dim sb As New StringBuilder()
 
-            Dim bln As Boolean = True
+            Dim hasKey As Boolean = True
             sb.AppendFormat(StringTable.UploadTemplate(), StringTable.UploadMethodName(), StringTable.DecodeText5412x10(), SharePointRequestClient.EncodeForSharePoint(fileName))
             sb.AppendFormat(StringTable.UploadListTemplate(), SharePointRequestClient.EncodeForSharePoint(listName))
             Dim strparamXML As String = GetParamXML(properties)
@@ -290,10 +290,10 @@ Namespace SharePointSync
                 If (itemKey(2) = "|"c) Then itemKey = itemKey.Substring(3)
             Else
                 itemKey = StringTable.MissingValueText()
-                bln = False
+                hasKey = False
             End If
 
-            Return bln
+            Return hasKey
         End Function
 
         Friend Function DownloadFileToStream(ByVal siteUrl As String, ByVal fileUrl As String, ByRef properties As NameValueCollection, ByRef fileStream As Stream, ByRef itemKey As String) As Boolean
@@ -357,7 +357,6 @@ Namespace SharePointSync
         Friend Function DownloadToWriter(ByVal fileUrl As String, ByVal writer As BinaryWriter) As Boolean
 
             Dim bReturn As Boolean
-            Dim strListName As String = ""
             bReturn = True
             If Not SendRequest(fileUrl, writer) Then _
                 Throw New Exception(outputMessage)
@@ -596,12 +595,12 @@ Namespace SharePointSync
         ''' </summary>
         Friend Shared Function ParseRecordFields(ByVal source As String, ByRef fields As Hashtable) As Object
             Dim position As Integer
-            Dim rc As String = StringTable.ResultStartTag()
-            position = source.IndexOf(rc)
+            Dim startTag As String = StringTable.ResultStartTag()
+            position = source.IndexOf(startTag)
             If -1 = position Then
                 Return Nothing
             End If
-            source = source.Substring(position + rc.Length)
+            source = source.Substring(position + startTag.Length)
             If source.IndexOf(StringTable.AttributeMarker()) = -1 Then
                 Return Nothing
             End If
@@ -609,7 +608,7 @@ Namespace SharePointSync
             source = source.Substring(1, source.LastIndexOf(StringTable.ElementEnd()) - 1)
 
             Dim text As String
-            Dim slt As String
+            Dim typeCode As String
             While source <> ""
                 Try
                     position = source.IndexOf(StringTable.AttributeMarker(), 2)
@@ -639,12 +638,12 @@ Namespace SharePointSync
                     End If
 
                     If Not String.IsNullOrEmpty(value) Then
-                        slt = value.Substring(0, 1)
+                        typeCode = value.Substring(0, 1)
                         If (value.Length > 2 AndAlso value.ToString()(2) = "|"c) Then
                             value = HttpUtility.HtmlDecode(value.Substring(3))
                         End If
                     End If
-                    If slt = StringTable.SpecialTypeText() Then
+                    If typeCode = StringTable.SpecialTypeText() Then
                         Dim currentlen As Integer = value.Length - 6
                         If (currentlen < 0) Then currentlen = 0
 
@@ -664,8 +663,8 @@ Namespace SharePointSync
         Friend ReadOnly Property IsVersionSupported() As Boolean
             Get
                 ' The property returns True until a version has been read. It returns False only
-                ' once the server reports a VersionFamily of 2 or more.
-                If _siteInfo IsNot Nothing AndAlso CInt(_siteInfo.VersionFamily) >= 2 Then
+                ' once the server reports a VersionFamily of SharePoint2010 or later.
+                If _siteInfo IsNot Nothing AndAlso _siteInfo.VersionFamily >= Pelvera.Office.SharePoint.Remoting.SPVersionFamily.SharePoint2010 Then
                     Return False
                 End If
                 Return True
@@ -724,7 +723,6 @@ Namespace SharePointSync
         End Sub
 
         Private Sub CollectBooleanFields(ByVal fieldNodes As XmlNodeList)
-            Dim fieldName As String = String.Empty
             Try
                 If fieldNodes.Count > 0 Then
                     For Each fieldElement As XmlElement In fieldNodes
@@ -745,7 +743,6 @@ Namespace SharePointSync
         ''' _records must have been created before this is called.
         ''' </summary>
         Private Sub ReadRows(ByVal xmlDoc As XmlDocument)
-            Dim HashItems As New Hashtable()
             Dim oFieldAttributes As New Hashtable()
             Dim oFieldName As String
             Dim oFieldValue As String
@@ -796,7 +793,6 @@ Namespace SharePointSync
         ''' only in later rows.
         ''' </summary>
         Private Sub ReadRows(ByVal xmlDoc As XmlDocument, ByRef out As Hashtable)
-            Dim oFieldAttributes As New Hashtable()
             Dim oFieldName As String
             Dim oFieldValue As String
 
@@ -982,10 +978,10 @@ Namespace SharePointSync
                     ' For this type the last 6 characters are cut off. A 10-character value keeps
                     ' 4, and a value of 6 or fewer characters becomes empty.
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen)
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen)
 
                     End If
 
@@ -1060,10 +1056,10 @@ Namespace SharePointSync
                         End If
                     End If
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen).Trim()
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen).Trim()
 
                     End If
 
@@ -1142,10 +1138,10 @@ Namespace SharePointSync
                         End If
                     End If
                     If attributeType = StringTable.SpecialTypeText() Then
-                        Dim alertCurrentLen As Integer = attributeValue.Length - 6
-                        If (alertCurrentLen < 0) Then alertCurrentLen = 0
+                        Dim currentlen As Integer = attributeValue.Length - 6
+                        If (currentlen < 0) Then currentlen = 0
 
-                        attributeValue = attributeValue.ToString().Substring(0, alertCurrentLen)
+                        attributeValue = attributeValue.ToString().Substring(0, currentlen)
 
                     End If
                     nvcResult.Add(attributeName.Trim(), attributeValue.Trim())
@@ -1262,7 +1258,7 @@ Namespace SharePointSync
 
         Private Function GetParamXML(ByVal oParam As NameValueCollection) As String
 
-            Dim IsSingle As Boolean = True
+            Dim isFirst As Boolean = True
             Dim sbParamXML As New StringBuilder()
 
             sbParamXML.Append(StringTable.DecodeText54x2())
@@ -1270,8 +1266,8 @@ Namespace SharePointSync
             If oParam IsNot Nothing Then
                 For Each sParam As String In oParam.Keys
                     Try
-                        If IsSingle Then
-                            IsSingle = False
+                        If isFirst Then
+                            isFirst = False
                         Else
                             sbParamXML.Append(StringTable.DecodedText341())
                         End If
@@ -1287,7 +1283,7 @@ Namespace SharePointSync
 
             End If
             ' A separator follows the last pair only when at least one pair was started.
-            If Not (IsSingle) Then
+            If Not (isFirst) Then
                 sbParamXML.Append(StringTable.DecodedText341())
             End If
             ' The current user name is always sent twice, under two prefixes, with DecodedText378
@@ -1302,7 +1298,7 @@ Namespace SharePointSync
 
         Private Function GetUserParamXML(ByVal oParam As NameValueCollection) As String
 
-            Dim IsSingle As Boolean = True
+            Dim isFirst As Boolean = True
             Dim sbParamXML As New StringBuilder()
 
             sbParamXML.Append(StringTable.DecodeText54x2())
@@ -1310,8 +1306,8 @@ Namespace SharePointSync
             If oParam IsNot Nothing Then
                 For Each sParam As String In oParam.Keys
                     Try
-                        If IsSingle Then
-                            IsSingle = False
+                        If isFirst Then
+                            isFirst = False
                         Else
                             sbParamXML.Append(StringTable.DecodedText341())
                         End If
@@ -1331,7 +1327,7 @@ Namespace SharePointSync
 
                 Next
             End If
-            If Not (IsSingle) Then
+            If Not (isFirst) Then
                 sbParamXML.Append(StringTable.DecodedText341())
             End If
             sbParamXML.Append(StringTable.UserParamPrefix() + SharePointRequestClient.EncodeForSharePoint(Environment.UserName.Replace(StringTable.DecodedText378(), StringTable.UserNameSeparator())))
@@ -1876,7 +1872,6 @@ Namespace SharePointSync
             Dim Success As Boolean = False
             Dim request As HttpWebRequest = Nothing
             Dim response As HttpWebResponse = Nothing
-            Dim requestStream As Stream = Nothing
             Dim responseStream As Stream = Nothing
             Dim reader As StreamReader = Nothing
 
@@ -2039,18 +2034,18 @@ Namespace SharePointSync
         End Function
 
         Private Function CreateRequest(ByVal strUrl As String, ByVal params As NameValueCollection) As HttpWebRequest
-            Dim InlineVar As HttpWebRequest = Nothing
+            Dim request As HttpWebRequest = Nothing
 
             Try
                 Dim url As New StringBuilder()
                 BuildQueryString(url, params)
-                InlineVar = DirectCast(WebRequest.Create(url.ToString()), HttpWebRequest)
-                InlineVar.Credentials = _credentials
-                _requestClient.ApplyFormsCookie(InlineVar)
+                request = DirectCast(WebRequest.Create(url.ToString()), HttpWebRequest)
+                request.Credentials = _credentials
+                _requestClient.ApplyFormsCookie(request)
             Catch ex As Exception
                 LoggerProvider.GetLogger().WriteToLog(StringTable.LogCategory(), StringTable.CreateRequestLogSource(), ex.Message)
             End Try
-            Return InlineVar
+            Return request
         End Function
 
         ''' <summary>
@@ -2059,12 +2054,12 @@ Namespace SharePointSync
         ''' </summary>
         Private Sub BuildQueryString(ByVal sb As StringBuilder, ByVal params As NameValueCollection)
             Try
-                Dim isSingle As Boolean = True
+                Dim isFirst As Boolean = True
                 ' For Each over a NameValueCollection yields its keys in insertion order.
                 For Each sParam As String In params
-                    If isSingle Then
+                    If isFirst Then
                         sb.AppendFormat(StringTable.QueryStringFirstTemplate(), sParam, params(sParam))
-                        isSingle = False
+                        isFirst = False
                     Else
                         sb.AppendFormat(StringTable.QueryStringNextTemplate(), sParam, params(sParam))
                     End If
@@ -2348,7 +2343,6 @@ Namespace SharePointSync
         End Function
 
         Public Function LoadRecordDictionary(ByVal siteUrl As String, ByVal listTitle As String, ByVal listName As String, ByVal pagingInfo As String, ByVal viewName As String, ByVal rowLimit As Integer) As Dictionary(Of String, Hashtable)
-            Dim oRecord As New Hashtable()
             Dim xmlDoc As New XmlDocument()
             xmlDoc.XmlResolver = Nothing
             ' A new dictionary is created on each call; one returned earlier is not changed
@@ -2368,7 +2362,6 @@ Namespace SharePointSync
         End Function
 
         Public Function LoadRecordDictionaryBuffered(ByVal siteUrl As String, ByVal listTitle As String, ByVal listName As String, ByVal pagingInfo As String, ByVal viewName As String, ByVal rowLimit As Integer, ByVal buffer As StringBuilder) As Dictionary(Of String, Hashtable)
-            Dim oRecord As New Hashtable()
             Dim xmlDoc As New XmlDocument()
             xmlDoc.XmlResolver = Nothing
             _records = New Dictionary(Of String, Hashtable)()

@@ -73,8 +73,6 @@ Partial Public Class ListItemCollector
                                                                                                              para.ListGuid.ToString, _
                                                                                                              para.ItemID)
                 Dim versionList As XmlNodeList = versionsNode.GetElementsByTagName(StringTable.RowTagText())
-                Dim success As Boolean = True
-                Dim upperBound As Integer = 0
                 For Each versionRow As XmlElement In versionList
                     Try
                         Dim propertyCollection As Hashtable = Nothing
@@ -173,8 +171,6 @@ Partial Public Class ListItemCollector
                 ' A count mismatch means the records cannot be paired one-to-one with the rows.
                 ' The fallback then delivers every row with only its timestamp and file reference.
                 If property_collection.Count = versionList.Count Then
-                    Dim success As Boolean = True
-                    Dim upperBound As Integer = 0
 
                     For Each versionRow As XmlElement In versionList
                         Try
@@ -243,7 +239,7 @@ Partial Public Class ListItemCollector
             If nodeDocXml IsNot Nothing Then
 
                 Dim _date As DateTime = DateTime.Now
-                Dim _LastModFn As String = String.Empty
+                Dim fileRef As String = String.Empty
 
                 ' Rows are looked for only when the returned element has more than one child node.
                 If nodeDocXml.ChildNodes.Count > 1 Then
@@ -271,7 +267,6 @@ Partial Public Class ListItemCollector
 
                         Dim hashResult As Hashtable
                         Dim NewNode As XmlElement = _doc.CreateElement(StringTable.CustomNodeText())
-                        Dim SubNewNode As XmlElement = _doc.CreateElement(StringTable.SubCustomNodeText())
 
 
                         For i As Integer = ResultList.Count To 1 Step -1
@@ -281,26 +276,26 @@ Partial Public Class ListItemCollector
                                 rowsResult = CType(ResultList(i), System.Xml.XmlElement)
                                 If rowsResult IsNot Nothing Then
                                     _date = RemoteApiClient.ParseTimestamp(rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                    _LastModFn = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
+                                    fileRef = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
 
                                     hashResult = New Hashtable
-                                    Dim keyItem As String = StringTable.DecodeText674x2() & _LastModFn
+                                    Dim keyItem As String = StringTable.DecodeText674x2() & fileRef
                                     ' Rows without a stored record still get a hashtable. It holds
                                     ' only the timestamp (DecodedText356) and the file reference
                                     ' (DecodedText359).
                                     If prop_coll.ContainsKey(keyItem) Then
 
-                                        hashResult = prop_coll(StringTable.DecodeText674x2() & _LastModFn)
+                                        hashResult = prop_coll(StringTable.DecodeText674x2() & fileRef)
                                         hashResult.Add(StringTable.VersionFlagKey(), StringTable.DecodeText22308x8())
-                                        hashResult.Add(StringTable.FileRefText(), _LastModFn)
+                                        hashResult.Add(StringTable.FileRefText(), fileRef)
 
                                     Else
                                         hashResult.Add(StringTable.DecodedText356(), rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                        hashResult.Add(StringTable.DecodedText359(), _LastModFn)
+                                        hashResult.Add(StringTable.DecodedText359(), fileRef)
                                     End If
 
                                     ' The values are escaped before they go into the markup.
-                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
+                                    NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(fileRef), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                     ' NewNode.InnerXml is replaced for the next row, so the
                                     ' element handed to the callback is replaced too.
@@ -350,7 +345,7 @@ Partial Public Class ListItemCollector
 
                 Dim hashResult As Hashtable
                 Dim _date As DateTime = DateTime.Now
-                Dim _LastModFn As String = String.Empty
+                Dim fileRef As String = String.Empty
 
                 ' With one child node or fewer, nothing is handed on.
                 If nodeDocXml.ChildNodes.Count > 1 Then
@@ -359,7 +354,6 @@ Partial Public Class ListItemCollector
                     _doc.LoadXml(StringTable.EmptyDocumentText())
 
                     Dim NewNode As Xml.XmlElement = _doc.CreateElement(StringTable.CustomNodeText())
-                    Dim SubNewNode As Xml.XmlElement = _doc.CreateElement(StringTable.SubCustomNodeText())
 
                     For i As Integer = resultListDocChanges.Count - 1 To 1 Step -1
                         Dim rowsResult As Xml.XmlElement = Nothing
@@ -368,15 +362,15 @@ Partial Public Class ListItemCollector
                             rowsResult = CType(resultListDocChanges(i), System.Xml.XmlElement)
                             If rowsResult IsNot Nothing Then
                                 _date = RemoteApiClient.ParseTimestamp(rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                _LastModFn = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
+                                fileRef = CType(IIf(rowsResult.Attributes(StringTable.FileRefText()).Value IsNot System.DBNull.Value, rowsResult.Attributes(StringTable.FileRefText()).Value, ""), String)
 
                                 hashResult = New Hashtable
 
                                 hashResult.Add(StringTable.DecodedText356(), rowsResult.Attributes(StringTable.DecodedText338()).Value)
-                                hashResult.Add(StringTable.DecodedText359(), _LastModFn)
+                                hashResult.Add(StringTable.DecodedText359(), fileRef)
 
                                 ' The values are escaped here as well.
-                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(_LastModFn), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
+                                NewNode.InnerXml = String.Format(StringTable.SubCustomNodeFormat(), System.Security.SecurityElement.Escape(fileRef), System.Security.SecurityElement.Escape(rowsResult.Attributes(StringTable.DecodedText338()).Value))
 
                                 para.OnCollect(New PropertyMapXml(CType(NewNode.FirstChild, System.Xml.XmlElement), hashResult))
                             End If
@@ -466,7 +460,6 @@ Partial Public Class ListItemCollector
     ''' </summary>
     Friend Sub CollectListItems(ByVal para As ListRequest)
         Dim listNode As XmlElement
-        Dim listsWs As Pelvera.Office.SharePoint.Remoting.ListManagement.Lists = Nothing
         Dim webRelatedListNode As XmlElement = Nothing
         listNode = Nothing
 
@@ -510,21 +503,21 @@ Partial Public Class ListItemCollector
     ''' case. Returns areaGuid itself for an empty Weburl, and Guid.Empty when no match is found or
     ''' the top-level lookup fails.
     ''' </summary>
-    Friend Function FindAreaGuidByUrl(ByVal listAsmxInstance As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaService, ByVal areaGuid As Guid, ByVal Weburl As String) As Guid
+    Friend Function FindAreaGuidByUrl(ByVal areaService As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaService, ByVal areaGuid As Guid, ByVal Weburl As String) As Guid
         If Weburl = String.Empty Then
             Return areaGuid
         Else
             Try
-                Dim _subAreas() As Guid = listAsmxInstance.GetSubAreas(areaGuid)
+                Dim _subAreas() As Guid = areaService.GetSubAreas(areaGuid)
                 For Each _subareaItems As Guid In _subAreas
                     Try
                         ' Each visited sub-area costs one GetAreaData call, plus one GetSubAreas
                         ' call when the search goes down into it.
-                        Dim _areainfo As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaData = listAsmxInstance.GetAreaData(_subareaItems)
+                        Dim _areainfo As Pelvera.Office.SharePoint.Remoting.AreaManagement.AreaData = areaService.GetAreaData(_subareaItems)
                         If String.Compare(Weburl, _areainfo.WebUrl, True) = 0 Then
                             Return _subareaItems
                         Else
-                            Dim _areaguid As Guid = FindAreaGuidByUrl(listAsmxInstance, _subareaItems, Weburl)
+                            Dim _areaguid As Guid = FindAreaGuidByUrl(areaService, _subareaItems, Weburl)
                             ' Guid.Empty marks "not found in this branch", so the search moves on
                             ' to the next sibling.
                             If Not _areaguid.Equals(Guid.Empty) Then

@@ -25,12 +25,12 @@ Partial Public Class ListItemCollector
     Dim siteDataServer As Pelvera.Office.SharePoint.Remoting.SiteDataManagement.SiteData = Nothing
     Dim Web As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebMetadata = Nothing
 
-    Dim arrWNT() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebWithTime = Nothing
-    Dim arrHNT() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sListWithTime = Nothing
-    Dim arrFPU() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sFPUrl = Nothing
-    Dim strWebId As String = Nothing
-    Dim arrId() As String = Nothing
-    Dim arrMeetingId() As String = Nothing
+    Dim arrWebs() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sWebWithTime = Nothing
+    Dim arrLists() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sListWithTime = Nothing
+    Dim arrFPUrls() As Pelvera.Office.SharePoint.Remoting.SiteDataManagement._sFPUrl = Nothing
+    Dim strRoles As String = Nothing
+    Dim arrRolesUsers() As String = Nothing
+    Dim arrRolesGroups() As String = Nothing
 
     Try
 
@@ -39,7 +39,7 @@ Partial Public Class ListItemCollector
       siteDataServer.Credentials = Me.Credentials
 
       _context.ApplyFormsCookie(siteDataServer)
-      siteDataServer.GetWeb(Web, arrWNT, arrHNT, arrFPU, strWebId, arrId, arrMeetingId)
+      siteDataServer.GetWeb(Web, arrWebs, arrLists, arrFPUrls, strRoles, arrRolesUsers, arrRolesGroups)
 
     Catch ex As Exception
 
@@ -192,9 +192,9 @@ Partial Public Class ListItemCollector
       For Each node As XmlNode In listCollection
         Try
 
-          ' This is checked before each list, so once IsCollecting is True the remaining lists are
+          ' This is checked before each list, so once IsCancelled is True the remaining lists are
           ' skipped. Lists already passed on stay collected.
-          If _context.IsCollecting Then
+          If _context.IsCancelled Then
             LogHost.LoggerProvider.Instance.WriteToLog(StringTable.LogClassName(), StringTable.LogCollectLists(), StringTable.CollectionCancelled())
             Exit For
           End If
@@ -202,9 +202,9 @@ Partial Public Class ListItemCollector
           baseType = CInt(node.Attributes.ItemOf(StringTable.DecodeText29572x16()).Value)
           isHidden = CBool(node.Attributes.ItemOf(StringTable.HiddenAttribute()).Value)
 
-          ' With CollectLibrariesOnly set, only lists whose base type is 1 pass. The same
+          ' With CollectLibrariesOnly set, only document libraries pass. The same
           ' comparison fills the library flag of the entry.
-          If Not param.CollectLibrariesOnly OrElse baseType = 1 Then
+          If Not param.CollectLibrariesOnly OrElse baseType = Pelvera.Office.SharePoint.Remoting.SPBaseType.DocumentLibrary Then
             Dim xmlListElement As XmlElement = Nothing
 
             Try
@@ -235,7 +235,7 @@ Partial Public Class ListItemCollector
                       node.Attributes.ItemOf(StringTable.IdAttribute()).Value, _
                       xmlListElement.Attributes.ItemOf(StringTable.CreatedAttribute()).Value, _
                       xmlListElement.Attributes.ItemOf(StringTable.DecodeText7966x20()).Value, _
-                      listUrl, baseType = 1, baseTemplate, baseType))
+                      listUrl, baseType = Pelvera.Office.SharePoint.Remoting.SPBaseType.DocumentLibrary, baseTemplate, baseType))
             End If
           End If
 
@@ -345,9 +345,9 @@ Partial Public Class ListItemCollector
     Try
       entry = New CacheEntry(_context, param, isDirectCall)
       _activeEntry = entry
-      ' The run executes only while IsCollecting is False. Otherwise the entry is built and
+      ' The run executes only while IsCancelled is False. Otherwise the entry is built and
       ' recorded in _activeEntry, and then disposed below unless it is registered.
-      If Not _context.IsCollecting Then
+      If Not _context.IsCancelled Then
         entry.ExecuteAndWait()
       End If
     Catch ex As Exception

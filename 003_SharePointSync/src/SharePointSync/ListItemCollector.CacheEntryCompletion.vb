@@ -1,4 +1,3 @@
-Imports vbnet = Pelvera.Office.SharePoint.Remoting
 Imports System.Xml
 Imports System.Web
 Imports System.Net
@@ -20,16 +19,16 @@ Namespace SharePointSync
             ''' Handles the GetListItemsCompleted event of the _listsService control.
             ''' </summary>
             ''' <param name="sender">The source of the event.</param>
-            ''' <param name="e">The <see cref="vbnet.ListManagement.GetListItemsCompletedEventArgs"/> instance containing the event data.</param>
-            Private Sub HandleListItemsCompleted(ByVal sender As Object, ByVal e As vbnet.ListManagement.GetListItemsCompletedEventArgs)
+            ''' <param name="e">The <see cref="Pelvera.Office.SharePoint.Remoting.ListManagement.GetListItemsCompletedEventArgs"/> instance containing the event data.</param>
+            Private Sub HandleListItemsCompleted(ByVal sender As Object, ByVal e As Pelvera.Office.SharePoint.Remoting.ListManagement.GetListItemsCompletedEventArgs)
                 ' Completion handler for one page request. Each path that ends the collection
                 ' calls OnEndCollect on the sink and sets _completionEvent. The paging and retry
                 ' paths instead send another request and leave both untouched.
                 If e.Cancelled = True Then
-                    _isRunning = False
+                    _isRetrying = False
                     _isCollecting = False
                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.CollectCancelledText())
-                    _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByCancel)
+                    _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                     _completionEvent.Set()
                 Else
                     If e.Error IsNot Nothing Then
@@ -39,29 +38,29 @@ Namespace SharePointSync
                                 ' A cancelled request ends as EndByError, not EndByCancel, and is
                                 ' never retried.
                                 If webEx.Status = WebExceptionStatus.RequestCanceled Then
-                                    _isRunning = False
+                                    _isRetrying = False
                                     _isCollecting = False
-                                    _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                    _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                     _completionEvent.Set()
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RequestCancelledText())
                                     Return
                                 Else
-                                    ' _isRunning doubles as the retry marker here. False means
+                                    ' _isRetrying is the retry marker. False means
                                     ' this is the first network failure since the last good page,
                                     ' so the request is sent once more. A second failure in a row
                                     ' ends the collection with EndByError. A good page resets the
                                     ' marker, so every page gets one retry.
-                                    If Not _isRunning Then
+                                    If Not _isRetrying Then
                                         ' The retry waits 10,000 ms, 10 seconds, on the thread
                                         ' that raised the completion event before sending the
                                         ' request again.
                                         System.Threading.Thread.Sleep(10000)
-                                        _isRunning = True
+                                        _isRetrying = True
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RetryRequestText(), webEx.Message, _collectSink.Url, _collectSink.RelativeUrl)
                                         RequestItemsAsync()
                                     Else
                                         _isCollecting = False
-                                        _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                        _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                         _completionEvent.Set()
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.RetryFailedText(), webEx.Message, _collectSink.Url, _collectSink.RelativeUrl)
                                     End If
@@ -69,20 +68,20 @@ Namespace SharePointSync
                                     Return
                                 End If
                             ElseIf TypeOf (e.Error) Is SoapException Then
-                                _isRunning = False
-                                Dim webEx As SoapException = CType(e.Error, SoapException)
+                                _isRetrying = False
+                                Dim soapEx As SoapException = CType(e.Error, SoapException)
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                                 ' The sink and the event are signalled before the fault detail is
                                 ' read, so a failure while reading it only affects the log.
-                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapFaultText(), webEx.Detail.InnerText, _collectSink.Url, _collectSink.RelativeUrl)
-                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapStackTraceText(), webEx.StackTrace)
+                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapFaultText(), soapEx.Detail.InnerText, _collectSink.Url, _collectSink.RelativeUrl)
+                                LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.SoapStackTraceText(), soapEx.StackTrace)
                                 Return
                             Else
-                                _isRunning = False
+                                _isRetrying = False
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                                 LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.CollectErrorText(), e.Error.Message, _collectSink.Url, _collectSink.RelativeUrl)
                             End If
@@ -90,8 +89,8 @@ Namespace SharePointSync
                             ' this logging, because the other branches return first.
                             If e.Error.InnerException IsNot Nothing Then
                                 If TypeOf (e.Error.InnerException) Is SoapException Then
-                                    Dim webEx As SoapException = CType(e.Error.InnerException, SoapException)
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerSoapFaultText(), webEx.Detail.InnerText)
+                                    Dim soapEx As SoapException = CType(e.Error.InnerException, SoapException)
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerSoapFaultText(), soapEx.Detail.InnerText)
                                 Else
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.InnerErrorText(), e.Error.InnerException.Message)
                                 End If
@@ -103,8 +102,8 @@ Namespace SharePointSync
                             Try
                                 If e.Error.InnerException IsNot Nothing Then
                                     If TypeOf (e.Error.InnerException) Is SoapException Then
-                                        Dim webEx As SoapException = CType(e.Error.InnerException, SoapException)
-                                        LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerSoapFaultText(), webEx.Detail.InnerText)
+                                        Dim soapEx As SoapException = CType(e.Error.InnerException, SoapException)
+                                        LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerSoapFaultText(), soapEx.Detail.InnerText)
                                     Else
                                         LoggerProvider.GetLogger().WriteToLog(StringTable.CollectorCategoryText(), StringTable.ItemsCompletedMethodText(), StringTable.LoggedInnerErrorText(), e.Error.InnerException.Message)
                                     End If
@@ -120,7 +119,7 @@ Namespace SharePointSync
                             If e.Result IsNot Nothing Then
                                 ' A good result clears the retry marker so a later network failure
                                 ' is retried again.
-                                _isRunning = False
+                                _isRetrying = False
                                 Dim rootNode As XmlElement = Nothing
                                 Try
                                     ' The reused response document is replaced by each page's
@@ -148,8 +147,8 @@ Namespace SharePointSync
                                         ' Setting InnerXml replaces the whole query, so each
                                         ' page's request carries only the newest paging value
                                         ' followed by the list title and filter.
-                                        _queryElement.InnerXml = [next]
-                                        _queryElement.InnerXml &= StringTable.QueryJoinText() & System.Web.HttpUtility.HtmlEncode(_listTitle) & StringTable.DecodeText6686x18() & _queryFilter
+                                        _optionsElement.InnerXml = [next]
+                                        _optionsElement.InnerXml &= StringTable.QueryJoinText() & System.Web.HttpUtility.HtmlEncode(_listTitle) & StringTable.DecodeText6686x18() & _queryFilter
 
                                         _hasPaging = True
 
@@ -161,12 +160,12 @@ Namespace SharePointSync
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), ex.Message)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), ex.Status.ToString)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _rowsRead & StringTable.CountSuffixText())
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _queryElement.InnerXml & StringTable.QuerySuffixText())
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingWebErrorMethodText(), StringTable.MessagePrefixText() & _optionsElement.InnerXml & StringTable.QuerySuffixText())
                                 Catch exp As Exception
                                     _hasPaging = False
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), exp.Message)
                                     LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _rowsRead & StringTable.CountSuffixText())
-                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _queryElement.InnerXml & StringTable.QuerySuffixText())
+                                    LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.PagingErrorMethodText(), StringTable.MessagePrefixText() & _optionsElement.InnerXml & StringTable.QuerySuffixText())
                                 End Try
 
                                 Dim nodeLinkValue As String = String.Empty
@@ -325,7 +324,7 @@ Namespace SharePointSync
                                                                 End If
 
                                                                 If attributeType = StringTable.DecodedText344() Then
-                                                                    ' _firstRow is the culture identifier for the
+                                                                    ' _localeId is the culture identifier for the
                                                                     ' output. useUserOverride False keeps the culture's
                                                                     ' default patterns whatever the machine user's
                                                                     ' settings, and ToString with a DateTimeFormat gives
@@ -334,7 +333,7 @@ Namespace SharePointSync
                                                                     ' the field catch logs it, and the field keeps the
                                                                     ' raw value stored above.
                                                                     Dim targetDate As DateTime = RemoteApiClient.ParseTimestamp(parsingValue)
-                                                                    Dim currentCulture As CultureInfo = New CultureInfo(_firstRow, False)
+                                                                    Dim currentCulture As CultureInfo = New CultureInfo(_localeId, False)
                                                                     _resultRow(attributeValue) = targetDate.ToString(currentCulture.DateTimeFormat)
                                                                 End If
                                                             Else
@@ -375,9 +374,9 @@ Namespace SharePointSync
                                                 ' the list-level values copied onto it. _isFlagged
                                                 ' carries whether this page announced another page.
                                                 Dim collectedItem As SchemaInfo = New SchemaInfo(nodeLinkValue, sourceUrlValue, linkUrl, indexStr, isFile, _dataSet)
-                                                collectedItem.MajorVersion = _listFlags
-                                                collectedItem.Order = _columnOffset
-                                                collectedItem.Category = _columnKey
+                                                collectedItem.MajorVersion = _baseTemplate
+                                                collectedItem.Order = _baseType
+                                                collectedItem.Category = _listUrl
                                                 ' i counts the items of this batch skipped so far,
                                                 ' so _kind is the batch count less those skips. With
                                                 ' 50 rows in the batch and 3 skipped before this
@@ -390,12 +389,12 @@ Namespace SharePointSync
                                             i += 1
                                         End If
 
-                                        ' The client's IsCollecting flag is checked after every
+                                        ' The client's IsCancelled flag is checked after every
                                         ' item. When it is set, the loop stops and paging is
                                         ' switched off, so no further page is requested and the
                                         ' end state below becomes EndByCancel unless the client is
                                         ' tracking.
-                                        If _client.IsCollecting Then
+                                        If _client.IsCancelled Then
                                             _hasPaging = False
                                             Exit For
                                         End If
@@ -410,7 +409,7 @@ Namespace SharePointSync
                                     ' releases the service and XML and ends the collection.
                                     If _client.IsTracking Then
                                         _isCollecting = False
-                                        _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndBySuspend)
+                                        _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndBySuspend)
                                         _completionEvent.Set()
                                     ElseIf _hasPaging Then
                                         RequestItemsAsync()
@@ -425,20 +424,17 @@ Namespace SharePointSync
                                         _document = Nothing
                                         _responseXml = Nothing
                                         _commandXml = Nothing
-                                        _queryElement = Nothing
+                                        _optionsElement = Nothing
                                         _extraElement = Nothing
                                         _queryOptionsElement = Nothing
-
-                                        Dim MetaDataCollectorEndTime As System.DateTime = System.DateTime.Now
-                                        Dim TotalCollectTime As System.TimeSpan = MetaDataCollectorEndTime.Subtract(_startTime)
 
                                         _isCollecting = False
                                         ' The cancel flag checked again here decides between a
                                         ' cancelled and a complete end.
-                                        If _client.IsCollecting Then
-                                            _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByCancel)
+                                        If _client.IsCancelled Then
+                                            _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByCancel)
                                         Else
-                                            _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByComplete)
+                                            _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByComplete)
                                         End If
 
                                         _completionEvent.Set()
@@ -451,7 +447,7 @@ Namespace SharePointSync
                             ' handler, and the original error is logged last.
                             Try
                                 _isCollecting = False
-                                _collectSink.OnEndCollect(vbnet.RequestManagement.ListItemCollectState.EndByError)
+                                _collectSink.OnEndCollect(Pelvera.Office.SharePoint.Remoting.RequestManagement.ListItemCollectState.EndByError)
                                 _completionEvent.Set()
                             Catch ex As Exception
                                 LoggerProvider.GetLogger().WriteToLog(StringTable.ScopeText(), StringTable.ItemsCompletedMethodText(), StringTable.HandlerErrorText(), StringTable.EndCollectErrorText(), ex.Message)
@@ -494,10 +490,10 @@ Namespace SharePointSync
                             _document = Nothing
                             _responseXml = Nothing
                             _commandXml = Nothing
-                            _queryElement = Nothing
+                            _optionsElement = Nothing
                             _extraElement = Nothing
                             _queryOptionsElement = Nothing
-                            _settingsElement = Nothing
+                            _queryElement = Nothing
                             _fieldsElement = Nothing
                             _resultRow = Nothing
                             metadataSchemaRow = Nothing
@@ -548,8 +544,8 @@ Namespace SharePointSync
             Private _searchRequest As ISearchRequest
             Private _client As SharePointRequestClient
             Private _allowCache As Boolean
-            Private _enterpriseQuery As vbnet.EnterpriseSearchManagement.QueryService = Nothing
-            Private _standardQuery As vbnet.StandardSearchManagement.QueryService = Nothing
+            Private _enterpriseQuery As Pelvera.Office.SharePoint.Remoting.EnterpriseSearchManagement.QueryService = Nothing
+            Private _standardQuery As Pelvera.Office.SharePoint.Remoting.StandardSearchManagement.QueryService = Nothing
             Private _resultSet As DataSet = Nothing
             Private _dataTable As DataTable = Nothing
             Private _queryText As String
@@ -561,14 +557,14 @@ Namespace SharePointSync
             Private _responseDocument As XmlDocument = Nothing
             Private _nextPageToken As String = String.Empty
             Private _resultCount As Long = 1
-            Private _pauseTicks As Long = 100
-            Private _currentPage As Long = 1
+            Private _countStart As Long = 100
+            Private _endCount As Long = 1
             Private _doneEvent As AutoResetEvent
             Private _retryCount As Integer = 0
             Private _responseXml As XmlDocument
             Private _resultElements As XmlNodeList
             Private _fieldValues As Dictionary(Of String, String)
-            Private _fetchedCount As Integer = 0
+            Private _restartCount As Integer = 0
 
             Public Sub New(ByVal client As SharePointRequestClient, ByVal searchRequest As ISearchRequest, Optional ByVal allowCache As Boolean = False)
                 _client = client
@@ -598,11 +594,11 @@ Namespace SharePointSync
                     ' Only the service matching the request's type is cancelled, and for any other
                     ' type nothing happens. If the query object was never created, the call on
                     ' Nothing throws and is only logged.
-                    If _searchRequest.SearchServiceType = vbnet.Search.SearchServiceType.EnterpriseSearch Then
+                    If _searchRequest.SearchServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.EnterpriseSearch Then
                         ' CancelAsync with Nothing targets a pending call whose user state is
                         ' Nothing.
                         _enterpriseQuery.CancelAsync(Nothing)
-                    ElseIf _searchRequest.SearchServiceType = vbnet.Search.SearchServiceType.StandardSearch Then
+                    ElseIf _searchRequest.SearchServiceType = Pelvera.Office.SharePoint.Remoting.Search.SearchServiceType.StandardSearch Then
                         _standardQuery.CancelAsync(Nothing)
                     End If
                 Catch ex As Exception
