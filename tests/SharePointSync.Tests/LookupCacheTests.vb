@@ -26,7 +26,7 @@ Public Class LookupCacheTests
         Using standIn As New StandInFixture(Path.Combine(folder, "site.xml"))
             Dim client As New SharePointRequestClient(standIn.SiteUrl, Nothing)
             Dim web As ServerConnection = client.RequestCollector.GetWeb(standIn.SiteUrl)
-            web.Lists(New Guid("5E2F9A8B-3C7D-4F1E-8A26-8B3E5C9D7F02")).k2YpFZ = 3
+            web.Lists(New Guid("5E2F9A8B-3C7D-4F1E-8A26-8B3E5C9D7F02")).ListViewThreshold = 3
             Dim project As FieldDefinition = web.Lists(New Guid("3C1E8F7A-2B6D-4E0C-9F15-7A2D4B8C6E01")).Fields("Project")
             project.SetChangeCollector(folder)
 

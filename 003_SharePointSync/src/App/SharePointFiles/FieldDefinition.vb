@@ -417,8 +417,8 @@ Partial Public Class FieldDefinition
     ''' Computed once and then returned from the cached flags; every path, including exceptions,
     ''' marks it checked. It can only be True for a DecodedText345 or DecodedText346 column on a
     ''' SharePoint2010 parent. ListId and WebId must be set, the lookup list must be in the
-    ''' registry, and its WebId column must exist and not be hidden. cuq must also be greater than
-    ''' k2YpFZ on that list; only then is CheckListItemAccess called.
+    ''' registry, and its WebId column must exist and not be hidden. ItemCount must also be greater than
+    ''' ListViewThreshold on that list; only then is CheckListItemAccess called.
     ''' </summary>
     Public ReadOnly Property IsAccessAllowed() As Boolean
         Get
@@ -444,8 +444,8 @@ Partial Public Class FieldDefinition
 
                             If (lookuplist IsNot Nothing) Then
 
-                                Dim gid As Integer = lookuplist.cuq
-                                Dim sidx As Integer = lookuplist.k2YpFZ
+                                Dim gid As Integer = lookuplist.ItemCount
+                                Dim sidx As Integer = lookuplist.ListViewThreshold
                                 Dim lookupfield As FieldDefinition = lookuplist.Fields(Me.WebId)
 
                                 If (lookupfield IsNot Nothing) Then
@@ -512,7 +512,7 @@ Partial Public Class FieldDefinition
 
     ''' <summary>
     ''' Cached like IsAccessAllowed. It needs a ParentSite, because a Nothing parent ends in the
-    ''' catch as not allowed. It also needs a column that is not hidden and cuq greater than k2YpFZ
+    ''' catch as not allowed. It also needs a column that is not hidden and ItemCount greater than ListViewThreshold
     ''' on the parent list; only then is CheckFolderAccess called.
     ''' </summary>
     Public ReadOnly Property IsRightsAllowed() As Boolean
@@ -524,8 +524,8 @@ Partial Public Class FieldDefinition
 
             Try
 
-                Dim itemlookupid As Integer = Me.m_ParentSite.cuq
-                Dim sideindex As Integer = Me.m_ParentSite.k2YpFZ
+                Dim itemlookupid As Integer = Me.m_ParentSite.ItemCount
+                Dim sideindex As Integer = Me.m_ParentSite.ListViewThreshold
 
                 If (Me.IsHidden = False AndAlso itemlookupid > sideindex) Then
 
@@ -665,9 +665,9 @@ Partial Public Class FieldDefinition
                 markerval = "T"c
                 If Not (String.IsNullOrEmpty(value)) Then
 
-                    Dim formatstring As String = Me.Site.s1ePU
+                    Dim formatstring As String = Me.Site.ImportDateFormat
 
-                    ' With a blank Site.s1ePU the text is parsed in the current culture. Otherwise
+                    ' With a blank Site.ImportDateFormat the text is parsed in the current culture. Otherwise
                     ' it must match that pattern exactly under the invariant culture. Trim on a
                     ' Nothing pattern throws inside this Try and ends in the catch with an empty
                     ' value.
@@ -681,10 +681,10 @@ Partial Public Class FieldDefinition
                             dateval = DateTime.ParseExact(value, formatstring.Trim(), System.Globalization.CultureInfo.InvariantCulture)
                         End If
 
-                        ' When Site.cui is False the parsed time is treated as local and shifted
+                        ' When Site.ImportDatesAreUtc is False the parsed time is treated as local and shifted
                         ' to UTC. A Kind of Unspecified counts as local, so 10:00 read on a UTC+2
                         ' machine is stored as 08:00.
-                        If (Not (Me.Site.cui)) Then
+                        If (Not (Me.Site.ImportDatesAreUtc)) Then
                             dateval = dateval.ToUniversalTime()
                         End If
 
@@ -713,9 +713,9 @@ Partial Public Class FieldDefinition
                     'nulls the value (no error)
                     value = String.Empty
 
-                    ' Only while Site.cuj is True does an empty date raise no message; with
-                    ' Site.cuj False it is reported.
-                    If Not (Me.Site.cuj) Then
+                    ' Only while Site.AcceptEmptyValues is True does an empty date raise no message; with
+                    ' Site.AcceptEmptyValues False it is reported.
+                    If Not (Me.Site.AcceptEmptyValues) Then
                         message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText48724x62())
                     End If
                 End If
@@ -960,9 +960,9 @@ Partial Public Class FieldDefinition
                         outval = value
                     End If
 
-                ElseIf (Not Me.Site.cuj) Then
+                ElseIf (Not Me.Site.AcceptEmptyValues) Then
 
-                    ' An empty lookup value is reported only when Site.cuj is False.
+                    ' An empty lookup value is reported only when Site.AcceptEmptyValues is False.
                     message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.Encode(value), StringTable.DecodedText407())
 
                 End If
@@ -975,7 +975,7 @@ Partial Public Class FieldDefinition
 
                 ' Parts come from KeyHasher.SplitValues when the value is wrapped in StringTable.Й(),
                 ' and otherwise from splitting on DecodedText341 with empty entries removed.
-                ' Whitespace-only parts survive the split and take the Site.cuj branch.
+                ' Whitespace-only parts survive the split and take the Site.AcceptEmptyValues branch.
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
 
                     multichoice_vals = KeyHasher.SplitValues(value)
@@ -1011,7 +1011,7 @@ Partial Public Class FieldDefinition
                                 message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
                             End If
 
-                        ElseIf Not (Me.Site.cuj) Then
+                        ElseIf Not (Me.Site.AcceptEmptyValues) Then
 
                             message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
 
@@ -1088,7 +1088,7 @@ Partial Public Class FieldDefinition
 
                     End If
 
-                ElseIf Not (Me.Site.cuj) Then
+                ElseIf Not (Me.Site.AcceptEmptyValues) Then
 
                     message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value), StringTable.DecodedText407())
 
@@ -1135,7 +1135,7 @@ Partial Public Class FieldDefinition
                                 multiuseroutvalue = String.Concat(multiuseroutvalue, StringTable.Й(), userstatus, StringTable.Й())
                             End If
 
-                        ElseIf Not (Me.Site.cuj) Then
+                        ElseIf Not (Me.Site.AcceptEmptyValues) Then
 
                             message = String.Concat(message, StringTable.DecodeText3368x54(), Hashing.Encode(singleuser), StringTable.DecodedText407())
 
@@ -2636,7 +2636,7 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Resolves value through Site.Connection.any with Site.cvg. StringTable.Ш() means not found.
+    ''' Resolves value through Site.Connection.ResolveUserId with Site.UserNameType. StringTable.Ш() means not found.
     ''' StringTable.к() gets its own message and is turned into the sentinel, so callers treat both
     ''' as unresolved. The return is the message, which is empty on success.
     ''' </summary>
@@ -2649,7 +2649,7 @@ Partial Public Class FieldDefinition
         Try
 
             'check for site users
-            leftstr = Me.Site.Connection.ResolveUserId(value, Me.Site.cvg)
+            leftstr = Me.Site.Connection.ResolveUserId(value, Me.Site.UserNameType)
 
             If (leftstr = StringTable.Ш()) Then
 
@@ -3098,7 +3098,7 @@ Partial Public Class FieldDefinition
         ''' Files are set up only for a SharePoint2010 list; for other versions m_CacheFolder stays
         ''' Nothing and no request query exists. The field must have a ParentSite, because its
         ''' request client is read before the version check. The query is built only for a visible
-        ''' column with cuq greater than k2YpFZ.
+        ''' column with ItemCount greater than ListViewThreshold.
         ''' </summary>
         Private Sub Initialize()
             Me.m_List = Me.m_Field.ParentSite
@@ -3110,8 +3110,8 @@ Partial Public Class FieldDefinition
 
                 Try
 
-                    Dim gid As Integer = Me.m_List.cuq
-                    Dim sidx As Integer = Me.m_List.k2YpFZ
+                    Dim gid As Integer = Me.m_List.ItemCount
+                    Dim sidx As Integer = Me.m_List.ListViewThreshold
 
                     Dim hidden As Boolean = Me.m_Field.IsHidden
 

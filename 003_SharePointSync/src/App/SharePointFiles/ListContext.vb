@@ -124,26 +124,26 @@ Namespace App.SharePointFiles
         End Property
 
         ''' <summary>The number of items in the list.</summary>
-        Public ReadOnly Property cuq() As Integer
+        Public ReadOnly Property ItemCount() As Integer
             Get
                 Return ReadInteger("ItemCount")
             End Get
         End Property
 
         ''' <summary>The item count above which lookups use the local change cache.</summary>
-        Public Property k2YpFZ() As Integer = 5000
+        Public Property ListViewThreshold() As Integer = 5000
 
         ''' <summary>The date pattern imported values are read with; blank reads them in the current culture.</summary>
-        Public Property s1ePU() As String = String.Empty
+        Public Property ImportDateFormat() As String = String.Empty
 
         ''' <summary>True when imported dates are already universal time.</summary>
-        Public Property cui() As Boolean
+        Public Property ImportDatesAreUtc() As Boolean
 
         ''' <summary>True when empty imported values are accepted without a message.</summary>
-        Public Property cuj() As Boolean
+        Public Property AcceptEmptyValues() As Boolean
 
         ''' <summary>How imported user values are matched: by display name or by login.</summary>
-        Public Property cvg() As Pelvera.Office.SharePoint.Remoting.RequestManagement.UserNameQueryType = Pelvera.Office.SharePoint.Remoting.RequestManagement.UserNameQueryType.LoginName
+        Public Property UserNameType() As Pelvera.Office.SharePoint.Remoting.RequestManagement.UserNameQueryType = Pelvera.Office.SharePoint.Remoting.RequestManagement.UserNameQueryType.LoginName
 #End Region
 
         ''' <summary>The text of a moderation status value, from the choices of the list's moderation field.</summary>
