@@ -75,14 +75,14 @@ Partial Public Class FieldDefinition
     ''' <summary>
     ''' Built from a site context alone. m_Site and m_ParentSite stay Nothing, so members that use
     ''' Site, ParentSite or RequestManager need the list constructor. ResetFields runs first, so
-    ''' JCBgP starts from empty strings and False flags.
+    ''' ReadDefinition starts from empty strings and False flags.
     ''' </summary>
     Friend Sub New(ByVal siteContext As ServerConnection, ByVal definition As XmlElement)
         Me.ResetFields()
         Me.m_Context = siteContext
         Me.m_DefinitionXml = definition
         Me.m_OverrideXml = Nothing
-        Me.JCBgP(definition)
+        Me.ReadDefinition(definition)
     End Sub
 
     Friend Sub New(ByVal list As ListContext, ByVal definition As XmlElement, ByVal overrideDefinition As XmlElement)
@@ -94,7 +94,7 @@ Partial Public Class FieldDefinition
         Me.m_Context = Me.m_Site.Connection
         Me.m_DefinitionXml = definition
         Me.m_OverrideXml = overrideDefinition
-        Me.JCBgP(definition)
+        Me.ReadDefinition(definition)
     End Sub
 
 #End Region

@@ -20,7 +20,7 @@ Namespace App.SharePointFiles
             Me.m_Context = source.m_Context
             Me.m_DefinitionXml = source.m_DefinitionXml
             Me.m_OverrideXml = source.m_OverrideXml
-            Me.JCBgP(source.m_DefinitionXml)
+            Me.ReadDefinition(source.m_DefinitionXml)
         End Sub
 
         ''' <summary>The time the definition was read.</summary>
@@ -34,7 +34,7 @@ Namespace App.SharePointFiles
         ''' Reads the Field element into the column's members. Where an override definition is
         ''' set, its attributes take the place of the definition's.
         ''' </summary>
-        Private Sub JCBgP(ByVal definition As XmlElement)
+        Private Sub ReadDefinition(ByVal definition As XmlElement)
             Dim source As XmlElement = definition
             If Me.m_OverrideXml IsNot Nothing Then
                 source = CType(definition.Clone(), XmlElement)
