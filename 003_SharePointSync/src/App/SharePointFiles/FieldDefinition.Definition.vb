@@ -61,7 +61,7 @@ Namespace App.SharePointFiles
             Me.m_ShowInDisplayForm = Not GetAttributeValue("ShowInDisplayForm", source).Equals("FALSE", StringComparison.OrdinalIgnoreCase)
             Me.m_AllowFillIn = GetBooleanAttribute("FillInChoice", source)
             Me.m_ListId = GetAttributeValue("List", source)
-            Me.m_WebId = GetAttributeValue("ShowField", source)
+            Me.m_ShowField = GetAttributeValue("ShowField", source)
             Me.m_LookupList = Me.m_ListId
             Me.m_RelationshipDeleteBehavior = GetAttributeValue("RelationshipDeleteBehavior", source)
             Guid.TryParse(GetAttributeValue("ID", source), Me.m_ListGuid)

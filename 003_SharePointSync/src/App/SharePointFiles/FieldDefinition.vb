@@ -46,7 +46,7 @@ Partial Public Class FieldDefinition
     Private m_FillInChoice As Boolean
     Private m_Choices As StringCollection = Nothing
     Private m_ListId As String = String.Empty
-    Private m_WebId As String = String.Empty
+    Private m_ShowField As String = String.Empty
     Private m_LookupField As FieldDefinition = Nothing
     Private m_FallbackValue As String = String.Empty
     Private m_DefinitionXml As XmlElement = Nothing
@@ -305,9 +305,9 @@ Partial Public Class FieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property WebId() As String
+    Public ReadOnly Property ShowField() As String
         Get
-            Return m_WebId
+            Return m_ShowField
         End Get
     End Property
 
@@ -416,8 +416,8 @@ Partial Public Class FieldDefinition
     ''' <summary>
     ''' Computed once and then returned from the cached flags; every path, including exceptions,
     ''' marks it checked. It can only be True for a DecodedText345 or DecodedText346 column on a
-    ''' SharePoint2010 parent. ListId and WebId must be set, the lookup list must be in the
-    ''' registry, and its WebId column must exist and not be hidden. ItemCount must also be greater than
+    ''' SharePoint2010 parent. ListId and ShowField must be set, the lookup list must be in the
+    ''' registry, and its ShowField column must exist and not be hidden. ItemCount must also be greater than
     ''' ListViewThreshold on that list; only then is CheckListItemAccess called.
     ''' </summary>
     Public ReadOnly Property IsAccessAllowed() As Boolean
@@ -434,7 +434,7 @@ Partial Public Class FieldDefinition
                     If (Me.Type = StringTable.DecodedText345() Or _
                         Me.Type = StringTable.DecodedText346()) Then
 
-                        If (Not (String.IsNullOrEmpty(Me.ListId)) AndAlso Not (String.IsNullOrEmpty(Me.WebId))) Then
+                        If (Not (String.IsNullOrEmpty(Me.ListId)) AndAlso Not (String.IsNullOrEmpty(Me.ShowField))) Then
 
                             Dim registry As ListRegistry = Me.m_ParentSite.Connection.Lists
                             ' A ListId that is not a Guid throws here and ends in the catch as not
@@ -446,7 +446,7 @@ Partial Public Class FieldDefinition
 
                                 Dim gid As Integer = lookuplist.ItemCount
                                 Dim sidx As Integer = lookuplist.ListViewThreshold
-                                Dim lookupfield As FieldDefinition = lookuplist.Fields(Me.WebId)
+                                Dim lookupfield As FieldDefinition = lookuplist.Fields(Me.ShowField)
 
                                 If (lookupfield IsNot Nothing) Then
 
@@ -462,7 +462,7 @@ Partial Public Class FieldDefinition
                                         Me.m_AccessChecked = True
                                         Me.m_AccessAllowed = Me.CheckListItemAccess()
 
-                                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.WebId, display, isdeferred, gid, sidx)
+                                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.ShowField, display, isdeferred, gid, sidx)
 
                                     Else
                                         Me.m_AccessChecked = True
@@ -474,7 +474,7 @@ Partial Public Class FieldDefinition
                                     Me.m_AccessChecked = True
                                     Me.m_AccessAllowed = False
 
-                                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), StringTable.DecodeText9316x40(), StringTable.DecodeText47650x78(), Me.ListId, Me.WebId)
+                                    LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), StringTable.DecodeText9316x40(), StringTable.DecodeText47650x78(), Me.ListId, Me.ShowField)
 
                                 End If
 
@@ -1525,7 +1525,7 @@ Partial Public Class FieldDefinition
         Me.m_SchemaTitle = String.Empty
         Me.m_FallbackValue = String.Empty
         Me.m_ListId = String.Empty
-        Me.m_WebId = String.Empty
+        Me.m_ShowField = String.Empty
         Me.m_DefaultValue = String.Empty
         Me.m_ValidationFormula = String.Empty
         Me.m_ListGuid = System.Guid.Empty
@@ -1839,10 +1839,10 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Finds the lookup item whose WebId column equals value and returns its DecodedText402
+    ''' Finds the lookup item whose ShowField column equals value and returns its DecodedText402
     ''' attribute through leftindexstring; that stays StringTable.Ш() when nothing is found. The
     ''' return is the error text: empty on success, and also empty on a plain cache miss. Paths are
-    ''' tried in order: an empty ListId or WebId is an error, a ready cache comes next, and only
+    ''' tried in order: an empty ListId or ShowField is an error, a ready cache comes next, and only
     ''' then the list web service.
     ''' </summary>
     Friend Function ResolveUserValue(ByVal value As String, ByRef leftindexstring As String) As String
@@ -1864,8 +1864,8 @@ Partial Public Class FieldDefinition
 
         Try
 
-            If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.WebId)) Then
-                ' With no ListId or WebId no lookup is possible; the sentinel is kept and only the
+            If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.ShowField)) Then
+                ' With no ListId or ShowField no lookup is possible; the sentinel is kept and only the
                 ' message is returned.
                 univaloutput = String.Concat(StringTable.DecodeText7558x60(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText6348x66())
 
@@ -1890,8 +1890,8 @@ Partial Public Class FieldDefinition
                 innervaluestring = System.Web.HttpUtility.HtmlEncode(value)
 
                 querynode = xmldoc.CreateElement(StringTable.ΐ())
-                ' WebId fills the same slot of the query that CheckFolderAccess fills with Name.
-                querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), Me.WebId, _
+                ' ShowField fills the same slot of the query that CheckFolderAccess fills with Name.
+                querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), Me.ShowField, _
                                                 StringTable.DecodeText3668x46(), _
                                                 innervaluestring, _
                                                 StringTable.σ())
@@ -2682,20 +2682,20 @@ Partial Public Class FieldDefinition
     ''' <summary>
     ''' Does nothing unless ListId parses as a Guid; otherwise the message and leftstr are both
     ''' returned empty. An integer value is sent to the lookup list. leftstr then gets the attribute
-    ''' named DecodedText403 followed by WebId from the first returned row, or stays empty when that
+    ''' named DecodedText403 followed by ShowField from the first returned row, or stays empty when that
     ''' row lacks it. Any other text goes through ResolveUserValue: leftstr keeps the input when
     ''' that returns no message and is cleared when it does.
     ''' </summary>
     Friend Function ResolveIdLookup(ByVal value As String, ByRef leftstr As String) As String
 
-        Dim relativevalue As String
+        Dim showfieldname As String
         Dim message As String
         Dim encodedvalue As String
         Dim lists As ListManagement.Lists = Nothing
 
         message = String.Empty
         encodedvalue = String.Empty
-        relativevalue = String.Empty
+        showfieldname = String.Empty
         leftstr = String.Empty
 
         If (Me.HasValidListId) Then
@@ -2715,8 +2715,8 @@ Partial Public Class FieldDefinition
                 If (Integer.TryParse(value, exid)) Then
 
                     ' HasValidListId has already ensured ListId is set, so here only an empty
-                    ' WebId leads to this message.
-                    If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.WebId)) Then
+                    ' ShowField leads to this message.
+                    If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.ShowField)) Then
                         message = String.Concat(StringTable.DecodeText13166x66(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText6348x66())
                     Else
 
@@ -2724,12 +2724,12 @@ Partial Public Class FieldDefinition
                         xmldocresult = New XmlDocument()
                         encodedvalue = System.Web.HttpUtility.HtmlEncode(value)
 
-                        relativevalue = Me.WebId
+                        showfieldname = Me.ShowField
                         querynode = xmldoccaml.CreateElement(StringTable.ΐ())
                         querynode.InnerXml = String.Concat(StringTable.DecodeText11798x104(), encodedvalue, StringTable.σ())
 
                         fieldsnode = xmldoccaml.CreateElement(StringTable.ў())
-                        fieldsnode.InnerXml = String.Concat(StringTable.DecodeText9672x32(), relativevalue, StringTable.DecodeText3668x8())
+                        fieldsnode.InnerXml = String.Concat(StringTable.DecodeText9672x32(), showfieldname, StringTable.DecodeText3668x8())
 
                         optionsnode = xmldoccaml.CreateElement(StringTable.DecodeText682x24())
                         optionsnode.InnerXml = StringTable.DecodeText16934x190()
@@ -2747,7 +2747,7 @@ Partial Public Class FieldDefinition
 
                         Dim datanode As XmlElement = xmldocresult.DocumentElement(StringTable.DecodeText35630x14())
 
-                        Dim marker1 As String = String.Concat(StringTable.DecodedText403(), relativevalue)
+                        Dim marker1 As String = String.Concat(StringTable.DecodedText403(), showfieldname)
 
                         For Each sitem As XmlElement In datanode.ChildNodes
 
@@ -2804,9 +2804,9 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Probes the lookup list by querying its WebId column against DecodedText421. The result is
+    ''' Probes the lookup list by querying its ShowField column against DecodedText421. The result is
     ''' True only when the call fails with a SOAP fault whose last detail element has the text
-    ''' DecodeText5876x20. A successful query, any other fault, or an empty ListId or WebId all give
+    ''' DecodeText5876x20. A successful query, any other fault, or an empty ListId or ShowField all give
     ''' False.
     ''' </summary>
     Friend Function CheckListItemAccess() As Boolean
@@ -2834,7 +2834,7 @@ Partial Public Class FieldDefinition
 
         Try
 
-            If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.WebId)) Then
+            If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.ShowField)) Then
                 oppUserFlag = False
             Else
 
@@ -2843,7 +2843,7 @@ Partial Public Class FieldDefinition
                 encodedvalue = System.Web.HttpUtility.HtmlEncode(filtervalue)
 
                 querynode = xmldoccaml.CreateElement(StringTable.ΐ())
-                querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), Me.WebId, _
+                querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), Me.ShowField, _
                                                    StringTable.DecodeText3668x46(), encodedvalue, _
                                                    StringTable.σ())
 
