@@ -64,9 +64,9 @@ Partial Public Class FieldDefinition
     Private m_RawValue As String = String.Empty
     Private m_HasChoices As Boolean = False
     Private m_ParentSite As ListContext = Nothing
-    Private m_ChangeQuery As String = String.Empty
+    Private m_ChangeFolder As String = String.Empty
     Private m_ChangeCollector As ChangeCollector
-    Private m_SecondaryQuery As String = String.Empty
+    Private m_SecondaryFolder As String = String.Empty
     Private m_SecondaryCollector As ChangeCollector
 #End Region
 
@@ -444,25 +444,25 @@ Partial Public Class FieldDefinition
 
                             If (lookuplist IsNot Nothing) Then
 
-                                Dim gid As Integer = lookuplist.ItemCount
-                                Dim sidx As Integer = lookuplist.ListViewThreshold
+                                Dim lookupcount As Integer = lookuplist.ItemCount
+                                Dim lookupthreshold As Integer = lookuplist.ListViewThreshold
                                 Dim lookupfield As FieldDefinition = lookuplist.Fields(Me.ShowField)
 
                                 If (lookupfield IsNot Nothing) Then
 
-                                    Dim isdeferred As Boolean = lookupfield.IsHidden
+                                    Dim lookuphidden As Boolean = lookupfield.IsHidden
                                     Dim display As String = lookupfield.Title
                                     ' m_LookupField is assigned before the remaining checks, so it
                                     ' is set even when access ends False. SetChangeCollector reads
                                     ' it after this getter.
                                     Me.m_LookupField = lookupfield
 
-                                    If (isdeferred = False AndAlso gid > sidx) Then
+                                    If (lookuphidden = False AndAlso lookupcount > lookupthreshold) Then
 
                                         Me.m_AccessChecked = True
                                         Me.m_AccessAllowed = Me.CheckListItemAccess()
 
-                                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.ShowField, display, isdeferred, gid, sidx)
+                                        LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText10298x46(), Me.m_AccessAllowed, Me.Title, Me.ListId, Me.ShowField, display, lookuphidden, lookupcount, lookupthreshold)
 
                                     Else
                                         Me.m_AccessChecked = True
@@ -524,16 +524,16 @@ Partial Public Class FieldDefinition
 
             Try
 
-                Dim itemlookupid As Integer = Me.m_ParentSite.ItemCount
-                Dim sideindex As Integer = Me.m_ParentSite.ListViewThreshold
+                Dim itemcount As Integer = Me.m_ParentSite.ItemCount
+                Dim threshold As Integer = Me.m_ParentSite.ListViewThreshold
 
-                If (Me.IsHidden = False AndAlso itemlookupid > sideindex) Then
+                If (Me.IsHidden = False AndAlso itemcount > threshold) Then
 
                     Me.m_RightsChecked = True
                     Me.m_RightsAllowed = Me.CheckFolderAccess()
 
                     LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText26286x52(), _
-                       Me.m_RightsAllowed, Me.Title, Me.IsHidden, itemlookupid, sideindex)
+                       Me.m_RightsAllowed, Me.Title, Me.IsHidden, itemcount, threshold)
 
                 Else
                     Me.m_RightsChecked = True
@@ -732,15 +732,15 @@ Partial Public Class FieldDefinition
                 ' and set a message.
                 If Not (String.IsNullOrEmpty(value)) Then
 
-                    Dim fieldorval As String = value
+                    Dim choicevalue As String = value
                     value = String.Empty
 
                     Try
 
                         'check for encoded multichoice
-                        If (fieldorval.StartsWith(StringTable.Й()) And fieldorval.EndsWith(StringTable.Й())) Then
+                        If (choicevalue.StartsWith(StringTable.Й()) And choicevalue.EndsWith(StringTable.Й())) Then
 
-                            Dim fieldarray() As String = KeyHasher.SplitValues(fieldorval)
+                            Dim fieldarray() As String = KeyHasher.SplitValues(choicevalue)
 
                             If (Not (fieldarray Is Nothing) And fieldarray.Length > 0) Then
 
@@ -752,15 +752,15 @@ Partial Public Class FieldDefinition
 
                             End If
 
-                        ElseIf (fieldorval.IndexOf(StringTable.DecodedText341()) > 0) Then
+                        ElseIf (choicevalue.IndexOf(StringTable.DecodedText341()) > 0) Then
                             message = StringTable.DecodeText43512x128() & Me.m_Title & StringTable.DecodeText13528x4()
                         Else
-                            value = fieldorval.Trim()
+                            value = choicevalue.Trim()
                         End If
 
                     Catch ex As Exception
                         ' If decoding throws, the untrimmed original goes on to choice matching.
-                        value = fieldorval
+                        value = choicevalue
                         LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText39700x42(), ex.Message)
 
                     End Try
@@ -804,8 +804,8 @@ Partial Public Class FieldDefinition
             Case StringTable.DecodeText27884x22()
 
                 markerval = "S"c
-                Dim grouppedoutval As String = String.Empty
-                Dim checkandappendoutval As String = String.Empty
+                Dim matchedchoice As String = String.Empty
+                Dim rejectedchoices As String = String.Empty
 
                 If (Not (value Is Nothing) And Not (value = String.Empty)) Then
 
@@ -825,7 +825,7 @@ Partial Public Class FieldDefinition
                     If (choicearr IsNot Nothing) Then
 
                         ' Each part is matched on its own. Parts that are neither matched nor
-                        ' fill-in are gathered in checkandappendoutval for one message. The rest
+                        ' fill-in are gathered in rejectedchoices for one message. The rest
                         ' are appended, each followed by StringTable.Й(). FindChoice accepts an
                         ' empty part, so the empty part from a doubled ';' adds a separator with
                         ' no text.
@@ -836,9 +836,9 @@ Partial Public Class FieldDefinition
                                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText40318x32(), StringTable.DecodeText26964x296(), Me.DisplayName, singlechoice)
                             End If
 
-                            If (Me.FindChoice(Me.m_Choices, singlechoice, grouppedoutval)) Then
+                            If (Me.FindChoice(Me.m_Choices, singlechoice, matchedchoice)) Then
 
-                                value = value & grouppedoutval.Trim() & StringTable.Й()
+                                value = value & matchedchoice.Trim() & StringTable.Й()
 
                             ElseIf (Me.m_FillInChoice) Then
 
@@ -850,7 +850,7 @@ Partial Public Class FieldDefinition
 
                             ElseIf (Not (String.IsNullOrEmpty(singlechoice))) Then
 
-                                checkandappendoutval = checkandappendoutval & singlechoice & StringTable.DecodeText21258x6()
+                                rejectedchoices = rejectedchoices & singlechoice & StringTable.DecodeText21258x6()
 
                             End If
 
@@ -858,8 +858,8 @@ Partial Public Class FieldDefinition
 
                     End If
 
-                    If Not (String.IsNullOrEmpty(checkandappendoutval)) Then
-                        message = StringTable.DecodeText20986x130() & Me.m_Title & StringTable.DecodeText17566x156() & checkandappendoutval
+                    If Not (String.IsNullOrEmpty(rejectedchoices)) Then
+                        message = StringTable.DecodeText20986x130() & Me.m_Title & StringTable.DecodeText17566x156() & rejectedchoices
                     End If
 
                     ' Every kept part already ends with StringTable.Й(), so normally only the
@@ -894,7 +894,7 @@ Partial Public Class FieldDefinition
                 If (Not (String.IsNullOrEmpty(value.TrimEnd()))) Then
 
                     Dim lookupval As String = value
-                    Dim sarrval() As String = Nothing
+                    Dim lookupparts() As String = Nothing
 
                     Try
 
@@ -902,17 +902,17 @@ Partial Public Class FieldDefinition
                         ' a message. A DecodedText341 as the very first character is not treated
                         ' as a split point.
                         If (lookupval.StartsWith(StringTable.Й()) AndAlso lookupval.EndsWith(StringTable.Й())) Then
-                            sarrval = KeyHasher.SplitValues(lookupval)
+                            lookupparts = KeyHasher.SplitValues(lookupval)
                         ElseIf (value.IndexOf(StringTable.DecodedText341()) > 0) Then
-                            sarrval = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
+                            lookupparts = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
                         Else
-                            sarrval = New String() {lookupval}
+                            lookupparts = New String() {lookupval}
                         End If
 
-                        If Not (sarrval Is Nothing) AndAlso sarrval.Length > 0 Then
+                        If Not (lookupparts Is Nothing) AndAlso lookupparts.Length > 0 Then
 
-                            value = sarrval(0)
-                            If (sarrval.Length > 1) Then
+                            value = lookupparts(0)
+                            If (lookupparts.Length > 1) Then
                                 message = StringTable.DecodeText54x2() & Me.DisplayName & StringTable.DecodeText878x154()
                             End If
 
@@ -929,18 +929,18 @@ Partial Public Class FieldDefinition
 
                 If Not (String.IsNullOrEmpty(value.TrimEnd())) Then
 
-                    ' message2nd starts as the StringTable.Ш() sentinel, and ResolveUserValue
+                    ' resolvedvalue starts as the StringTable.Ш() sentinel, and ResolveLookupValue
                     ' replaces it only when it finds the item.
-                    Dim message2nd As String = StringTable.Ш()
+                    Dim resolvedvalue As String = StringTable.Ш()
 
-                    message += Me.ResolveUserValue(value.TrimEnd(), message2nd)
+                    message += Me.ResolveLookupValue(value.TrimEnd(), resolvedvalue)
 
                     ' Success is decided by the sentinel, not by the returned message. On the
-                    ' cached path ResolveUserValue returns no message and still leaves
+                    ' cached path ResolveLookupValue returns no message and still leaves
                     ' StringTable.Ш() when the key is not found.
-                    If (message2nd <> StringTable.Ш()) Then
+                    If (resolvedvalue <> StringTable.Ш()) Then
 
-                        value = message2nd
+                        value = resolvedvalue
 
                     Else
 
@@ -989,13 +989,13 @@ Partial Public Class FieldDefinition
 
                 If Not (multichoice_vals Is Nothing) Then
 
-                    For Each singlell As String In multichoice_vals
+                    For Each singlelookup As String In multichoice_vals
 
-                        Dim userstatus As String = StringTable.Ш()
+                        Dim resolvedid As String = StringTable.Ш()
 
-                        If (singlell.TrimEnd() <> String.Empty) Then
+                        If (singlelookup.TrimEnd() <> String.Empty) Then
 
-                            message += Me.ResolveUserValue(singlell.TrimEnd(), userstatus)
+                            message += Me.ResolveLookupValue(singlelookup.TrimEnd(), resolvedid)
 
                             If ((message <> String.Empty) AndAlso (Not (message.EndsWith(StringTable.DecodedText407())))) Then
                                 message = message & StringTable.DecodedText407()
@@ -1005,15 +1005,15 @@ Partial Public Class FieldDefinition
                             ' give StringTable.Й(), 4, StringTable.Й(), StringTable.Й(), 9,
                             ' StringTable.Й() back to back. Unresolved parts are left out and only
                             ' reported.
-                            If (userstatus <> StringTable.Ш()) Then
-                                multivaluedoutvalue = String.Concat(multivaluedoutvalue, StringTable.Й(), userstatus, StringTable.Й())
+                            If (resolvedid <> StringTable.Ш()) Then
+                                multivaluedoutvalue = String.Concat(multivaluedoutvalue, StringTable.Й(), resolvedid, StringTable.Й())
                             Else
-                                message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
+                                message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlelookup), StringTable.DecodedText407())
                             End If
 
                         ElseIf Not (Me.Site.AcceptEmptyValues) Then
 
-                            message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlell), StringTable.DecodedText407())
+                            message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlelookup), StringTable.DecodedText407())
 
                         End If
 
@@ -1041,22 +1041,22 @@ Partial Public Class FieldDefinition
                 If Not (String.IsNullOrEmpty(value.Trim())) Then
 
                     Dim fieldvalue As String = value
-                    Dim expandscalarray() As String = Nothing
+                    Dim userparts() As String = Nothing
 
                     Try
 
                         If (fieldvalue.StartsWith(StringTable.Й()) AndAlso fieldvalue.EndsWith(StringTable.Й())) Then
-                            expandscalarray = KeyHasher.SplitValues(fieldvalue)
+                            userparts = KeyHasher.SplitValues(fieldvalue)
                         ElseIf (value.IndexOf(StringTable.DecodedText341()) > 0) Then
-                            expandscalarray = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
+                            userparts = value.Split(New String() {StringTable.DecodedText341()}, StringSplitOptions.RemoveEmptyEntries)
                         Else
-                            expandscalarray = New String() {fieldvalue.Trim()}
+                            userparts = New String() {fieldvalue.Trim()}
                         End If
 
-                        If (expandscalarray IsNot Nothing AndAlso expandscalarray.Length > 0) Then
+                        If (userparts IsNot Nothing AndAlso userparts.Length > 0) Then
 
-                            value = expandscalarray(0).Trim()
-                            If (expandscalarray.Length > 1) Then
+                            value = userparts(0).Trim()
+                            If (userparts.Length > 1) Then
                                 message = StringTable.DecodeText54x2() & Me.DisplayName & StringTable.DecodeText8728x150()
                             End If
 
@@ -1072,15 +1072,15 @@ Partial Public Class FieldDefinition
 
                 If Not (String.IsNullOrEmpty(value.Trim())) Then
 
-                    Dim message2nd As String = StringTable.Ш()
+                    Dim resolvedvalue As String = StringTable.Ш()
 
-                    message += Me.ResolveGroupValue(value.Trim(), message2nd)
+                    message += Me.ResolveGroupValue(value.Trim(), resolvedvalue)
 
                     ' When ResolveGroupValue finds nothing, value keeps the trimmed input and only
                     ' the message reports it.
-                    If (message2nd <> StringTable.Ш()) Then
+                    If (resolvedvalue <> StringTable.Ш()) Then
 
-                        value = message2nd
+                        value = resolvedvalue
 
                     ElseIf ((message <> String.Empty) AndAlso (Not (message.EndsWith(StringTable.DecodedText407())))) Then
 
@@ -1121,18 +1121,18 @@ Partial Public Class FieldDefinition
 
                     For Each singleuser As String In multiuser_vals
 
-                        Dim userstatus As String = StringTable.Ш()
+                        Dim resolvedid As String = StringTable.Ш()
 
                         If (singleuser.Trim() <> String.Empty) Then
 
-                            message += Me.ResolveGroupValue(singleuser.Trim(), userstatus)
+                            message += Me.ResolveGroupValue(singleuser.Trim(), resolvedid)
 
                             If ((message <> String.Empty) AndAlso (Not (message.EndsWith(StringTable.DecodedText407())))) Then
                                 message = message & StringTable.DecodedText407()
                             End If
 
-                            If (userstatus <> StringTable.Ш()) Then
-                                multiuseroutvalue = String.Concat(multiuseroutvalue, StringTable.Й(), userstatus, StringTable.Й())
+                            If (resolvedid <> StringTable.Ш()) Then
+                                multiuseroutvalue = String.Concat(multiuseroutvalue, StringTable.Й(), resolvedid, StringTable.Й())
                             End If
 
                         ElseIf Not (Me.Site.AcceptEmptyValues) Then
@@ -1275,17 +1275,17 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Private Function FormatComputedValue(ByVal value As String) As Object
 
-        Dim markdatevalue As String = String.Empty
+        Dim markedvalue As String = String.Empty
 
         If Not (String.IsNullOrEmpty(value)) Then
 
-            markdatevalue = value.Trim()
+            markedvalue = value.Trim()
 
             Try
                 'check for marking value
-                If (Not (markdatevalue.StartsWith(StringTable.DecodeText45340x10(), StringComparison.InvariantCultureIgnoreCase))) Then
+                If (Not (markedvalue.StartsWith(StringTable.DecodeText45340x10(), StringComparison.InvariantCultureIgnoreCase))) Then
 
-                    markdatevalue = String.Concat(StringTable.DecodeText45340x18(), _
+                    markedvalue = String.Concat(StringTable.DecodeText45340x18(), _
                                                   Hashing.Encode(value.Trim()), _
                                                   StringTable.ο())
 
@@ -1297,7 +1297,7 @@ Partial Public Class FieldDefinition
 
         End If
 
-        Return markdatevalue
+        Return markedvalue
     End Function
 
     ''' <summary>
@@ -1308,30 +1308,30 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Private Function FormatCalculatedValue(ByVal value As String) As Object
 
-        Dim markboolvalue As String = String.Empty
+        Dim markedvalue As String = String.Empty
 
         If Not (String.IsNullOrEmpty(value)) Then
 
-            markboolvalue = value.Trim()
+            markedvalue = value.Trim()
 
             Try
 
                 'check whether the value is already marked
-                If Not (markboolvalue.StartsWith(StringTable.DecodeText43786x6(), StringComparison.InvariantCultureIgnoreCase) And _
-                    markboolvalue.EndsWith(StringTable.DecodeText43920x8(), StringComparison.InvariantCultureIgnoreCase)) Then
+                If Not (markedvalue.StartsWith(StringTable.DecodeText43786x6(), StringComparison.InvariantCultureIgnoreCase) And _
+                    markedvalue.EndsWith(StringTable.DecodeText43920x8(), StringComparison.InvariantCultureIgnoreCase)) Then
 
-                    Dim boolvalue As String = value.Trim()
+                    Dim lastpart As String = value.Trim()
 
                     ' For a, StringTable.ν(), b, StringTable.ν(), c the kept part is c. A value
                     ' that ends with StringTable.ν() or contains none is kept whole.
-                    If (Not boolvalue.EndsWith(StringTable.ν()) And boolvalue.LastIndexOf(StringTable.ν()) > -1) Then
+                    If (Not lastpart.EndsWith(StringTable.ν()) And lastpart.LastIndexOf(StringTable.ν()) > -1) Then
 
-                        boolvalue = boolvalue.Substring(boolvalue.LastIndexOf(StringTable.ν()) + 1)
+                        lastpart = lastpart.Substring(lastpart.LastIndexOf(StringTable.ν()) + 1)
 
                     End If
 
-                    markboolvalue = String.Concat(StringTable.DecodeText43786x16(), Hashing.Encode(value.Trim()), _
-                                                  StringTable.DecodeText714x2(), boolvalue, StringTable.DecodeText43920x8())
+                    markedvalue = String.Concat(StringTable.DecodeText43786x16(), Hashing.Encode(value.Trim()), _
+                                                  StringTable.DecodeText714x2(), lastpart, StringTable.DecodeText43920x8())
 
                 End If
 
@@ -1339,7 +1339,7 @@ Partial Public Class FieldDefinition
                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText43070x38(), value, ex.Message)
             End Try
 
-            Return markboolvalue
+            Return markedvalue
 
         End If
 
@@ -1436,14 +1436,14 @@ Partial Public Class FieldDefinition
 
     ''' <summary>
     ''' IsAccessAllowed must be evaluated before the m_LookupField test, because its first
-    ''' evaluation is what assigns m_LookupField. itemquery becomes the cache root folder of the
+    ''' evaluation is what assigns m_LookupField. cachefolder becomes the cache root folder of the
     ''' collector.
     ''' </summary>
-    Public Sub SetChangeCollector(ByVal itemquery As String)
+    Public Sub SetChangeCollector(ByVal cachefolder As String)
         Try
             If (Me.IsAccessAllowed AndAlso Not (Me.m_LookupField Is Nothing)) Then
-                Me.m_ChangeQuery = itemquery
-                Me.m_ChangeCollector = New ChangeCollector(Me.m_LookupField, itemquery)
+                Me.m_ChangeFolder = cachefolder
+                Me.m_ChangeCollector = New ChangeCollector(Me.m_LookupField, cachefolder)
             End If
 
         Catch ex As Exception
@@ -1453,16 +1453,16 @@ Partial Public Class FieldDefinition
     End Sub
 
     ''' <summary>
-    ''' The collector caches this column's own list, and lookupitemquery is its cache root folder.
+    ''' The collector caches this column's own list, and cachefolder is its cache root folder.
     ''' Without IsRightsAllowed the collector stays Nothing, and QueryListItems uses the web
     ''' service.
     ''' </summary>
-    Public Sub SetSecondaryCollector(ByVal lookupitemquery As String)
+    Public Sub SetSecondaryCollector(ByVal cachefolder As String)
         Try
             If (Me.IsRightsAllowed) Then
 
-                Me.m_SecondaryQuery = lookupitemquery
-                Me.m_SecondaryCollector = New ChangeCollector(Me, lookupitemquery)
+                Me.m_SecondaryFolder = cachefolder
+                Me.m_SecondaryCollector = New ChangeCollector(Me, cachefolder)
 
             Else
                 'could not accept the field for lookup
@@ -1478,7 +1478,7 @@ Partial Public Class FieldDefinition
 
     ''' <summary>
     ''' Each collector is first unregistered through ReleaseEntry with its CollectionId, then its writers
-    ''' are closed and the reference dropped. Afterwards ResolveUserValue and QueryListItems go to
+    ''' are closed and the reference dropped. Afterwards ResolveLookupValue and QueryListItems go to
     ''' the web service, and GetFieldValueOrError reports an error. The cache files stay on disk.
     ''' </summary>
     Public Function ReleaseCollectors() As Object
@@ -1554,7 +1554,7 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Private Sub ParseMappings(ByVal keycol As String, ByVal valuecol As String)
         Dim keycol_vals() As String = Nothing
-        Dim keycol_val() As String = Nothing
+        Dim valuecol_vals() As String = Nothing
 
         Try
 
@@ -1563,19 +1563,19 @@ Partial Public Class FieldDefinition
             End If
 
             If Not (String.IsNullOrEmpty(valuecol)) Then
-                keycol_val = valuecol.Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
+                valuecol_vals = valuecol.Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
             End If
 
             If (Me.m_Mappings Is Nothing) Then
                 Me.m_Mappings = New Dictionary(Of String, String)
             End If
 
-            If Not (keycol_vals Is Nothing) And Not (keycol_val Is Nothing) Then
+            If Not (keycol_vals Is Nothing) And Not (valuecol_vals Is Nothing) Then
 
-                If ((keycol_vals.Length > 0) And (keycol_vals.Length = keycol_val.Length) And (keycol_vals.Length > 0)) Then
+                If ((keycol_vals.Length > 0) And (keycol_vals.Length = valuecol_vals.Length) And (keycol_vals.Length > 0)) Then
 
                     For c As Integer = 0 To keycol_vals.Length - 1
-                        Me.m_Mappings.Add(keycol_vals(c), keycol_val(c))
+                        Me.m_Mappings.Add(keycol_vals(c), valuecol_vals(c))
                     Next
 
                 End If
@@ -1685,9 +1685,9 @@ Partial Public Class FieldDefinition
     Private Sub ParseEncodedMappings(ByVal keycol As String, ByVal valuecol As String)
 
         Dim keycol_vals() As String = Nothing
-        Dim keycol_val() As String = Nothing
-        Dim sing As Integer
-        Dim uppercol As String
+        Dim valuecol_vals() As String = Nothing
+        Dim index As Integer
+        Dim encodedkey As String
 
         Try
 
@@ -1696,24 +1696,24 @@ Partial Public Class FieldDefinition
             End If
 
             If Not (String.IsNullOrEmpty(valuecol)) Then
-                keycol_val = Me.SplitEncodedValues(valuecol)
+                valuecol_vals = Me.SplitEncodedValues(valuecol)
             End If
 
             If (Me.m_Mappings Is Nothing) Then
                 Me.m_Mappings = New Dictionary(Of String, String)
             End If
 
-            If Not (keycol_vals Is Nothing) And Not (keycol_val Is Nothing) Then
+            If Not (keycol_vals Is Nothing) And Not (valuecol_vals Is Nothing) Then
 
-                If ((keycol_vals.Length > 0) And (keycol_vals.Length = keycol_val.Length) And (keycol_vals.Length > 0)) Then
+                If ((keycol_vals.Length > 0) And (keycol_vals.Length = valuecol_vals.Length) And (keycol_vals.Length > 0)) Then
 
-                    For sing = 0 To keycol_vals.Length - 1
+                    For index = 0 To keycol_vals.Length - 1
 
-                        If Not (keycol_vals(sing) Is Nothing) AndAlso _
-                            Not (keycol_val(sing) Is Nothing) Then
+                        If Not (keycol_vals(index) Is Nothing) AndAlso _
+                            Not (valuecol_vals(index) Is Nothing) Then
 
-                            uppercol = System.Web.HttpUtility.UrlEncode(keycol_vals(sing).ToString())
-                            Me.m_Mappings.Add(uppercol, keycol_val(sing))
+                            encodedkey = System.Web.HttpUtility.UrlEncode(keycol_vals(index).ToString())
+                            Me.m_Mappings.Add(encodedkey, valuecol_vals(index))
 
                         End If
 
@@ -1840,17 +1840,17 @@ Partial Public Class FieldDefinition
 
     ''' <summary>
     ''' Finds the lookup item whose ShowField column equals value and returns its DecodedText402
-    ''' attribute through leftindexstring; that stays StringTable.Ш() when nothing is found. The
+    ''' attribute through lookupid; that stays StringTable.Ш() when nothing is found. The
     ''' return is the error text: empty on success, and also empty on a plain cache miss. Paths are
     ''' tried in order: an empty ListId or ShowField is an error, a ready cache comes next, and only
     ''' then the list web service.
     ''' </summary>
-    Friend Function ResolveUserValue(ByVal value As String, ByRef leftindexstring As String) As String
+    Friend Function ResolveLookupValue(ByVal value As String, ByRef lookupid As String) As String
 
         'this method will not throw exception - callers care
 
-        Dim univaloutput As String = String.Empty
-        Dim innervaluestring As String = String.Empty
+        Dim errortext As String = String.Empty
+        Dim encodedvalue As String = String.Empty
         Dim lists As ListManagement.Lists = Nothing
 
         Dim xmldoc As XmlDocument = Nothing
@@ -1860,25 +1860,25 @@ Partial Public Class FieldDefinition
         Dim optionsnode As XmlNode = Nothing
         Dim resultnode As XmlNode = Nothing
 
-        leftindexstring = StringTable.Ш()
+        lookupid = StringTable.Ш()
 
         Try
 
             If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.ShowField)) Then
                 ' With no ListId or ShowField no lookup is possible; the sentinel is kept and only the
                 ' message is returned.
-                univaloutput = String.Concat(StringTable.DecodeText7558x60(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText6348x66())
+                errortext = String.Concat(StringTable.DecodeText7558x60(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText6348x66())
 
             ElseIf (Me.IsAccessAllowed AndAlso Not Me.m_ChangeCollector Is Nothing AndAlso Me.m_ChangeCollector.HasCacheFile) Then
 
                 'the lookup items are cached; find the corresponding key
-                leftindexstring = Me.m_ChangeCollector.ReadCachedTitle(value)
+                lookupid = Me.m_ChangeCollector.ReadCachedTitle(value)
 
                 ' A cache miss starts a collection filtered on value and reads the cache once
                 ' more. A second miss leaves the sentinel.
-                If (leftindexstring = StringTable.Ш()) Then
+                If (lookupid = StringTable.Ш()) Then
                     Me.m_ChangeCollector.StartCollection(value)
-                    leftindexstring = Me.m_ChangeCollector.ReadCachedTitle(value)
+                    lookupid = Me.m_ChangeCollector.ReadCachedTitle(value)
                 End If
 
             Else
@@ -1887,13 +1887,13 @@ Partial Public Class FieldDefinition
                 resultxmldoc = New XmlDocument()
                 ' The value is HTML-encoded because it is placed into InnerXml; a raw < or & would
                 ' break the query XML.
-                innervaluestring = System.Web.HttpUtility.HtmlEncode(value)
+                encodedvalue = System.Web.HttpUtility.HtmlEncode(value)
 
                 querynode = xmldoc.CreateElement(StringTable.ΐ())
                 ' ShowField fills the same slot of the query that CheckFolderAccess fills with Name.
                 querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), Me.ShowField, _
                                                 StringTable.DecodeText3668x46(), _
-                                                innervaluestring, _
+                                                encodedvalue, _
                                                 StringTable.σ())
 
                 fieldsnode = xmldoc.CreateElement(StringTable.ў())
@@ -1924,7 +1924,7 @@ Partial Public Class FieldDefinition
                 ' Only the first returned row is read; further matches are ignored.
                 For Each sitem As XmlElement In datanode.ChildNodes
 
-                    leftindexstring = sitem.Attributes(StringTable.DecodedText402()).Value
+                    lookupid = sitem.Attributes(StringTable.DecodedText402()).Value
                     Exit For
 
                 Next
@@ -1934,13 +1934,13 @@ Partial Public Class FieldDefinition
         Catch ex2 As Web.Services.Protocols.SoapException
 
             'check for error messages
-            univaloutput = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
+            errortext = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
 
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
+            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), errortext)
 
         Catch ex As Exception
-            univaloutput = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
-            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), univaloutput)
+            errortext = String.Concat(ex.Message, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
+            LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText46092x38(), errortext)
 
         Finally
 
@@ -1958,7 +1958,7 @@ Partial Public Class FieldDefinition
 
         End Try
 
-        Return univaloutput
+        Return errortext
     End Function
 
     ''' <summary>
@@ -1970,9 +1970,9 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Friend Function QueryListItems(ByVal value As String, ByVal fileextension As String, ByRef outstr As String) As List(Of ResultItem)
 
-        Dim xevalue As String = String.Empty
+        Dim encodedvalue As String = String.Empty
         Dim resultitem As ResultItem = New ResultItem()
-        Dim k1 As New List(Of ResultItem)
+        Dim results As New List(Of ResultItem)
         Dim objtype As String
         Dim lists As ListManagement.Lists = Nothing
 
@@ -2001,28 +2001,28 @@ Partial Public Class FieldDefinition
                     'use the cached items of the field
                     resultitem = Me.m_SecondaryCollector.ReadCachedResult(value)
 
-                    Dim fileflag As Boolean = False
+                    Dim cachemiss As Boolean = False
 
                     Try
                         ' ResultItem is a structure, so a miss comes back with Name Nothing, and
                         ' the VB = operator treats Nothing as equal to String.Empty.
-                        fileflag = (resultitem.Name = String.Empty)
+                        cachemiss = (resultitem.Name = String.Empty)
                     Catch ex As Exception
-                        fileflag = True
+                        cachemiss = True
                         LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText41338x50(), StringTable.DecodeText23826x30(), ex.Message)
                     End Try
 
                     Try
-                        If (fileflag) Then
+                        If (cachemiss) Then
 
                             'the field may not have been set up; explicitly start collecting for the key
                             Me.m_SecondaryCollector.StartCollection(value)
                             resultitem = Me.m_SecondaryCollector.ReadCachedResult(value)
-                            k1.Add(resultitem)
+                            results.Add(resultitem)
 
                         Else
 
-                            k1.Add(resultitem)
+                            results.Add(resultitem)
 
                         End If
                     Catch ex As Exception
@@ -2050,11 +2050,11 @@ Partial Public Class FieldDefinition
                     End If
 
                     value = value.Replace(StringTable.DecodeText10508x2(), "")
-                    xevalue = System.Web.HttpUtility.HtmlEncode(value)
+                    encodedvalue = System.Web.HttpUtility.HtmlEncode(value)
 
                     querynode = xmldoc.CreateElement(StringTable.ΐ())
                     querynode.InnerXml = String.Concat(StringTable.DecodeText11798x16(), caml_operator, StringTable.DecodeText11818x34(), Me.Name, _
-                                                    StringTable.DecodeText3668x46(), xevalue, _
+                                                    StringTable.DecodeText3668x46(), encodedvalue, _
                                                     StringTable.DecodeText2392x20(), caml_operator, _
                                                     StringTable.DecodeText2416x18())
 
@@ -2132,7 +2132,7 @@ Partial Public Class FieldDefinition
 
                             End If
 
-                            k1.Add(resultitem)
+                            results.Add(resultitem)
 
                         Catch ex As Exception
                             ' A failing row is skipped, and outstr keeps only the last such error.
@@ -2177,7 +2177,7 @@ Partial Public Class FieldDefinition
 
         End Try
 
-        Return k1
+        Return results
 
     End Function
 
@@ -2189,7 +2189,7 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Friend Function QueryListItemByScope(ByVal value As String, ByVal fileextension As String, ByVal scope As SPViewScope, ByRef outstr As String) As ResultItem
 
-        Dim xevalue As String = String.Empty
+        Dim encodedvalue As String = String.Empty
         Dim resultitem As ResultItem = New ResultItem()
         Dim objtype As String
         Dim lists As ListManagement.Lists = Nothing
@@ -2217,13 +2217,13 @@ Partial Public Class FieldDefinition
                 xmldoc = New XmlDocument()
                 resultxmldoc = New XmlDocument()
 
-                xevalue = System.Web.HttpUtility.HtmlEncode(value)
+                encodedvalue = System.Web.HttpUtility.HtmlEncode(value)
 
                 querynode = xmldoc.CreateElement(StringTable.ΐ())
                 querynode.InnerXml = String.Concat(StringTable.DecodeText11798x54(), _
                                                    Me.Name, _
                                                    StringTable.DecodeText3668x46(), _
-                                                   xevalue, _
+                                                   encodedvalue, _
                                                    StringTable.σ())
 
                 fieldsnode = xmldoc.CreateElement(StringTable.ў())
@@ -2340,12 +2340,12 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Runs keyvalue.Query verbatim as the query InnerXml, so it must be a well-formed XML
+    ''' Runs query.Query verbatim as the query InnerXml, so it must be a well-formed XML
     ''' fragment. An invalid one throws on assignment and ends in the general catch with a message.
     ''' Options and result handling match QueryListItemByScope, but messages quote the query instead
     ''' of the display name.
     ''' </summary>
-    Friend Function QueryListItemsByView(ByVal keyvalue As CamlQuery, ByVal fileextension As String, ByVal scope As SPViewScope, ByRef message As String) As ResultItem
+    Friend Function QueryListItemsByView(ByVal query As CamlQuery, ByVal fileextension As String, ByVal scope As SPViewScope, ByRef message As String) As ResultItem
 
         Dim resultitem As ResultItem = New ResultItem()
         Dim objtype As String
@@ -2375,7 +2375,7 @@ Partial Public Class FieldDefinition
                 resultxmldoc = New XmlDocument()
 
                 querynode = xmldoc.CreateElement(StringTable.ΐ())
-                querynode.InnerXml = keyvalue.Query
+                querynode.InnerXml = query.Query
 
                 fieldsnode = xmldoc.CreateElement(StringTable.ў())
                 fieldsnode.InnerXml = StringTable.DecodeText36936x210()
@@ -2461,16 +2461,16 @@ Partial Public Class FieldDefinition
                 Next
 
             Else
-                message = String.Concat(StringTable.DecodeText28564x172(), keyvalue.Query, StringTable.Е())
+                message = String.Concat(StringTable.DecodeText28564x172(), query.Query, StringTable.Е())
             End If
 
         Catch ex2 As Web.Services.Protocols.SoapException
             'check for error messages
-            message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
+            message = String.Concat(ex2.Detail.InnerText, StringTable.DecodeText52x4(), query.Query, StringTable.Е())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Catch ex As Exception
-            message = String.Concat(ex.Message, StringTable.DecodeText52x4(), keyvalue.Query, StringTable.Е())
+            message = String.Concat(ex.Message, StringTable.DecodeText52x4(), query.Query, StringTable.Е())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText16378x44(), message)
 
         Finally
@@ -2640,24 +2640,24 @@ Partial Public Class FieldDefinition
     ''' StringTable.к() gets its own message and is turned into the sentinel, so callers treat both
     ''' as unresolved. The return is the message, which is empty on success.
     ''' </summary>
-    Friend Function ResolveGroupValue(ByVal value As String, ByRef leftstr As String) As String
+    Friend Function ResolveGroupValue(ByVal value As String, ByRef resolvedvalue As String) As String
 
         Dim messageout As String = String.Empty
 
-        leftstr = StringTable.Ш()
+        resolvedvalue = StringTable.Ш()
 
         Try
 
             'check for site users
-            leftstr = Me.Site.Connection.ResolveUserId(value, Me.Site.UserNameType)
+            resolvedvalue = Me.Site.Connection.ResolveUserId(value, Me.Site.UserNameType)
 
-            If (leftstr = StringTable.Ш()) Then
+            If (resolvedvalue = StringTable.Ш()) Then
 
                 messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value))
 
-            ElseIf (leftstr = StringTable.к()) Then
+            ElseIf (resolvedvalue = StringTable.к()) Then
 
-                leftstr = StringTable.Ш()
+                resolvedvalue = StringTable.Ш()
                 messageout = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText15432x64(), Hashing.Encode(value))
 
             End If
@@ -2680,13 +2680,13 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Does nothing unless ListId parses as a Guid; otherwise the message and leftstr are both
-    ''' returned empty. An integer value is sent to the lookup list. leftstr then gets the attribute
+    ''' Does nothing unless ListId parses as a Guid; otherwise the message and resolvedvalue are both
+    ''' returned empty. An integer value is sent to the lookup list. resolvedvalue then gets the attribute
     ''' named DecodedText403 followed by ShowField from the first returned row, or stays empty when that
-    ''' row lacks it. Any other text goes through ResolveUserValue: leftstr keeps the input when
+    ''' row lacks it. Any other text goes through ResolveLookupValue: resolvedvalue keeps the input when
     ''' that returns no message and is cleared when it does.
     ''' </summary>
-    Friend Function ResolveIdLookup(ByVal value As String, ByRef leftstr As String) As String
+    Friend Function ResolveIdLookup(ByVal value As String, ByRef resolvedvalue As String) As String
 
         Dim showfieldname As String
         Dim message As String
@@ -2696,7 +2696,7 @@ Partial Public Class FieldDefinition
         message = String.Empty
         encodedvalue = String.Empty
         showfieldname = String.Empty
-        leftstr = String.Empty
+        resolvedvalue = String.Empty
 
         If (Me.HasValidListId) Then
 
@@ -2747,15 +2747,15 @@ Partial Public Class FieldDefinition
 
                         Dim datanode As XmlElement = xmldocresult.DocumentElement(StringTable.DecodeText35630x14())
 
-                        Dim marker1 As String = String.Concat(StringTable.DecodedText403(), showfieldname)
+                        Dim rowattribute As String = String.Concat(StringTable.DecodedText403(), showfieldname)
 
                         For Each sitem As XmlElement In datanode.ChildNodes
 
-                            If Not (sitem.HasAttribute(marker1)) Then
+                            If Not (sitem.HasAttribute(rowattribute)) Then
                                 Exit For
                             End If
 
-                            leftstr = sitem.Attributes(marker1).Value
+                            resolvedvalue = sitem.Attributes(rowattribute).Value
                             Exit For
 
                         Next
@@ -2764,17 +2764,17 @@ Partial Public Class FieldDefinition
 
                 Else
 
-                    leftstr = value
+                    resolvedvalue = value
                     'if the value cannot be resolved, it reports an error
-                    If Not (String.IsNullOrEmpty(Me.ResolveUserValue(leftstr, value))) Then
-                        leftstr = String.Empty
+                    If Not (String.IsNullOrEmpty(Me.ResolveLookupValue(resolvedvalue, value))) Then
+                        resolvedvalue = String.Empty
                     End If
 
                 End If
 
-            Catch expidsoap As Web.Services.Protocols.SoapException
+            Catch soapex As Web.Services.Protocols.SoapException
                 'check for error messages
-                message = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
+                message = String.Concat(soapex.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), value, StringTable.DecodeText878x4())
                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText8484x38(), message, value, Me.ListId)
 
             Catch ex As Exception
@@ -2811,7 +2811,7 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Friend Function CheckListItemAccess() As Boolean
 
-        Dim oppUserFlag As Boolean = False
+        Dim faultmatched As Boolean = False
 
         Dim filtervalue As String
         Dim errortext As String
@@ -2835,7 +2835,7 @@ Partial Public Class FieldDefinition
         Try
 
             If (String.IsNullOrEmpty(Me.ListId) OrElse String.IsNullOrEmpty(Me.ShowField)) Then
-                oppUserFlag = False
+                faultmatched = False
             Else
 
                 xmldoccaml = New XmlDocument()
@@ -2872,26 +2872,26 @@ Partial Public Class FieldDefinition
 
             End If
 
-        Catch expidsoap As Web.Services.Protocols.SoapException
+        Catch soapex As Web.Services.Protocols.SoapException
             'check for error messages
-            errortext = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
+            errortext = String.Concat(soapex.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), errortext)
 
-            Dim expidnodei As XmlElement = expidsoap.Detail.LastChild
+            Dim lastdetail As XmlElement = soapex.Detail.LastChild
 
-            If Not (expidnodei Is Nothing) Then
+            If Not (lastdetail Is Nothing) Then
 
-                Select Case expidnodei.InnerText
+                Select Case lastdetail.InnerText
 
                     Case StringTable.DecodeText5876x20()
-                        oppUserFlag = True
+                        faultmatched = True
 
                 End Select
 
             End If
 
         Catch ex As Exception
-            oppUserFlag = False
+            faultmatched = False
 
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText7332x78(), ex.Message)
         Finally
@@ -2910,7 +2910,7 @@ Partial Public Class FieldDefinition
 
         End Try
 
-        Return oppUserFlag
+        Return faultmatched
 
     End Function
 
@@ -2921,7 +2921,7 @@ Partial Public Class FieldDefinition
     ''' </summary>
     Friend Function CheckFolderAccess() As Boolean
 
-        Dim oppUserFlag As Boolean = False
+        Dim faultmatched As Boolean = False
 
         Dim filtervalue As String
         Dim errortext As String
@@ -2976,26 +2976,26 @@ Partial Public Class FieldDefinition
                 Exit For
             Next
 
-        Catch expidsoap As Web.Services.Protocols.SoapException
+        Catch soapex As Web.Services.Protocols.SoapException
             'check for error messages
-            errortext = String.Concat(expidsoap.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
+            errortext = String.Concat(soapex.Detail.InnerText, StringTable.DecodeText52x4(), Me.DisplayName, StringTable.DecodeText6644x6(), filtervalue, StringTable.DecodeText878x4())
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), errortext)
 
-            Dim expidnodei As XmlElement = expidsoap.Detail.LastChild
+            Dim lastdetail As XmlElement = soapex.Detail.LastChild
 
-            If Not (expidnodei Is Nothing) Then
+            If Not (lastdetail Is Nothing) Then
 
-                Select Case expidnodei.InnerText
+                Select Case lastdetail.InnerText
 
                     Case StringTable.DecodeText5876x20()
-                        oppUserFlag = True
+                        faultmatched = True
 
                 End Select
 
             End If
 
         Catch ex As Exception
-            oppUserFlag = False
+            faultmatched = False
             LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText10698x14(), StringTable.DecodeText5422x84(), ex.Message)
 
         Finally
@@ -3014,7 +3014,7 @@ Partial Public Class FieldDefinition
 
         End Try
 
-        Return oppUserFlag
+        Return faultmatched
 
     End Function
 
@@ -3080,11 +3080,11 @@ Partial Public Class FieldDefinition
 #Region " Constructor "
 
         ''' <summary>
-        ''' keyitemquery is used as the cache root folder, not as a query.
+        ''' rootfolder is the folder the cache folders are made under.
         ''' </summary>
-        Friend Sub New(ByVal field As FieldDefinition, ByVal keyitemquery As String)
+        Friend Sub New(ByVal field As FieldDefinition, ByVal rootfolder As String)
             Me.m_Field = field
-            Me.m_RootFolder = keyitemquery
+            Me.m_RootFolder = rootfolder
 
             Me.Initialize()
 
@@ -3110,14 +3110,14 @@ Partial Public Class FieldDefinition
 
                 Try
 
-                    Dim gid As Integer = Me.m_List.ItemCount
-                    Dim sidx As Integer = Me.m_List.ListViewThreshold
+                    Dim itemcount As Integer = Me.m_List.ItemCount
+                    Dim threshold As Integer = Me.m_List.ListViewThreshold
 
                     Dim hidden As Boolean = Me.m_Field.IsHidden
 
                     Me.m_FieldName = Me.m_Field.Name
 
-                    If (hidden = False AndAlso gid > sidx) Then
+                    If (hidden = False AndAlso itemcount > threshold) Then
 
                         Me.m_Query = New CamlQuery()
                         Me.m_Query.ViewFields = String.Concat(StringTable.DecodeText3522x72(), Hashing.Encode(Me.m_FieldName), StringTable.ο())
@@ -3234,15 +3234,15 @@ Partial Public Class FieldDefinition
         ''' </summary>
         Private Sub WriteDtdFile()
 
-            Dim youtil As New System.Text.StringBuilder(StringTable.DecodeText36782x32())
-            Dim uooutil As New List(Of String)
+            Dim elementlist As New System.Text.StringBuilder(StringTable.DecodeText36782x32())
+            Dim elementnames As New List(Of String)
 
             Try
 
-                uooutil.Add(StringTable.DecodeText1032x6())
-                uooutil.Add(StringTable.Ϋ())
-                uooutil.Add(StringTable.DecodeText36014x16())
-                uooutil.Add(StringTable.DecodeText2396x10())
+                elementnames.Add(StringTable.DecodeText1032x6())
+                elementnames.Add(StringTable.Ϋ())
+                elementnames.Add(StringTable.DecodeText36014x16())
+                elementnames.Add(StringTable.DecodeText2396x10())
 
                 Me.m_DtdWriter = New IO.StreamWriter(Me.m_DtdPath, False, System.Text.Encoding.UTF8)
 
@@ -3250,8 +3250,8 @@ Partial Public Class FieldDefinition
 
                     Me.m_DtdWriter.WriteLine(StringTable.DecodeText35682x82())
 
-                    Me.m_DtdWriter.WriteLine(BuildElementList(youtil, uooutil))
-                    uooutil.ForEach(AddressOf WriteElementDeclaration)
+                    Me.m_DtdWriter.WriteLine(BuildElementList(elementlist, elementnames))
+                    elementnames.ForEach(AddressOf WriteElementDeclaration)
 
                     Me.m_DtdWriter.WriteLine(String.Concat(StringTable.DecodeText34198x30(), CStr(Me.m_FileNumber), StringTable.DecodeText33840x16(), Hashing.sfiqp(New IO.FileInfo(Me.m_ItemPath).Name), StringTable.DecodeText714x2()))
                     Me.m_DtdWriter.Flush()
@@ -3348,18 +3348,18 @@ Partial Public Class FieldDefinition
         End Sub
 
         ''' <summary>
-        ''' Appends the names to youtilsb with DecodedText258 between them and DecodeText27754x4
+        ''' Appends the names to builder with DecodedText258 between them and DecodeText27754x4
         ''' after the last, and returns the same builder. For example, a, b and c give a,
         ''' DecodedText258, b, DecodedText258, c, DecodeText27754x4.
         ''' </summary>
-        Private Function BuildElementList(ByVal youtilsb As System.Text.StringBuilder, ByVal tyoutlist As List(Of String)) As System.Text.StringBuilder
+        Private Function BuildElementList(ByVal builder As System.Text.StringBuilder, ByVal names As List(Of String)) As System.Text.StringBuilder
 
             Try
-                For iterate As Integer = 0 To tyoutlist.Count - 1
-                    If iterate <> tyoutlist.Count - 1 Then
-                        youtilsb.Append(String.Concat(tyoutlist(iterate), StringTable.DecodedText258()))
+                For iterate As Integer = 0 To names.Count - 1
+                    If iterate <> names.Count - 1 Then
+                        builder.Append(String.Concat(names(iterate), StringTable.DecodedText258()))
                     Else
-                        youtilsb.Append(String.Concat(tyoutlist(iterate), StringTable.DecodeText27754x4()))
+                        builder.Append(String.Concat(names(iterate), StringTable.DecodeText27754x4()))
                     End If
                 Next
 
@@ -3367,7 +3367,7 @@ Partial Public Class FieldDefinition
                 LogHost.LoggerProvider.eWkNW().WriteToLog(StringTable.DecodeText43692x26(), StringTable.DecodeText29238x44(), ex.Message)
             End Try
 
-            Return youtilsb
+            Return builder
 
         End Function
 
@@ -3465,7 +3465,7 @@ Partial Public Class FieldDefinition
         ''' </summary>
         Friend Function ReadCachedTitle(ByVal value As String) As String
 
-            Dim rightval As String = String.Empty
+            Dim xpath As String = String.Empty
             Dim foundvalue As String = StringTable.Ш()
 
             Dim xmlreadersettings As New System.Xml.XmlReaderSettings()
@@ -3484,7 +3484,7 @@ Partial Public Class FieldDefinition
 
                 cachefile = IO.Path.Combine(Me.m_CacheFolder, StringTable.DecodeText37430x26())
 
-                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
+                xpath = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
 
                 Try
 
@@ -3497,7 +3497,7 @@ Partial Public Class FieldDefinition
                             cachedoc = New System.Xml.XPath.XPathDocument(reader)
 
                             navigator = cachedoc.CreateNavigator()
-                            evaluateExpression = navigator.Compile(rightval)
+                            evaluateExpression = navigator.Compile(xpath)
                             nodeIterator = navigator.Select(evaluateExpression)
 
                             If nodeIterator.MoveNext() Then
@@ -3539,7 +3539,7 @@ Partial Public Class FieldDefinition
 
             Dim resultitem As ResultItem = New ResultItem()
 
-            Dim rightval As String = String.Empty
+            Dim xpath As String = String.Empty
 
             Dim xmlreadersettings As New System.Xml.XmlReaderSettings()
             xmlreadersettings.ProhibitDtd = False
@@ -3557,7 +3557,7 @@ Partial Public Class FieldDefinition
 
                 cachefile = IO.Path.Combine(Me.m_CacheFolder, StringTable.DecodeText37430x26())
 
-                rightval = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
+                xpath = String.Concat(StringTable.DecodeText26724x70(), Hashing.Encode(value), StringTable.Е())
 
                 Try
 
@@ -3570,7 +3570,7 @@ Partial Public Class FieldDefinition
                             cachedoc = New System.Xml.XPath.XPathDocument(reader)
 
                             navigator = cachedoc.CreateNavigator()
-                            evaluateExpression = navigator.Compile(rightval)
+                            evaluateExpression = navigator.Compile(xpath)
                             nodeIterator = navigator.Select(evaluateExpression)
 
                             If nodeIterator.MoveNext() Then
