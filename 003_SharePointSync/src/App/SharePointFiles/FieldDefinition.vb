@@ -688,10 +688,10 @@ Partial Public Class FieldDefinition
                             dateval = dateval.ToUniversalTime()
                         End If
 
-                        ' Site.BaseType = 1 uses SharePointRequestClient.FormatDateValue. Every other
+                        ' Site.BaseType = DocumentLibrary uses SharePointRequestClient.FormatDateValue. Every other
                         ' value formats with DecodeText10x2 and appends DecodeText6948x2. The same
                         ' BaseType test picks File over ListItem in the query methods.
-                        If (Me.Site.BaseType = 1) Then
+                        If (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
                             value = SharePointRequestClient.FormatDateValue(dateval)
                         Else
                             value = dateval.ToString(StringTable.DecodeText10x2()) & StringTable.DecodeText6948x2()
@@ -2101,7 +2101,7 @@ Partial Public Class FieldDefinition
 
                             ' The object type is the ό attribute when present, StringTable.ώ()
                             ' when only ύ is present, and StringTable.Ё() otherwise. A type ending
-                            ' in StringTable.Ђ() is a folder; otherwise Site.BaseType = 1 means a file
+                            ' in StringTable.Ђ() is a folder; otherwise Site.BaseType = DocumentLibrary means a file
                             ' and any other value a list item.
                             If (sitem.HasAttribute(StringTable.ό())) Then
 
@@ -2124,7 +2124,7 @@ Partial Public Class FieldDefinition
                             If (objtype.EndsWith(StringTable.Ђ())) Then
                                 resultitem.ObjectType = RemoteObjectType.Folder
 
-                            ElseIf (Me.Site.BaseType = 1) Then
+                            ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
                                 resultitem.ObjectType = RemoteObjectType.File
 
                             Else
@@ -2290,7 +2290,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.BaseType = 1) Then
+                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -2441,7 +2441,7 @@ Partial Public Class FieldDefinition
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
 
-                        ElseIf (Me.Site.BaseType = 1) Then
+                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
 
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
@@ -2589,7 +2589,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.BaseType = 1) Then
+                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -3532,7 +3532,7 @@ Partial Public Class FieldDefinition
         ''' Same lookup as ReadCachedTitle, but it builds a ResultItem. The name comes from the
         ''' DecodeText1032x6 child, filled from Description, and the type from the
         ''' DecodeText36014x16 child, filled from IsSystem. True means a folder; otherwise
-        ''' m_List.BaseType = 1 means a file and any other value a list item. A miss or an error returns
+        ''' m_List.BaseType = DocumentLibrary means a file and any other value a list item. A miss or an error returns
         ''' the default ResultItem with Name Nothing.
         ''' </summary>
         Friend Function ReadCachedResult(ByVal value As String) As ResultItem
@@ -3581,7 +3581,7 @@ Partial Public Class FieldDefinition
 
                                 If (attrNavigator.ValueAsBoolean) Then
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.Folder)
-                                ElseIf (Me.m_List.BaseType = 1) Then
+                                ElseIf (Me.m_List.BaseType = SPBaseType.DocumentLibrary) Then
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.File)
                                 Else
                                     resultitem = New ResultItem(fieldValNavigator.Value, RemoteObjectType.ListItem)

@@ -129,7 +129,7 @@ Namespace App.SharePointFiles
     ''' </summary>
     Public ReadOnly Property DisplayName() As String
       Get
-        If Me.ListContext.BaseType = 1 Then
+        If Me.ListContext.BaseType = SPBaseType.DocumentLibrary Then
           Return Me.mName
         End If
         Return Me.mDisplayName
@@ -263,8 +263,8 @@ Namespace App.SharePointFiles
         If strReturn.EndsWith(StringTable.FolderTypeSuffix()) Then
           eltType = RemoteObjectType.Folder
         Else
-          ' BaseType 1 is treated as a file library here and in DisplayName.
-          If ListContext.BaseType = 1 Then
+          ' BaseType DocumentLibrary is treated as a file library here and in DisplayName.
+          If ListContext.BaseType = SPBaseType.DocumentLibrary Then
             eltType = RemoteObjectType.File
           Else
             eltType = RemoteObjectType.ListItem
