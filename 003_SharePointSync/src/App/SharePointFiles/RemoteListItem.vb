@@ -118,7 +118,7 @@ Namespace App.SharePointFiles
         ' Built from the item URL when no folder was given, or after TryMoveTo cleared it.
         If (Me.mParentFolder Is Nothing) Then
           Dim folderUrl As String = SharePointSync.SharePointRequestClient.GetParentUrl(Me.mUrl)
-          Me.mParentFolder = New RemoteItem(folderUrl, CType(Nothing, RemoteItem), Me.ListContext)
+          Me.mParentFolder = New RemoteItem(folderUrl, Nothing, Me.ListContext)
         End If
         Return Me.mParentFolder
       End Get
@@ -150,16 +150,16 @@ Namespace App.SharePointFiles
     ''' </summary>
     Public ReadOnly Property FullUrl() As String
       Get
-        Dim sUrl, li As String
-        sUrl = Me.Connection.WebUrl
-        li = Me.ListContext.ServerRelativeUrl
+        Dim webUrl, listUrl As String
+        webUrl = Me.Connection.WebUrl
+        listUrl = Me.ListContext.ServerRelativeUrl
         ' When the site URL ends with the list URL (case-insensitive), that tail is cut off at its
         ' last occurrence before the item path is appended. Otherwise the item path is appended as
         ' is.
-        If sUrl.EndsWith(li, True, CultureInfo.InvariantCulture) Then
-          Return sUrl.Remove(sUrl.LastIndexOf(li, StringComparison.InvariantCultureIgnoreCase)) + Me.mUrl
+        If webUrl.EndsWith(listUrl, True, CultureInfo.InvariantCulture) Then
+          Return webUrl.Remove(webUrl.LastIndexOf(listUrl, StringComparison.InvariantCultureIgnoreCase)) + Me.mUrl
         End If
-        Return sUrl + Me.mUrl
+        Return webUrl + Me.mUrl
       End Get
     End Property
 
@@ -522,20 +522,20 @@ Namespace App.SharePointFiles
       End Get
     End Property
 
-    Public Function Exists(ByVal propertyName As String) As Boolean
-      Return Me.Connection.RequestManager.Authenticator.PostEncodedForm(Me.Connection.WebUrl, Me.ToListRelative(RelativePath), Me.ToListRelative(propertyName))
+    Public Function MoveTo(ByVal destinationUrl As String) As Boolean
+      Return Me.Connection.RequestManager.Authenticator.PostEncodedForm(Me.Connection.WebUrl, Me.ToListRelative(RelativePath), Me.ToListRelative(destinationUrl))
     End Function
 
     ''' <summary>
     ''' This function switch between two file without altering the properties
     ''' </summary>
-    Public Function SiblingExists(ByVal _fileName As String) As Boolean
+    Public Function Rename(ByVal newName As String) As Boolean
       ' The trailing slash is trimmed first so a folder path does not resolve to itself. The path
       ' is cut after its last separator and the new name appended; without a separator the result
       ' is the name alone.
       Dim trimmedUrl As String = Me.RelativePath.TrimEnd("/"c)
-      Dim requestItemName As String = trimmedUrl.Substring(0, trimmedUrl.LastIndexOf(StringTable.PathSeparator()) + 1) + _fileName
-      Return Me.Exists(requestItemName)
+      Dim requestItemName As String = trimmedUrl.Substring(0, trimmedUrl.LastIndexOf(StringTable.PathSeparator()) + 1) + newName
+      Return Me.MoveTo(requestItemName)
     End Function
 
     ''' <summary>
@@ -602,16 +602,16 @@ Namespace App.SharePointFiles
             xmlUpdateItem.Field.Add(New XFieldListItem(StringTable.IdField(), StringTable.DecodedText422()))
           End If
 
-          Dim s As String
+          Dim key As String
 
           ' Each field has its own Try, so a bad value drops only that field.
-          For Each s In Me._parameters.Keys
+          For Each key In Me._parameters.Keys
             Try
-              xmlUpdateItem.Field.Add(New XFieldListItem(s, Me._parameters(s)))
+              xmlUpdateItem.Field.Add(New XFieldListItem(key, Me._parameters(key)))
             Catch ex As Exception
-              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), s, ex.Message)
+              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), key, ex.Message)
             End Try
-          Next s
+          Next key
 
         End If
 
@@ -630,12 +630,11 @@ Namespace App.SharePointFiles
           If (Not returnXmlElement Is Nothing) Then
             Dim mNode As XmlElement = Nothing
             Dim firstChild As XmlElement = Nothing
-            Dim nextnext As XmlElement = Nothing
+            Dim secondChild As XmlElement = Nothing
             Dim lastChild As XmlElement = Nothing
 
             Dim errId As String
             Dim resource As String
-            Dim sysmsge As System.Exception
 
             Try
 
@@ -662,19 +661,19 @@ Namespace App.SharePointFiles
 
                     returnValue = False
 
-                    nextnext = CType(firstChild.NextSibling(), XmlElement)
+                    secondChild = CType(firstChild.NextSibling(), XmlElement)
                     ' The AreaException thrown below is caught by the Catch further down in this
                     ' method, which keeps its message in errorText; the method then throws a new
                     ' AreaException with that text at its end. If the reply does not have exactly
                     ' two children, errorText stays empty and the final exception has an empty
                     ' message.
-                    If Not (nextnext Is Nothing) AndAlso (nextnext Is lastChild) Then
+                    If Not (secondChild Is Nothing) AndAlso (secondChild Is lastChild) Then
 
                       errId = firstChild.InnerText()
-                      resource = nextnext.InnerText()
+                      resource = secondChild.InnerText()
 
                       LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText38354x76(), firstChild.OuterXml)
-                      LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText38354x76(), nextnext.OuterXml)
+                      LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText38354x76(), secondChild.OuterXml)
                       Throw New AreaException(String.Format(StringTable.DecodeText36672x18(), resource, errId))
 
                     End If
@@ -689,14 +688,13 @@ Namespace App.SharePointFiles
               End If
 
             Catch ex As Exception
-              sysmsge = ex
               returnValue = False
-              errorText = sysmsge.Message
-              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText44494x32(), returnXmlElement.OuterXml, sysmsge.Message)
+              errorText = ex.Message
+              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText44494x32(), returnXmlElement.OuterXml, ex.Message)
             End Try
           End If
 
-        Catch mybe As AreaException
+        Catch areaEx As AreaException
           ' AreaException from the request passes through unchanged; any other error is replaced
           ' by a generic error text.
           Throw
@@ -742,14 +740,14 @@ Namespace App.SharePointFiles
           updateItemMethod.ID = StringTable.DecodedText421()
           updateItemMethod.Cmd = StringTable.UpdateCommand()
 
-          Dim s As String
-          For Each s In Me._parameters.Keys
+          Dim key As String
+          For Each key In Me._parameters.Keys
             Try
-              updateItemMethod.Field.Add(New XFieldListItem(s, Me._parameters(s)))
+              updateItemMethod.Field.Add(New XFieldListItem(key, Me._parameters(key)))
             Catch ex As Exception
-              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), s, ex.Message)
+              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), key, ex.Message)
             End Try
-          Next s
+          Next key
 
           batchXml = New XBatchListItem()
           batchXml.ListVersion = ListContext.ListVersion
@@ -782,14 +780,14 @@ Namespace App.SharePointFiles
         updateItemMethod.Field.Add(New XFieldListItem(StringTable.IdField(), StringTable.DecodedText422()))
 
         If Not (Me._parameters Is Nothing) Then
-          Dim s As String
-          For Each s In Me._parameters.Keys
+          Dim key As String
+          For Each key In Me._parameters.Keys
             Try
-              updateItemMethod.Field.Add(New XFieldListItem(s, Me._parameters(s)))
+              updateItemMethod.Field.Add(New XFieldListItem(key, Me._parameters(key)))
             Catch ex As Exception
-              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), s, ex.Message)
+              LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodedText423(), StringTable.DecodeText39502x22(), key, ex.Message)
             End Try
-          Next s
+          Next key
         End If
 
         batchXml = New XBatchListItem()
@@ -812,7 +810,7 @@ Namespace App.SharePointFiles
         ' The time is taken before the request, so TimeVerified is the start of the last check,
         ' not its end. The caller must pass a non-Nothing mVerifiedData; InternalValues creates it
         ' before calling.
-        mCollectVerifiedData = DateTime.Now
+        mTimeVerified = DateTime.Now
 
         Dim strUrl As String = Me.ToListRelative(RelativePath)
 
@@ -988,13 +986,13 @@ Namespace App.SharePointFiles
                 Me.mAttributes(_mappingItem.Name) = strInternalValue
 
                 If Not (Me.InternalValues Is Nothing) Then
-                  Dim upperInternalName As String = Hashing.KeyHasher.HashKey(_mappingItem.Name)
-                  If Me.InternalValues.ContainsKey(upperInternalName) = True Then
-                    Dim tmpStr As String = CType(Me.InternalValues(upperInternalName), String)
+                  Dim hashedName As String = Hashing.KeyHasher.HashKey(_mappingItem.Name)
+                  If Me.InternalValues.ContainsKey(hashedName) = True Then
+                    Dim tmpStr As String = CType(Me.InternalValues(hashedName), String)
                     If tmpStr Is Nothing = False AndAlso tmpStr <> String.Empty Then
                       tmpStr = tmpStr.Replace(StringTable.DecodedText406(), StringTable.DecodedText407())
                       tmpStr = tmpStr.Replace(StringTable.DecodedText408(), StringTable.DecodedText407())
-                      Me.InternalValues.Item(upperInternalName) = tmpStr
+                      Me.InternalValues.Item(hashedName) = tmpStr
                       mAttributes(_mappingItem.Name) = tmpStr
                     End If
                   End If
@@ -1006,16 +1004,16 @@ Namespace App.SharePointFiles
               Case StringTable.DecodedText344()
                 ' Trim the unwanted date time from column
                 strInternalValue = RemoteListItem.GetSuffix(strInternalValue)
-                Dim createdDate As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
+                Dim dateValue As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
                 Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LanguageId, False)
 
-                Me.mAttributes(_mappingItem.Name) = createdDate.ToString(cInfo.DateTimeFormat)
+                Me.mAttributes(_mappingItem.Name) = dateValue.ToString(cInfo.DateTimeFormat)
 
                 If (Not Me.InternalValues Is Nothing) Then
-                  Me.InternalValues.Item(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = createdDate.ToString(cInfo.DateTimeFormat)
+                  Me.InternalValues.Item(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = dateValue.ToString(cInfo.DateTimeFormat)
 
                   If Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2007 And _mappingItem.Name.Equals(StringTable.DecodedText338(), StringComparison.InvariantCultureIgnoreCase) Then
-                    Me.InternalValues.Item(StringTable.DecodedText356()) = createdDate.ToString(cInfo.DateTimeFormat)
+                    Me.InternalValues.Item(StringTable.DecodedText356()) = dateValue.ToString(cInfo.DateTimeFormat)
                   End If
 
                 End If
@@ -1036,12 +1034,12 @@ Namespace App.SharePointFiles
                 ' locale. Otherwise the stripped text is kept as is and the verified table is not
                 ' written.
                 If _mappingItem.SchemaTitle = StringTable.DecodedText344() Then
-                  Dim _lastModifiedDate As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
+                  Dim dateValue As DateTime = SharePointSync.RemoteApiClient.ParseTimestamp(strInternalValue)
                   Dim cInfo As CultureInfo = New CultureInfo(Me.ListContext.LanguageId, False)
 
-                  Me.mAttributes(_mappingItem.Name) = _lastModifiedDate.ToString(cInfo.DateTimeFormat)
+                  Me.mAttributes(_mappingItem.Name) = dateValue.ToString(cInfo.DateTimeFormat)
                   If Not Me.InternalValues Is Nothing Then
-                    Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = _lastModifiedDate.ToString(cInfo.DateTimeFormat)
+                    Me.InternalValues(Hashing.KeyHasher.HashKey(_mappingItem.Name)) = dateValue.ToString(cInfo.DateTimeFormat)
                   End If
 
                 End If
@@ -1340,7 +1338,7 @@ Namespace App.SharePointFiles
       Me.mFieldsCollected = False
     End Sub
 
-    Private mCollectVerifiedData As DateTime = DateTime.Now
+    Private mTimeVerified As DateTime = DateTime.Now
 
     Public ReadOnly Property TimeVerified() As DateTime Implements SharePointSync.IRemoteItem.TimeVerified
       Get
@@ -1349,7 +1347,7 @@ Namespace App.SharePointFiles
         If mStatus = RemoteObjectStatus.NotVerified Then
           Return DateTime.MinValue
         End If
-        Return mCollectVerifiedData
+        Return mTimeVerified
       End Get
     End Property
 
@@ -1404,11 +1402,11 @@ Namespace App.SharePointFiles
       mAttachmentInfo = Nothing
     End Sub
 
-    Private Function ToListRelative(ByVal s As String) As String
-      Dim result As String = s
+    Private Function ToListRelative(ByVal url As String) As String
+      Dim result As String = url
       ' The list URL is stripped case-insensitively, then one leading separator.
-      If s.StartsWith(ListContext.ServerRelativeUrl, StringComparison.InvariantCultureIgnoreCase) Then
-        result = s.Substring(Me.mParentLibrary.ServerRelativeUrl.Length)
+      If url.StartsWith(ListContext.ServerRelativeUrl, StringComparison.InvariantCultureIgnoreCase) Then
+        result = url.Substring(Me.mParentLibrary.ServerRelativeUrl.Length)
       End If
       If result.StartsWith(StringTable.PathSeparator()) Then
         result = result.Substring(1)
@@ -1436,8 +1434,8 @@ Namespace App.SharePointFiles
       End Sub
 
       Public Sub OnCollect(ByVal result As SharePointSync.ResultBase) Implements SharePointSync.ICollectTarget.OnCollect
-        Dim ifd As SharePointSync.RoleXml = CType(result, SharePointSync.RoleXml)
-        Dim mXmlElement As XmlElement = ifd.Element
+        Dim roleResult As SharePointSync.RoleXml = CType(result, SharePointSync.RoleXml)
+        Dim mXmlElement As XmlElement = roleResult.Element
         Me.mParentItem.LoadFromXml(mXmlElement)
       End Sub
 
