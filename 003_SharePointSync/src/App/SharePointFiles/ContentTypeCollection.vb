@@ -12,9 +12,9 @@ Namespace App.SharePointFiles
     Public NotInheritable Class ContentTypeCollection
         Inherits CollectionBase
 
-        Private m_strName As String
+        Private m_strSiteUrl As String
 
-        Private m_objWeb As ListContext
+        Private m_objList As ListContext
 
         Private m_objSite As ServerConnection
 
@@ -22,23 +22,23 @@ Namespace App.SharePointFiles
         Private m_blnIsRootWeb As Boolean = False
 
         ''' <summary>
-        ''' Constructor, initializes the Web object
+        ''' Constructor, initializes the list object
         ''' </summary>
-        ''' <param name="objWeb">The Web object</param>
-        Public Sub New(ByVal objWeb As ListContext)
-            Me.m_objWeb = objWeb
-            Me.m_objSite = objWeb.Connection
+        ''' <param name="objList">The list object</param>
+        Public Sub New(ByVal objList As ListContext)
+            Me.m_objList = objList
+            Me.m_objSite = objList.Connection
             ' The collection name is the site URL, even for a list collection.
-            Me.m_strName = objWeb.Connection.WebUrl
+            Me.m_strSiteUrl = objList.Connection.WebUrl
             Me.m_blnIsRootWeb = False
         End Sub
 
 
         Public Sub New(ByVal objSite As ServerConnection)
             Me.m_objSite = objSite
-            Me.m_strName = objSite.WebUrl
-            Me.m_objWeb = Nothing
-            ' Root-web mode. m_objWeb stays Nothing, so nothing that needs a list may run.
+            Me.m_strSiteUrl = objSite.WebUrl
+            Me.m_objList = Nothing
+            ' Root-web mode. m_objList stays Nothing, so nothing that needs a list may run.
             Me.m_blnIsRootWeb = True
 
         End Sub
@@ -50,7 +50,7 @@ Namespace App.SharePointFiles
         Public ReadOnly Property SourceList() As ListContext
             Get
                 If Not m_blnIsRootWeb Then
-                    Return m_objWeb
+                    Return m_objList
                 End If
                 ' Collections built for the root web have no list. Asking for one throws.
                 Throw New AreaException(StringTable.DecodeText24934x246())
@@ -68,7 +68,7 @@ Namespace App.SharePointFiles
 
         Public ReadOnly Property SiteUrl() As String
             Get
-                Return m_strName
+                Return m_strSiteUrl
             End Get
         End Property
         ''' <summary>
@@ -83,12 +83,12 @@ Namespace App.SharePointFiles
         Default Public ReadOnly Property ContentType(ByVal contentTypeName As String) As ContentTypeInfo
             Get
                 Try
-                    For Each objWebApplication As ContentTypeInfo In InnerList
+                    For Each objContentType As ContentTypeInfo In InnerList
                         ' The argument is trimmed but the stored name is not, and the match
                         ' ignores case. A null argument throws here and is logged, so the caller
                         ' gets Nothing, the same as for "not found".
-                        If String.Equals(objWebApplication.Name, contentTypeName.Trim(), StringComparison.InvariantCultureIgnoreCase) Then
-                            Return objWebApplication
+                        If String.Equals(objContentType.Name, contentTypeName.Trim(), StringComparison.InvariantCultureIgnoreCase) Then
+                            Return objContentType
                         End If
                     Next
                 Catch ex As Exception
@@ -102,18 +102,18 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Provides access to the ContentType collection based on Id
         ''' </summary>
-        Public Function FindById(ByVal sName As String) As ContentTypeInfo
+        Public Function FindById(ByVal sId As String) As ContentTypeInfo
             Try
-                For Each objWebApplication As ContentTypeInfo In InnerList
+                For Each objContentType As ContentTypeInfo In InnerList
                     ' Same rules as the name lookup, applied to the ID: only the argument is
                     ' trimmed, and a null argument is logged and returns Nothing.
-                    If String.Equals(objWebApplication.Id, sName.Trim(), StringComparison.InvariantCultureIgnoreCase) Then
-                        Return objWebApplication
+                    If String.Equals(objContentType.Id, sId.Trim(), StringComparison.InvariantCultureIgnoreCase) Then
+                        Return objContentType
                     End If
                 Next
             Catch ex As Exception
                 LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText19372x46(), StringTable.DecodeText17866x36(), _
-                        New Object() {sName, ex.Message})
+                        New Object() {sId, ex.Message})
 
             End Try
             Return Nothing
@@ -126,12 +126,12 @@ Namespace App.SharePointFiles
                 ' An empty source gives an empty list. An error on one type is logged and that
                 ' type is skipped.
                 For Each thisContentTypeOfSource As ContentTypeInfo In sourceCtncollection
-                    Dim thisContentTypeCount As ContentTypeInfo = Nothing
+                    Dim thisContentTypeOfDestination As ContentTypeInfo = Nothing
                     Try
                         ' Matching is by name, not ID. A destination type with the same name but a
                         ' different ID still counts as present and is not reported.
-                        thisContentTypeCount = destinationCtnCollection(thisContentTypeOfSource.Name.Trim())
-                        If thisContentTypeCount Is Nothing Then
+                        thisContentTypeOfDestination = destinationCtnCollection(thisContentTypeOfSource.Name.Trim())
+                        If thisContentTypeOfDestination Is Nothing Then
                             resultCollection.Add(thisContentTypeOfSource)
                         End If
 
@@ -203,7 +203,7 @@ Namespace App.SharePointFiles
                                 strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateWebContentType(Me.Context.WebUrl, objContentType.Name, objContentTypeDescriptor)
 
                             Else
-                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateListContentType(Me.Context.WebUrl, m_objWeb.ListGuid.ToString(), objContentType.Name, True, objContentTypeDescriptor)
+                                strCreateContentTypeCaml = Me.Context.RequestManager.RequestCollector.CreateListContentType(Me.Context.WebUrl, m_objList.ListGuid.ToString(), objContentType.Name, True, objContentTypeDescriptor)
                             End If
 
                             ' Empty scripts are dropped. Each remaining script goes on its own
@@ -248,7 +248,7 @@ Namespace App.SharePointFiles
                     ' Credentials and the forms cookie are copied from the connection's request
                     ' client, so the proxy authenticates the same way the connection does.
                     Me.Context.RequestManager.ApplyFormsCookie(objLists)
-                    objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objWeb.ListGuid.ToString(), StringTable.DecodeText15106x6())
+                    objContentTypeFromListServices = objLists.GetListContentTypes(Me.m_objList.ListGuid.ToString(), StringTable.DecodeText15106x6())
                     Dim iRetrySendingRequest As Integer = 0
                     For Each objContentTypeElem As Xml.XmlElement In objContentTypeFromListServices
                         Dim contentTypeId As String = objContentTypeElem.Attributes.ItemOf(StringTable.DecodeTextIdAttribute()).Value
@@ -256,7 +256,7 @@ Namespace App.SharePointFiles
                         Try
                             ' The detail is fetched by name, while the ID kept is the one from the
                             ' summary listing.
-                            Dim objContentType As Xml.XmlElement = objLists.GetListContentType(Me.m_objWeb.ListGuid.ToString(), strContentTypeName)
+                            Dim objContentType As Xml.XmlElement = objLists.GetListContentType(Me.m_objList.ListGuid.ToString(), strContentTypeName)
                             MyBase.InnerList.Add(New ContentTypeInfo(contentTypeId, strContentTypeName, objContentType))
                         Catch ex As Exception
                             LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodeText19372x46(), StringTable.DecodeText14966x58(), ex.Message)

@@ -11,13 +11,13 @@ Public Class DocumentInfo
     Implements IDisposable
 
     ' Member variables
-    Private m_part As String
+    Private m_name As String
     Private m_created As Date
     Private m_creator As String
 
     Private m_ownerDoc As ListItemInfo
     Private m_version As Version
-    Private m_index As Integer
+    Private m_size As Integer
     Private m_path As String
 
     Private m_customProps As Hashtable
@@ -30,20 +30,20 @@ Public Class DocumentInfo
     ''' Order matters: Init resets the owner to Nothing, so the owner is set after it, and LoadData
     ''' reads the owner's list and site, so it runs last.
     ''' </summary>
-    Friend Sub New(ByVal node As XmlElement, ByVal protos As Hashtable, ByVal oDoc As ListItemInfo)
+    Friend Sub New(ByVal node As XmlElement, ByVal propertyTable As Hashtable, ByVal ownerItem As ListItemInfo)
         Init()
 
         ' set the owner document
-        Me.m_ownerDoc = oDoc
+        Me.m_ownerDoc = ownerItem
 
-        SetProps(protos)
+        SetProps(propertyTable)
         LoadData(node)
     End Sub
 
 
     Public ReadOnly Property Name() As String
         Get
-            Return m_part
+            Return m_name
         End Get
     End Property
 
@@ -62,7 +62,7 @@ Public Class DocumentInfo
     End Property
 
 
-    Public ReadOnly Property Connection() As ListItemInfo
+    Public ReadOnly Property Owner() As ListItemInfo
         Get
             Return m_ownerDoc
         End Get
@@ -78,7 +78,7 @@ Public Class DocumentInfo
 
     Public ReadOnly Property Size() As Integer
         Get
-            Return m_index
+            Return m_size
         End Get
     End Property
 
@@ -210,14 +210,14 @@ Public Class DocumentInfo
     End Property
 
     Private Sub Init()
-        m_part = String.Empty
+        m_name = String.Empty
         ' Nothing for a Date is its minimum value, which Modified reports if loading fails before
         ' the time is read.
         m_created = Nothing
         m_creator = String.Empty
         m_ownerDoc = Nothing
         m_version = New Version(0, 0)
-        m_index = 0
+        m_size = 0
         m_path = String.Empty
 
         m_customProps = Nothing
@@ -229,7 +229,7 @@ Public Class DocumentInfo
         ' Any failure is logged and swallowed. Fields read before it keep their values and the
         ' rest keep the Init defaults, so an item may be partly loaded.
         Try
-            m_part = GetAttributeValue(StringTable.DecodedText375(), node)
+            m_name = GetAttributeValue(StringTable.DecodedText375(), node)
 
             '' If CreationTime is not present then set the Modified to current DateTime
             Dim created As String = GetAttributeValue(StringTable.DecodedText376(), node)
@@ -243,7 +243,7 @@ Public Class DocumentInfo
                     ' into 09:00.
                     If System.DateTime.TryParse(created, culInfo, Globalization.DateTimeStyles.None, m_created) = True Then
                         '' Convert the UTC Time as per the user timezone
-                        m_created = m_created.AddMinutes(Me.Connection.List.TimeZoneBias)
+                        m_created = m_created.AddMinutes(Me.Owner.List.TimeZoneBias)
                     Else
                         m_created = System.DateTime.UtcNow
                     End If
@@ -279,7 +279,7 @@ Public Class DocumentInfo
                 m_version = VersionParser.Parse(strVer)
             End If
             ' A missing, non-numeric or out-of-range size becomes 0.
-            m_index = GetAttributeValueAsInt32(StringTable.DecodedText379(), node)
+            m_size = GetAttributeValueAsInt32(StringTable.DecodedText379(), node)
             m_path = GetAttributeValue(StringTable.DecodedText380(), node)
         Catch ex As Exception
             LogHost.LoggerProvider.GetLogger().WriteToLog _
@@ -290,12 +290,12 @@ Public Class DocumentInfo
     End Sub
 
 
-    Private Sub SetProps(ByVal protos As Hashtable)
+    Private Sub SetProps(ByVal propertyTable As Hashtable)
         Try
-            If protos IsNot Nothing Then
+            If propertyTable IsNot Nothing Then
                 ' Shallow copy, so adding or removing keys in the caller's table later does not
                 ' change this item's properties.
-                m_customProps = DirectCast(protos.Clone(), Hashtable)
+                m_customProps = DirectCast(propertyTable.Clone(), Hashtable)
             Else
                 m_customProps = Nothing
             End If

@@ -505,9 +505,9 @@ Namespace App.SharePointFiles
         Public Function OpenStream() As Stream
             Dim strm As MemoryStream = New MemoryStream()
             Dim demanded As String
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
+            Dim properties As NameValueCollection = New NameValueCollection()
             demanded = StringTable.DecodedTextSha()
-            Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, strm, demanded)
+            Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), properties, strm, demanded)
             ' Rewound so callers read from the start. The whole file is buffered in memory.
             strm.Position = 0
             Return strm
@@ -515,18 +515,18 @@ Namespace App.SharePointFiles
 
         Friend Function OpenStream(ByVal demanded As String) As Stream
             Dim strm As MemoryStream = New MemoryStream()
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
-            Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, strm, demanded)
+            Dim properties As NameValueCollection = New NameValueCollection()
+            Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), properties, strm, demanded)
             strm.Position = 0
             Return strm
         End Function
 
         Friend Function OpenStream(ByVal demanded As String, ByVal layer As ApplicationProtocolLayerType) As Stream
             Dim strm As MemoryStream = New MemoryStream()
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
+            Dim properties As NameValueCollection = New NameValueCollection()
             ' Any other layer returns an empty stream.
             If layer = ApplicationProtocolLayerType.HttpRpc Then
-                Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, strm, demanded)
+                Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), properties, strm, demanded)
             ElseIf layer = ApplicationProtocolLayerType.HttpWeb Then
                 Site.RequestManager.Authenticator.DownloadToStream(FullUrl, strm)
             End If
@@ -537,10 +537,10 @@ Namespace App.SharePointFiles
         Public Function OpenStream(ByVal layer As ApplicationProtocolLayerType) As Stream
             Dim strm As MemoryStream = New MemoryStream()
             Dim demanded As String
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
+            Dim properties As NameValueCollection = New NameValueCollection()
             demanded = StringTable.DecodedTextSha()
             If layer = ApplicationProtocolLayerType.HttpRpc Then
-                Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, strm, demanded)
+                Site.RequestManager.Authenticator.DownloadFileToStream(Site.WebUrl, ToRelativeUrl(ItemPath), properties, strm, demanded)
             ElseIf layer = ApplicationProtocolLayerType.HttpWeb Then
                 Site.RequestManager.Authenticator.DownloadToStream(FullUrl, strm)
             End If
@@ -550,19 +550,19 @@ Namespace App.SharePointFiles
 
         Public Function WriteTo(ByVal writer As BinaryWriter, ByVal layer As ApplicationProtocolLayerType) As Boolean
             Dim demanded As String
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
+            Dim properties As NameValueCollection = New NameValueCollection()
             demanded = StringTable.DecodedTextSha()
             ' Only HttpWeb uses the full URL, and every other layer falls through to the RPC
             ' download. Unlike OpenStream, no layer here gives an empty result.
             If layer = ApplicationProtocolLayerType.HttpWeb Then
                 Return Site.RequestManager.Authenticator.DownloadToWriter(FullUrl, writer)
             End If
-            Return Site.RequestManager.Authenticator.DownloadFileToWriter(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, writer, demanded)
+            Return Site.RequestManager.Authenticator.DownloadFileToWriter(Site.WebUrl, ToRelativeUrl(ItemPath), properties, writer, demanded)
         End Function
 
         Public Function WriteTo(ByVal demanded As String, ByVal writer As BinaryWriter) As Boolean
-            Dim checkoutImmediately As NameValueCollection = New NameValueCollection()
-            Return Site.RequestManager.Authenticator.DownloadFileToWriter(Site.WebUrl, ToRelativeUrl(ItemPath), checkoutImmediately, writer, demanded)
+            Dim properties As NameValueCollection = New NameValueCollection()
+            Return Site.RequestManager.Authenticator.DownloadFileToWriter(Site.WebUrl, ToRelativeUrl(ItemPath), properties, writer, demanded)
         End Function
 
         Public Function Upload(ByVal content As Stream, ByVal destinationFileName As String, ByVal overWrite As Boolean) As Boolean
@@ -792,7 +792,7 @@ Namespace App.SharePointFiles
             End If
 
             Dim attributeKey As String
-            Dim rowOrdinalValue As String
+            Dim moderationStatus As String
             Dim fieldType As String
             Dim columnValue As String
             Dim hashedKey As String
@@ -813,8 +813,8 @@ Namespace App.SharePointFiles
                     End If
                     If collectNode.HasAttribute(attributeKey) Then
                         If attributeKey = StringTable.DecodedText404() Then
-                            rowOrdinalValue = collectNode.Attributes(attributeKey).Value
-                            p_Values(field.Name) = List.GetModerationStatusText(CInt(rowOrdinalValue))
+                            moderationStatus = collectNode.Attributes(attributeKey).Value
+                            p_Values(field.Name) = List.GetModerationStatusText(CInt(moderationStatus))
                         Else
                             fieldType = field.Type
                             columnValue = collectNode.Attributes(attributeKey).Value
