@@ -6,7 +6,7 @@ Namespace App.SharePointFiles
 
         Private _webServiceHelper As SharePointSync.SharePointRequestClient
         Private _web As ServerConnection
-        Private _collectSubWebsCollection As AreaInfoCollection
+        Private _subAreas As AreaInfoCollection
 
         ''' <summary>
         ''' Values are stored unchecked, so a Nothing helper only fails when SubAreas is first read.
@@ -59,13 +59,13 @@ Namespace App.SharePointFiles
                 ' Sub-areas load once, on first read. The collection is stored before the request
                 ' runs, so a failed request is not retried and later reads return whatever was
                 ' collected.
-                If Me._collectSubWebsCollection Is Nothing Then
-                    Me._collectSubWebsCollection = New AreaInfoCollection(Me)
+                If Me._subAreas Is Nothing Then
+                    Me._subAreas = New AreaInfoCollection(Me)
                     ' Add the collection for the reference.
-                    Me.Owner.ExecuteRequest(Pelvera.Office.SharePoint.Remoting.RequestManagement.RequestType.CollectSubArea, Me._collectSubWebsCollection, False)
+                    Me.Owner.ExecuteRequest(Pelvera.Office.SharePoint.Remoting.RequestManagement.RequestType.CollectSubArea, Me._subAreas, False)
                 End If
 
-                Return Me._collectSubWebsCollection
+                Return Me._subAreas
             End Get
         End Property
     End Class

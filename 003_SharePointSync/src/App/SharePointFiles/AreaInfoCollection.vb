@@ -18,8 +18,8 @@ Namespace App.SharePointFiles
         ''' <summary>
         ''' Private, so entries arrive only through OnCollect, and duplicates are not filtered.
         ''' </summary>
-        Private Overloads Function add(ByVal prameter As AreaInfo) As Integer
-            Return InnerList.Add(prameter)
+        Private Overloads Function add(ByVal area As AreaInfo) As Integer
+            Return InnerList.Add(area)
         End Function
 
 #Region "Implementation of the ICollect"
@@ -46,9 +46,9 @@ Namespace App.SharePointFiles
             Dim areaResult As SharePointSync.ItemReference = DirectCast(result, SharePointSync.ItemReference)
             Dim web As ServerConnection = Me.ParentArea.Owner.RequestCollector.GetWeb(areaResult.Url, Nothing)
             ' Area object.
-            Dim _area As New AreaInfo(Me.ParentArea.Owner, web, areaResult)
+            Dim childArea As New AreaInfo(Me.ParentArea.Owner, web, areaResult)
 
-            Me.add(_area)
+            Me.add(childArea)
         End Sub
 #End Region
 

@@ -39,7 +39,7 @@ Namespace App.SharePointFiles
 
 			' Any result that is not a MovePair makes this cast throw, so only move pairs can be
 			' collected.
-			Dim oResult As MovePair = CType(CObj(result), MovePair)
+			Dim oResult As MovePair = CType(result, MovePair)
 			' Each new entry takes this collection's parent as its own parent.
 			Add(New ServerConnection(oResult.Source, oResult.Target, _parent))
 
