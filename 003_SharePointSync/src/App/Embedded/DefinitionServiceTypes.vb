@@ -36,10 +36,10 @@ Namespace App.Embedded
     Public Delegate Sub ModifyRoleInheritanceCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
     Public Delegate Sub HasUniqueAclCompletedEventHandler(ByVal sender As Object, ByVal e As AclTypeCompletedEventArgs)
     Public Delegate Sub GetWebDefinitionCompletedEventHandler(ByVal sender As Object, ByVal e As WebDetailsCompletedEventArgs)
-    Public Delegate Sub UpdateWebCompletedEventHandler(ByVal sender As Object, ByVal e As StatusCompletedEventArgs2)
-    Public Delegate Sub UpdateListCompletedEventHandler(ByVal sender As Object, ByVal e As ToggleCompletedEventArgs)
+    Public Delegate Sub UpdateWebCompletedEventHandler(ByVal sender As Object, ByVal e As UpdateWebCompletedEventArgs)
+    Public Delegate Sub UpdateListCompletedEventHandler(ByVal sender As Object, ByVal e As UpdateListCompletedEventArgs)
 
-    Public Class CheckResultCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
+    Public Class VerifyCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
         Friend Sub New(ByVal results() As Object, ByVal exception As Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(results, exception, cancelled, userState)
         End Sub
@@ -51,7 +51,7 @@ Namespace App.Embedded
         End Sub
     End Class
 
-    Public Class FlagCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
+    Public Class CreateWebCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
         Friend Sub New(ByVal results() As Object, ByVal exception As Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(results, exception, cancelled, userState)
         End Sub
@@ -63,13 +63,13 @@ Namespace App.Embedded
         End Sub
     End Class
 
-    Public Class StatusCompletedEventArgs2 : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
+    Public Class UpdateWebCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
         Friend Sub New(ByVal results() As Object, ByVal exception As Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(results, exception, cancelled, userState)
         End Sub
     End Class
 
-    Public Class ToggleCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
+    Public Class UpdateListCompletedEventArgs : Inherits Pelvera.Office.SharePoint.Remoting.ResultCompletedEventArgs(Of Boolean)
         Friend Sub New(ByVal results() As Object, ByVal exception As Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(results, exception, cancelled, userState)
         End Sub

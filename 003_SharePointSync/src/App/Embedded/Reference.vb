@@ -110,13 +110,13 @@ Namespace App.Embedded
             End Set
         End Property
         
-        Public Event VerifyCompleted As StatusEventHandler
+        Public Event VerifyCompleted As VerifyCompletedEventHandler
         
         Public Event ModifyRoleInheritanceCompleted As ModifyRoleInheritanceCompletedEventHandler
         
         Public Event HasUniqueAclCompleted As HasUniqueAclCompletedEventHandler
         
-        Public Event CreateWebCompleted As ItemEventHandler
+        Public Event CreateWebCompleted As CreateWebCompletedEventHandler
         
         Public Event GetWebDefinitionCompleted As GetWebDefinitionCompletedEventHandler
         
@@ -181,7 +181,7 @@ Namespace App.Embedded
                 Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
                 ' Results, Error and Cancelled are passed through unchanged, so a handler must
                 ' check Error and Cancelled before reading the result.
-                RaiseEvent VerifyCompleted(Me, New CheckResultCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+                RaiseEvent VerifyCompleted(Me, New VerifyCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
             End If
         End Sub
         
@@ -297,7 +297,7 @@ Namespace App.Embedded
         Private Sub OnCreateWebOperationCompleted(ByVal arg As Object)
             If (Not (Me.CreateWebCompletedEvent) Is Nothing) Then
                 Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent CreateWebCompleted(Me, New FlagCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+                RaiseEvent CreateWebCompleted(Me, New CreateWebCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
             End If
         End Sub
         
@@ -374,7 +374,7 @@ Namespace App.Embedded
         Private Sub OnUpdateWebOperationCompleted(ByVal arg As Object)
             If (Not (Me.UpdateWebCompletedEvent) Is Nothing) Then
                 Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent UpdateWebCompleted(Me, New StatusCompletedEventArgs2(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+                RaiseEvent UpdateWebCompleted(Me, New UpdateWebCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
             End If
         End Sub
         
@@ -410,7 +410,7 @@ Namespace App.Embedded
         Private Sub OnUpdateListOperationCompleted(ByVal arg As Object)
             If (Not (Me.UpdateListCompletedEvent) Is Nothing) Then
                 Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent UpdateListCompleted(Me, New ToggleCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+                RaiseEvent UpdateListCompleted(Me, New UpdateListCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
             End If
         End Sub
         

@@ -4,10 +4,10 @@ Namespace App.Embedded
 ''' Callback signature for a finished web service call.
 ''' </summary>
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.42")> _
-Public Delegate Sub ItemEventHandler(ByVal sender As Object, ByVal e As FlagCompletedEventArgs)
+Public Delegate Sub CreateWebCompletedEventHandler(ByVal sender As Object, ByVal e As CreateWebCompletedEventArgs)
 
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.42")> _
-Public Delegate Sub StatusEventHandler(ByVal sender As Object, ByVal e As CheckResultCompletedEventArgs)
+Public Delegate Sub VerifyCompletedEventHandler(ByVal sender As Object, ByVal e As VerifyCompletedEventArgs)
 
 End Namespace
 

@@ -26,11 +26,11 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         ''' The base constructor takes the error, the cancelled flag and the caller's user state, in
         ''' that order. Passing them in another order would misreport failures.
         ''' </summary>
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
             ' This keeps a reference to the caller's array, not a copy, so later changes to that
             ' array show through Result.
-            Me.results = e
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -56,9 +56,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -81,9 +81,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -106,9 +106,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -131,9 +131,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -156,9 +156,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
@@ -181,9 +181,9 @@ Namespace Pelvera.Office.SharePoint.Remoting.ViewManagement
         
         Private results() As Object
         
-        Friend Sub New(ByVal e() As Object, ByVal h As System.Exception, ByVal o As Boolean, ByVal ad As Object)
-            MyBase.New(h, o, ad)
-            Me.results = e
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
         End Sub
         
         '<remarks/>
