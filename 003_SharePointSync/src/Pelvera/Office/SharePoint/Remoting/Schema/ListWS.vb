@@ -38,21 +38,21 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
         End Sub
     End Class
 
-    Public Class FieldSchema1
+    Public Class FieldResultSchema
         <XmlAttribute()> Public ID As String
         <XmlAttribute()> Public Name As String
         <XmlAttribute()> Public [Type] As String
     End Class
 
-    Public Class FieldMethodSchema1
+    Public Class FieldResultMethodSchema
         <XmlAttribute()> Public ID As String
         <XmlElement()> Public ErrorCode As String
-        <XmlElement()> Public Field As FieldSchema1
+        <XmlElement()> Public Field As FieldResultSchema
 
         Public Sub New()
         End Sub
 
-        Friend Sub New(ByVal methodId As String, ByVal fieldValue As FieldSchema1)
+        Friend Sub New(ByVal methodId As String, ByVal fieldValue As FieldResultSchema)
             Me.ID = methodId
             Me.Field = fieldValue
         End Sub
@@ -69,18 +69,18 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
         ''' </summary>
         <XmlArray("NewFields"), _
         XmlArrayItem("Method")> _
-        Public NewMethods As New List(Of FieldMethodSchema1)
+        Public NewMethods As New List(Of FieldResultMethodSchema)
 
         <XmlArray("UpdateFields"), _
         XmlArrayItem("Method")> _
-        Public UpdateMethods As New List(Of FieldMethodSchema1)
+        Public UpdateMethods As New List(Of FieldResultMethodSchema)
 
         <XmlArray("DeleteFields"), _
         XmlArrayItem("Method")> _
-        Public DeleteMethods As New List(Of FieldMethodSchema1)
+        Public DeleteMethods As New List(Of FieldResultMethodSchema)
 
         <XmlElement("ListProperties")> _
-        Public ListProperties As New ListPropertiesSchema1
+        Public ListProperties As New ListPropertiesSchema
     End Class
 
     ''' <summary>
@@ -88,7 +88,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
     ''' </summary>
     <Serializable(), _
     XmlType("ResultDescriptor", Namespace:="http://schemas.microsoft.com/sharepoint/soap/")> _
-    Public Class ListResultMethodDescriptor1
+    Public Class ListResultMethodDescriptor
         ''' <summary>
         ''' Created up front, so the Results child is never Nothing when this descriptor is
         ''' serialized.
@@ -97,7 +97,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
         Public Results As New ListResultSchema
     End Class
 
-    Public Class ListPropertiesSchema1
+    Public Class ListPropertiesSchema
         ''' <summary>
         ''' Every property is a string, so each attribute's text is kept as it is, with no
         ''' conversion to Boolean or number.

@@ -46,7 +46,7 @@ Namespace Pelvera.Office.SharePoint.Remoting.Schema
     ''' <summary>The list properties to change, written as a List element.</summary>
     <Serializable()> _
     Public Class ListUpdateDescriptor
-        <XmlElement("List")> Public Properties As New ListPropertiesSchema1
+        <XmlElement("List")> Public Properties As New ListPropertiesSchema
     End Class
 
 #End Region
