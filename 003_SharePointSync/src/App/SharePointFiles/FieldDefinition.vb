@@ -3024,8 +3024,7 @@ Partial Public Class FieldDefinition
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
         ' The copy comes from the New overload that takes a FieldDefinition.
-        Dim copyobj As FieldDefinition = New FieldDefinition(Me)
-        Return copyobj
+        Return New FieldDefinition(Me)
     End Function
 
     ''' <summary>

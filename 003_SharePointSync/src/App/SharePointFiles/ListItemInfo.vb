@@ -1161,8 +1161,7 @@ Namespace App.SharePointFiles
                     ' ItemPath must contain the separator token. Otherwise LastIndexOf returns -1
                     ' and Substring throws.
                     Dim folderPath As String = p_Owner.ItemPath.Substring(0, p_Owner.ItemPath.LastIndexOf(StringTable.DecodedTextNu()))
-                    Dim relativePath As String = p_Owner.ToRelativeUrl(folderPath)
-                    Return relativePath
+                    Return p_Owner.ToRelativeUrl(folderPath)
                 End Get
             End Property
 

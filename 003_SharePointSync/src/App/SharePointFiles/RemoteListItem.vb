@@ -752,7 +752,7 @@ Namespace App.SharePointFiles
           batchXml = New XBatchListItem()
           batchXml.ListVersion = ListContext.ListVersion
           batchXml.Method() = updateItemMethod
-          returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod), XmlElement)
+          returnXml = SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod)
 
         End If
 
@@ -793,7 +793,7 @@ Namespace App.SharePointFiles
         batchXml = New XBatchListItem()
         batchXml.ListVersion = ListContext.ListVersion
         batchXml.Method() = updateItemMethod
-        returnXml = CType(SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod), XmlElement)
+        returnXml = SerializationHelpers.XmlConverter(Of XBatchListItem).ToXmlElement(batchXml, batchMethod)
 
       Catch ex As Exception
         LogHost.LoggerProvider.GetLogger().WriteToLog(StringTable.DecodedText388(), StringTable.DecodeText29006x30(), ex.Message)
@@ -1435,8 +1435,7 @@ Namespace App.SharePointFiles
 
       Public Sub OnCollect(ByVal result As SharePointSync.ResultBase) Implements SharePointSync.ICollectTarget.OnCollect
         Dim roleResult As SharePointSync.RoleXml = CType(result, SharePointSync.RoleXml)
-        Dim mXmlElement As XmlElement = roleResult.Element
-        Me.mParentItem.LoadFromXml(mXmlElement)
+        Me.mParentItem.LoadFromXml(roleResult.Element)
       End Sub
 
       Public Sub OnEndCollect(ByVal state As ListItemCollectState) Implements SharePointSync.ICollectionLifecycle.OnEndCollect
@@ -1448,8 +1447,7 @@ Namespace App.SharePointFiles
           ' separator.
           If Me.mParentItem.RelativePath.LastIndexOf(StringTable.PathSeparator()) > -1 Then
             Dim relativeFolder As String = Me.mParentItem.RelativePath.Substring(0, Me.mParentItem.RelativePath.LastIndexOf(StringTable.PathSeparator()))
-            Dim ret As String = Me.mParentItem.ToListRelative(relativeFolder)
-            Return ret
+            Return Me.mParentItem.ToListRelative(relativeFolder)
           End If
           Return String.Empty
         End Get
