@@ -11,21 +11,21 @@ Public Class FileCollection
     Inherits CollectionBase
 
     ' Member variables
-    Private m_ownerDoc As RemoteItem
+    Private m_folder As RemoteItem
 
-    Friend Sub New(ByVal oDoc As RemoteItem)
-        m_ownerDoc = oDoc
+    Friend Sub New(ByVal folder As RemoteItem)
+        m_folder = folder
     End Sub
 
 
     Public ReadOnly Property Source() As RemoteItem
         Get
-            Return m_ownerDoc
+            Return m_folder
         End Get
     End Property
-    Friend Function AddItem(ByVal oHeader As ListItemInfo) As Integer
+    Friend Function AddItem(ByVal item As ListItemInfo) As Integer
 
-        Return Me.InnerList.Add(oHeader)
+        Return Me.InnerList.Add(item)
     End Function
 
 End Class
