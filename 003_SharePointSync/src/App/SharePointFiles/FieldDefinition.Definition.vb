@@ -15,8 +15,8 @@ Namespace App.SharePointFiles
         ''' <summary>A copy of source, read again from the same definition.</summary>
         Friend Sub New(ByVal source As FieldDefinition)
             Me.ResetFields()
-            Me.m_Site = source.m_Site
-            Me.m_ParentSite = source.m_ParentSite
+            Me.m_List = source.m_List
+            Me.m_ParentList = source.m_ParentList
             Me.m_Context = source.m_Context
             Me.m_DefinitionXml = source.m_DefinitionXml
             Me.m_OverrideXml = source.m_OverrideXml

@@ -52,7 +52,7 @@ Partial Public Class FieldDefinition
     Private m_DefinitionXml As XmlElement = Nothing
     Private m_OverrideXml As XmlElement = Nothing
     Private m_Context As ServerConnection = Nothing
-    Private m_Site As ListContext = Nothing
+    Private m_List As ListContext = Nothing
     Private m_CreateSchemaXml As String = String.Empty
     Private m_UpdateSchemaXml As String = String.Empty
     Private m_LookupList As String = String.Empty
@@ -63,7 +63,7 @@ Partial Public Class FieldDefinition
     Private m_OutputFormat As String = String.Empty
     Private m_RawValue As String = String.Empty
     Private m_HasChoices As Boolean = False
-    Private m_ParentSite As ListContext = Nothing
+    Private m_ParentList As ListContext = Nothing
     Private m_ChangeFolder As String = String.Empty
     Private m_ChangeCollector As ChangeCollector
     Private m_SecondaryFolder As String = String.Empty
@@ -73,8 +73,8 @@ Partial Public Class FieldDefinition
 #Region " Constructor "
 
     ''' <summary>
-    ''' Built from a site context alone. m_Site and m_ParentSite stay Nothing, so members that use
-    ''' Site, ParentSite or RequestManager need the list constructor. ResetFields runs first, so
+    ''' Built from a site context alone. m_List and m_ParentList stay Nothing, so members that use
+    ''' List, ParentList or RequestManager need the list constructor. ResetFields runs first, so
     ''' ReadDefinition starts from empty strings and False flags.
     ''' </summary>
     Friend Sub New(ByVal siteContext As ServerConnection, ByVal definition As XmlElement)
@@ -87,11 +87,11 @@ Partial Public Class FieldDefinition
 
     Friend Sub New(ByVal list As ListContext, ByVal definition As XmlElement, ByVal overrideDefinition As XmlElement)
         Me.ResetFields()
-        Me.m_Site = list
-        Me.m_ParentSite = list
+        Me.m_List = list
+        Me.m_ParentList = list
         ' Both list references point to the owning list, and the context is taken from it rather
         ' than passed in.
-        Me.m_Context = Me.m_Site.Connection
+        Me.m_Context = Me.m_List.Connection
         Me.m_DefinitionXml = definition
         Me.m_OverrideXml = overrideDefinition
         Me.ReadDefinition(definition)
@@ -103,7 +103,7 @@ Partial Public Class FieldDefinition
 
     Public ReadOnly Property RequestManager() As SharePointRequestClient Implements IRemoteItem.RequestManager
         Get
-            Return Me.m_Site.RequestManager
+            Return Me.m_List.RequestManager
         End Get
     End Property
 
@@ -311,9 +311,9 @@ Partial Public Class FieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property Site() As ListContext
+    Public ReadOnly Property List() As ListContext
         Get
-            Return m_Site
+            Return m_List
         End Get
     End Property
 
@@ -368,9 +368,9 @@ Partial Public Class FieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property ParentSite() As ListContext
+    Public ReadOnly Property ParentList() As ListContext
         Get
-            Return m_ParentSite
+            Return m_ParentList
         End Get
     End Property
 
@@ -428,15 +428,15 @@ Partial Public Class FieldDefinition
             End If
 
             Try
-                If (Not (Me.m_ParentSite Is Nothing) AndAlso _
-                        Me.m_ParentSite.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2010) Then
+                If (Not (Me.m_ParentList Is Nothing) AndAlso _
+                        Me.m_ParentList.Connection.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2010) Then
 
                     If (Me.Type = StringTable.DecodedText345() Or _
                         Me.Type = StringTable.DecodedText346()) Then
 
                         If (Not (String.IsNullOrEmpty(Me.ListId)) AndAlso Not (String.IsNullOrEmpty(Me.ShowField))) Then
 
-                            Dim registry As ListRegistry = Me.m_ParentSite.Connection.Lists
+                            Dim registry As ListRegistry = Me.m_ParentList.Connection.Lists
                             ' A ListId that is not a Guid throws here and ends in the catch as not
                             ' allowed.
                             Dim lookuplistid As New Guid(Me.ListId)
@@ -511,7 +511,7 @@ Partial Public Class FieldDefinition
     End Property
 
     ''' <summary>
-    ''' Cached like IsAccessAllowed. It needs a ParentSite, because a Nothing parent ends in the
+    ''' Cached like IsAccessAllowed. It needs a ParentList, because a Nothing parent ends in the
     ''' catch as not allowed. It also needs a column that is not hidden and ItemCount greater than ListViewThreshold
     ''' on the parent list; only then is CheckFolderAccess called.
     ''' </summary>
@@ -524,8 +524,8 @@ Partial Public Class FieldDefinition
 
             Try
 
-                Dim itemcount As Integer = Me.m_ParentSite.ItemCount
-                Dim threshold As Integer = Me.m_ParentSite.ListViewThreshold
+                Dim itemcount As Integer = Me.m_ParentList.ItemCount
+                Dim threshold As Integer = Me.m_ParentList.ListViewThreshold
 
                 If (Me.IsHidden = False AndAlso itemcount > threshold) Then
 
@@ -665,9 +665,9 @@ Partial Public Class FieldDefinition
                 markerval = "T"c
                 If Not (String.IsNullOrEmpty(value)) Then
 
-                    Dim formatstring As String = Me.Site.ImportDateFormat
+                    Dim formatstring As String = Me.List.ImportDateFormat
 
-                    ' With a blank Site.ImportDateFormat the text is parsed in the current culture. Otherwise
+                    ' With a blank List.ImportDateFormat the text is parsed in the current culture. Otherwise
                     ' it must match that pattern exactly under the invariant culture. Trim on a
                     ' Nothing pattern throws inside this Try and ends in the catch with an empty
                     ' value.
@@ -681,17 +681,17 @@ Partial Public Class FieldDefinition
                             dateval = DateTime.ParseExact(value, formatstring.Trim(), System.Globalization.CultureInfo.InvariantCulture)
                         End If
 
-                        ' When Site.ImportDatesAreUtc is False the parsed time is treated as local and shifted
+                        ' When List.ImportDatesAreUtc is False the parsed time is treated as local and shifted
                         ' to UTC. A Kind of Unspecified counts as local, so 10:00 read on a UTC+2
                         ' machine is stored as 08:00.
-                        If (Not (Me.Site.ImportDatesAreUtc)) Then
+                        If (Not (Me.List.ImportDatesAreUtc)) Then
                             dateval = dateval.ToUniversalTime()
                         End If
 
-                        ' Site.BaseType = DocumentLibrary uses SharePointRequestClient.FormatDateValue. Every other
+                        ' List.BaseType = DocumentLibrary uses SharePointRequestClient.FormatDateValue. Every other
                         ' value formats with DecodeText10x2 and appends DecodeText6948x2. The same
                         ' BaseType test picks File over ListItem in the query methods.
-                        If (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
+                        If (Me.List.BaseType = SPBaseType.DocumentLibrary) Then
                             value = SharePointRequestClient.FormatDateValue(dateval)
                         Else
                             value = dateval.ToString(StringTable.DecodeText10x2()) & StringTable.DecodeText6948x2()
@@ -713,9 +713,9 @@ Partial Public Class FieldDefinition
                     'nulls the value (no error)
                     value = String.Empty
 
-                    ' Only while Site.AcceptEmptyValues is True does an empty date raise no message; with
-                    ' Site.AcceptEmptyValues False it is reported.
-                    If Not (Me.Site.AcceptEmptyValues) Then
+                    ' Only while List.AcceptEmptyValues is True does an empty date raise no message; with
+                    ' List.AcceptEmptyValues False it is reported.
+                    If Not (Me.List.AcceptEmptyValues) Then
                         message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText48724x62())
                     End If
                 End If
@@ -960,9 +960,9 @@ Partial Public Class FieldDefinition
                         outval = value
                     End If
 
-                ElseIf (Not Me.Site.AcceptEmptyValues) Then
+                ElseIf (Not Me.List.AcceptEmptyValues) Then
 
-                    ' An empty lookup value is reported only when Site.AcceptEmptyValues is False.
+                    ' An empty lookup value is reported only when List.AcceptEmptyValues is False.
                     message = String.Concat(message, StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText10822x48(), Hashing.Encode(value), StringTable.DecodedText407())
 
                 End If
@@ -975,7 +975,7 @@ Partial Public Class FieldDefinition
 
                 ' Parts come from KeyHasher.SplitValues when the value is wrapped in StringTable.Й(),
                 ' and otherwise from splitting on DecodedText341 with empty entries removed.
-                ' Whitespace-only parts survive the split and take the Site.AcceptEmptyValues branch.
+                ' Whitespace-only parts survive the split and take the List.AcceptEmptyValues branch.
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
 
                     multichoice_vals = KeyHasher.SplitValues(value)
@@ -1011,7 +1011,7 @@ Partial Public Class FieldDefinition
                                 message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlelookup), StringTable.DecodedText407())
                             End If
 
-                        ElseIf Not (Me.Site.AcceptEmptyValues) Then
+                        ElseIf Not (Me.List.AcceptEmptyValues) Then
 
                             message = String.Concat(message, StringTable.DecodeText9858x40(), Hashing.Encode(singlelookup), StringTable.DecodedText407())
 
@@ -1088,7 +1088,7 @@ Partial Public Class FieldDefinition
 
                     End If
 
-                ElseIf Not (Me.Site.AcceptEmptyValues) Then
+                ElseIf Not (Me.List.AcceptEmptyValues) Then
 
                     message = String.Concat(StringTable.DecodeText54x2(), Me.DisplayName, StringTable.DecodeText23764x62(), Hashing.Encode(value), StringTable.DecodedText407())
 
@@ -1135,7 +1135,7 @@ Partial Public Class FieldDefinition
                                 multiuseroutvalue = String.Concat(multiuseroutvalue, StringTable.Й(), resolvedid, StringTable.Й())
                             End If
 
-                        ElseIf Not (Me.Site.AcceptEmptyValues) Then
+                        ElseIf Not (Me.List.AcceptEmptyValues) Then
 
                             message = String.Concat(message, StringTable.DecodeText3368x54(), Hashing.Encode(singleuser), StringTable.DecodedText407())
 
@@ -1905,10 +1905,10 @@ Partial Public Class FieldDefinition
                 lists = New ListManagement.Lists()
                 ' A new proxy is built for each call with the request client's credentials and
                 ' forms cookie, and it is disposed in Finally.
-                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
 
                 resultnode = lists.GetListItems(Me.ListId, _
                                                 Nothing, _
@@ -1990,7 +1990,7 @@ Partial Public Class FieldDefinition
             fileref = String.Empty
             objtype = String.Empty
 
-            If Not (Me.Site Is Nothing) Then
+            If Not (Me.List Is Nothing) Then
 
                 If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
@@ -2069,11 +2069,11 @@ Partial Public Class FieldDefinition
                     End If
 
                     lists = New ListManagement.Lists()
-                    lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                    lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                    lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                    lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                    Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
-                    resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
+                    Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
+                    resultnode = lists.GetListItems(Me.List.ListGuid.ToString(), _
                                                     Nothing, _
                                                     querynode, _
                                                     fieldsnode, _
@@ -2101,7 +2101,7 @@ Partial Public Class FieldDefinition
 
                             ' The object type is the ό attribute when present, StringTable.ώ()
                             ' when only ύ is present, and StringTable.Ё() otherwise. A type ending
-                            ' in StringTable.Ђ() is a folder; otherwise Site.BaseType = DocumentLibrary means a file
+                            ' in StringTable.Ђ() is a folder; otherwise List.BaseType = DocumentLibrary means a file
                             ' and any other value a list item.
                             If (sitem.HasAttribute(StringTable.ό())) Then
 
@@ -2124,7 +2124,7 @@ Partial Public Class FieldDefinition
                             If (objtype.EndsWith(StringTable.Ђ())) Then
                                 resultitem.ObjectType = RemoteObjectType.Folder
 
-                            ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
+                            ElseIf (Me.List.BaseType = SPBaseType.DocumentLibrary) Then
                                 resultitem.ObjectType = RemoteObjectType.File
 
                             Else
@@ -2208,7 +2208,7 @@ Partial Public Class FieldDefinition
             fileref = String.Empty
             objtype = String.Empty
 
-            If Not (Me.Site Is Nothing) Then
+            If Not (Me.List Is Nothing) Then
 
                 If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
@@ -2250,12 +2250,12 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
 
-                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
+                resultnode = lists.GetListItems(Me.List.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2290,7 +2290,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
+                        ElseIf (Me.List.BaseType = SPBaseType.DocumentLibrary) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -2365,7 +2365,7 @@ Partial Public Class FieldDefinition
             fileref = String.Empty
             objtype = String.Empty
 
-            If Not (Me.Site Is Nothing) Then
+            If Not (Me.List Is Nothing) Then
 
                 If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
@@ -2400,11 +2400,11 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
-                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
+                Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
+                resultnode = lists.GetListItems(Me.List.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2441,7 +2441,7 @@ Partial Public Class FieldDefinition
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
 
-                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
+                        ElseIf (Me.List.BaseType = SPBaseType.DocumentLibrary) Then
 
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
@@ -2515,7 +2515,7 @@ Partial Public Class FieldDefinition
             fileref = String.Empty
             objtype = String.Empty
 
-            If Not (Me.Site Is Nothing) Then
+            If Not (Me.List Is Nothing) Then
 
                 If (Me.Context.VersionInfo.VersionFamily = SPVersionFamily.SharePoint2003) Then
                     Throw New AreaException(StringTable.DecodeText44844x152())
@@ -2549,12 +2549,12 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = queryoptions.ToString()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
 
-                resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), _
+                resultnode = lists.GetListItems(Me.List.ListGuid.ToString(), _
                                                 Nothing, _
                                                 querynode, _
                                                 fieldsnode, _
@@ -2589,7 +2589,7 @@ Partial Public Class FieldDefinition
                         If (objtype.EndsWith(StringTable.Ђ())) Then
                             resultitem.ObjectType = RemoteObjectType.Folder
                             Exit For
-                        ElseIf (Me.Site.BaseType = SPBaseType.DocumentLibrary) Then
+                        ElseIf (Me.List.BaseType = SPBaseType.DocumentLibrary) Then
                             resultitem.ObjectType = RemoteObjectType.File
                             Exit For
                         Else
@@ -2636,7 +2636,7 @@ Partial Public Class FieldDefinition
     End Function
 
     ''' <summary>
-    ''' Resolves value through Site.Connection.ResolveUserId with Site.UserNameType. StringTable.Ш() means not found.
+    ''' Resolves value through List.Connection.ResolveUserId with List.UserNameType. StringTable.Ш() means not found.
     ''' StringTable.к() gets its own message and is turned into the sentinel, so callers treat both
     ''' as unresolved. The return is the message, which is empty on success.
     ''' </summary>
@@ -2649,7 +2649,7 @@ Partial Public Class FieldDefinition
         Try
 
             'check for site users
-            resolvedvalue = Me.Site.Connection.ResolveUserId(value, Me.Site.UserNameType)
+            resolvedvalue = Me.List.Connection.ResolveUserId(value, Me.List.UserNameType)
 
             If (resolvedvalue = StringTable.Ш()) Then
 
@@ -2735,10 +2735,10 @@ Partial Public Class FieldDefinition
                         optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
                         lists = New ListManagement.Lists()
-                        lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                        lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                        lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                        lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                        Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                        Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
                         resultnode = lists.GetListItems(Me.ListId, Nothing, _
                                           querynode, fieldsnode, _
                                             StringTable.DecodedText421(), optionsnode, Nothing)
@@ -2854,10 +2854,10 @@ Partial Public Class FieldDefinition
                 optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
                 lists = New ListManagement.Lists()
-                lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-                lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+                lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+                lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-                Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
+                Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
                 resultnode = lists.GetListItems(Me.ListId, Nothing, _
                                   querynode, fieldsnode, _
                                     StringTable.DecodedText421(), optionsnode, Nothing)
@@ -2916,7 +2916,7 @@ Partial Public Class FieldDefinition
 
     ''' <summary>
     ''' Same probe as CheckListItemAccess, run against this column's own list and its Name column;
-    ''' True only for the DecodeText5876x20 SOAP fault. Site must be set; otherwise the
+    ''' True only for the DecodeText5876x20 SOAP fault. List must be set; otherwise the
     ''' NullReferenceException is caught and False is returned.
     ''' </summary>
     Friend Function CheckFolderAccess() As Boolean
@@ -2960,11 +2960,11 @@ Partial Public Class FieldDefinition
             optionsnode.InnerXml = StringTable.DecodeText16934x190()
 
             lists = New ListManagement.Lists()
-            lists.Url = String.Concat(Me.Site.Connection.WebUrl, StringTable.DecodeText12008x40())
-            lists.Credentials = Me.Site.Connection.RequestManager.Credentials
+            lists.Url = String.Concat(Me.List.Connection.WebUrl, StringTable.DecodeText12008x40())
+            lists.Credentials = Me.List.Connection.RequestManager.Credentials
 
-            Me.Site.Connection.RequestManager.ApplyFormsCookie(lists)
-            resultnode = lists.GetListItems(Me.Site.ListGuid.ToString(), Nothing, _
+            Me.List.Connection.RequestManager.ApplyFormsCookie(lists)
+            resultnode = lists.GetListItems(Me.List.ListGuid.ToString(), Nothing, _
                               querynode, fieldsnode, _
                                 StringTable.DecodedText421(), optionsnode, Nothing)
 
@@ -3095,12 +3095,12 @@ Partial Public Class FieldDefinition
 
         ''' <summary>
         ''' Files are set up only for a SharePoint2010 list; for other versions m_CacheFolder stays
-        ''' Nothing and no request query exists. The field must have a ParentSite, because its
+        ''' Nothing and no request query exists. The field must have a ParentList, because its
         ''' request client is read before the version check. The query is built only for a visible
         ''' column with ItemCount greater than ListViewThreshold.
         ''' </summary>
         Private Sub Initialize()
-            Me.m_List = Me.m_Field.ParentSite
+            Me.m_List = Me.m_Field.ParentList
             Me.m_RequestClient = Me.m_List.RequestManager
             Me.m_FileNumber = 1
             Me.m_ItemCount = 1
