@@ -971,25 +971,25 @@ Partial Public Class FieldDefinition
 
                 markerval = "S"c
                 Dim multivaluedoutvalue As String = String.Empty
-                Dim multichoice_vals() As String = Nothing
+                Dim multilookup_vals() As String = Nothing
 
                 ' Parts come from KeyHasher.SplitValues when the value is wrapped in StringTable.Й(),
                 ' and otherwise from splitting on DecodedText341 with empty entries removed.
                 ' Whitespace-only parts survive the split and take the List.AcceptEmptyValues branch.
                 If (value.StartsWith(StringTable.Й()) AndAlso value.EndsWith(StringTable.Й())) Then
 
-                    multichoice_vals = KeyHasher.SplitValues(value)
+                    multilookup_vals = KeyHasher.SplitValues(value)
 
                 Else
 
-                    multichoice_vals = value.Split(New String() {StringTable.DecodedText341()}, _
+                    multilookup_vals = value.Split(New String() {StringTable.DecodedText341()}, _
                                                    StringSplitOptions.RemoveEmptyEntries)
 
                 End If
 
-                If Not (multichoice_vals Is Nothing) Then
+                If Not (multilookup_vals Is Nothing) Then
 
-                    For Each singlelookup As String In multichoice_vals
+                    For Each singlelookup As String In multilookup_vals
 
                         Dim resolvedid As String = StringTable.Ш()
 
