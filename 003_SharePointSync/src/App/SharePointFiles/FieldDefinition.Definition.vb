@@ -15,12 +15,12 @@ Namespace App.SharePointFiles
         ''' <summary>A copy of source, read again from the same definition.</summary>
         Friend Sub New(ByVal source As FieldDefinition)
             Me.ResetFields()
-            Me.m_Site = source.m_Site
-            Me.m_ParentSite = source.m_ParentSite
+            Me.m_List = source.m_List
+            Me.m_ParentList = source.m_ParentList
             Me.m_Context = source.m_Context
             Me.m_DefinitionXml = source.m_DefinitionXml
             Me.m_OverrideXml = source.m_OverrideXml
-            Me.JCBgP(source.m_DefinitionXml)
+            Me.ReadDefinition(source.m_DefinitionXml)
         End Sub
 
         ''' <summary>The time the definition was read.</summary>
@@ -34,7 +34,7 @@ Namespace App.SharePointFiles
         ''' Reads the Field element into the column's members. Where an override definition is
         ''' set, its attributes take the place of the definition's.
         ''' </summary>
-        Private Sub JCBgP(ByVal definition As XmlElement)
+        Private Sub ReadDefinition(ByVal definition As XmlElement)
             Dim source As XmlElement = definition
             If Me.m_OverrideXml IsNot Nothing Then
                 source = CType(definition.Clone(), XmlElement)
@@ -61,7 +61,7 @@ Namespace App.SharePointFiles
             Me.m_ShowInDisplayForm = Not GetAttributeValue("ShowInDisplayForm", source).Equals("FALSE", StringComparison.OrdinalIgnoreCase)
             Me.m_AllowFillIn = GetBooleanAttribute("FillInChoice", source)
             Me.m_ListId = GetAttributeValue("List", source)
-            Me.m_WebId = GetAttributeValue("ShowField", source)
+            Me.m_ShowField = GetAttributeValue("ShowField", source)
             Me.m_LookupList = Me.m_ListId
             Me.m_RelationshipDeleteBehavior = GetAttributeValue("RelationshipDeleteBehavior", source)
             Guid.TryParse(GetAttributeValue("ID", source), Me.m_ListGuid)
