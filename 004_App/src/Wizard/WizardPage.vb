@@ -1,4 +1,4 @@
-Namespace s9EI3Z
+Namespace Wizard
 
 #Region "Wizard view"
 ''' <summary>

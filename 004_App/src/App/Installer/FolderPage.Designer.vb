@@ -1,7 +1,7 @@
 Namespace App.Installer
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FolderPage
-    Inherits s9EI3Z.WizardPage
+    Inherits Wizard.WizardPage
 
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

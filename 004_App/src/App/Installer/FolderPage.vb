@@ -1,4 +1,4 @@
-Imports s9EI3Z
+Imports Wizard
 Imports b
 
 #Region "Namespace Declaration "

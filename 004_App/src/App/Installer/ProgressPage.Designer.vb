@@ -1,7 +1,7 @@
 Namespace App.Installer
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ProgressPage
-    Inherits s9EI3Z.WizardPage
+    Inherits Wizard.WizardPage
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

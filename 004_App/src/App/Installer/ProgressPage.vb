@@ -1,6 +1,6 @@
 Imports Pelvera.Office.Application.WindowsManagement
 Imports System.IO
-Imports s9EI3Z
+Imports Wizard
 Imports b
 Imports Contracts
 
