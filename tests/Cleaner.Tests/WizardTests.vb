@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports App.Installer
-Imports b
+Imports Cleaner
 Imports Pelvera.Office.Application.WindowsManagement
 Imports Xunit
 

@@ -1,5 +1,5 @@
 Imports Wizard
-Imports b
+Imports Cleaner
 
 #Region "Namespace Declaration "
 Namespace App.Installer

@@ -1,7 +1,7 @@
 Imports Pelvera.Office.Application.WindowsManagement
 Imports System.IO
 Imports Wizard
-Imports b
+Imports Cleaner
 Imports Contracts
 
 Imports Pelvera.Office.Application.Schedule

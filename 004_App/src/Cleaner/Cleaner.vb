@@ -1,7 +1,7 @@
 Imports System.Configuration
 Imports System.IO
 
-Namespace b
+Namespace Cleaner
 
 #Region "Option settings"
 ''' <summary>
