@@ -27,7 +27,7 @@ Friend Class FolderPage
     ''' Private variable which holds the option settings
     ''' </summary>
     ''' <remarks></remarks>
-    Private controller As OptionSettings
+    Private optionSettings As OptionSettings
 
 #End Region
 #End Region
@@ -36,11 +36,11 @@ Friend Class FolderPage
     ''' Creates the view
     ''' </summary>
     ''' <remarks></remarks>
-    Friend Sub New(ByVal title As String, ByVal control As OptionSettings)
-        ' The base constructor takes the title; the settings are stored before the controls are
+    Friend Sub New(ByVal viewName As String, ByVal settings As OptionSettings)
+        ' The base constructor takes the view name; the settings are stored before the controls are
         ' built.
-        MyBase.New(title)
-        Me.controller = control
+        MyBase.New(viewName)
+        Me.optionSettings = settings
         InitializeComponent()
     End Sub
 

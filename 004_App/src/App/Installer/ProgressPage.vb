@@ -41,9 +41,9 @@ Friend Class ProgressPage
     Private WithEvents InitState As IProcessStatus = Me
 
     ''' <summary>
-    ''' controller holds the settings
+    ''' The option settings the work follows
     ''' </summary>
-    Friend controller As OptionSettings
+    Friend optionSettings As OptionSettings
 
     ''' <summary>
     ''' Wizard that is refreshed when the process ends
@@ -64,11 +64,11 @@ Friend Class ProgressPage
     ''' Creates the view
     ''' </summary>
     ''' <remarks></remarks>
-    Friend Sub New(ByVal title As String, ByVal control As OptionSettings, ByVal wizard As IRefreshable)
-        ' The base constructor takes the title; the settings and wizard are stored before the
+    Friend Sub New(ByVal viewName As String, ByVal settings As OptionSettings, ByVal wizard As IRefreshable)
+        ' The base constructor takes the view name; the settings and wizard are stored before the
         ' controls are built.
-        MyBase.New(title)
-        Me.controller = control
+        MyBase.New(viewName)
+        Me.optionSettings = settings
         Me.enclosingWizard = wizard
         InitializeComponent()
     End Sub
@@ -224,7 +224,7 @@ Friend Class ProgressPage
         Dim strTaskName As String = String.Empty
         ' Runs when either the delete folders and logs option or the cleanup actions option is
         ' set.
-        If ((controller.flongDelFoldLog = True) Or (controller.flongCleanUpActions = True)) Then
+        If ((optionSettings.flongDelFoldLog = True) Or (optionSettings.flongCleanUpActions = True)) Then
             Try
                 ' Getting all Scheduled Tasks corresponding to XPlica
                 OnProcessStatusUpdate("Deleting Scheduled Tasks...")
@@ -277,7 +277,7 @@ Friend Class ProgressPage
         Dim bln As Boolean = True
         Dim arrScheduleToDelete As String()
         Dim CredentialText As String
-        If controller.fscheduleTaskList = True Then
+        If optionSettings.fscheduleTaskList = True Then
             Try
                 OnProcessStatusUpdate("Delete Stored Credential...")
                 ' If this returns Nothing, the For Each throws and the outer Catch reports
@@ -312,7 +312,7 @@ Friend Class ProgressPage
     Public Sub DeleteTempFiles()
 
         ' Delete temporary files
-        If controller.flongCleanUpActions = True Then
+        If optionSettings.flongCleanUpActions = True Then
             Dim previousDirectory As String = System.Environment.CurrentDirectory
             ' Failures here are only logged; no result is returned, and the first failure skips
             ' the deletions after it.
@@ -340,13 +340,13 @@ Friend Class ProgressPage
                 End If
 
                 ' The log files go only when the delete temporary files option is also set.
-                If controller.fchkDeleteTemporaryFiles = True Then
+                If optionSettings.fchkDeleteTemporaryFiles = True Then
                     If System.IO.File.Exists(System.IO.Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.DIAGNOSTIC_LOG_FILENAME)) Then
                         System.IO.File.Delete(System.IO.Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.DIAGNOSTIC_LOG_FILENAME))
                     End If
                 End If
 
-                If controller.fchkDeleteTemporaryFiles = True Then
+                If optionSettings.fchkDeleteTemporaryFiles = True Then
                     If System.IO.File.Exists(System.IO.Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.TASK_LOG_FILENAME)) Then
                         System.IO.File.Delete(System.IO.Path.Combine(XPlicaTaskCleaner.LogFilePath, XPlicaTaskCleaner.TASK_LOG_FILENAME))
                     End If
