@@ -194,11 +194,11 @@ Friend Class ProgressPage
         Try
             ' Task cleanup must come before DeleteTempFiles, because it reads the task names from
             ' the subfolders of RamDriveDriver, which DeleteTempFiles removes.
-            Dim i As Boolean = CleanupScheduledTasks()
-            Dim j As Boolean = ClearStoredCredentials()
+            Dim tasksCleaned As Boolean = CleanupScheduledTasks()
+            Dim credentialsCleared As Boolean = ClearStoredCredentials()
             ' Both steps have already run by this point; temporary files are removed only when
             ' neither step reported a failure.
-            If i = True And j = True Then
+            If tasksCleaned = True And credentialsCleared = True Then
                 DeleteTempFiles()
             End If
         Catch ex As Exception
@@ -236,12 +236,10 @@ Friend Class ProgressPage
                 ' a weekly schedule
                 If Directory.Exists(XPlicaTaskCleaner.RamDriveDriver) Then
                     ' Each subfolder name is a task name.
-                    Dim o As String() = System.IO.Directory.GetDirectories(XPlicaTaskCleaner.RamDriveDriver)
-                    Dim subString As String
-                    For Each f As String In o
+                    Dim taskFolders As String() = System.IO.Directory.GetDirectories(XPlicaTaskCleaner.RamDriveDriver)
+                    For Each f As String In taskFolders
                         ' The folder's own name, so "C:\x\Nightly" gives "Nightly".
-                        subString = Path.GetFileName(f)
-                        strTaskName = subString
+                        strTaskName = Path.GetFileName(f)
                         Try
                             ' Getting single task corresponding to XPlica
                             If ScheduleTaskSettings.CheckIfTaskExists(strTaskName, True) And Not ScheduleTaskSettings.IsWeeklySchedule(strTaskName) Then
