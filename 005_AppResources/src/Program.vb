@@ -495,20 +495,20 @@ Module ExportRunner
 
     Public Sub SyncTaskData()
         Dim objTaskHx As Support.AppSettings = Nothing
-        Dim oUserInteractionCancelTime As DataTable = Nothing
+        Dim oHistoryTable As DataTable = Nothing
         Try
             objTaskHx = New Support.AppSettings
-            oUserInteractionCancelTime = objTaskHx.GetHistory()
+            oHistoryTable = objTaskHx.GetHistory()
             ' The history entry is removed only when the run folder was cleared successfully.
-            If Not oUserInteractionCancelTime Is Nothing AndAlso Support.AppSettings.ClearFolder(OutputFolder, True) = True Then
-                Support.AppSettings.RemoveTaskRun(TaskName, CStr(StartTime), oUserInteractionCancelTime)
+            If Not oHistoryTable Is Nothing AndAlso Support.AppSettings.ClearFolder(OutputFolder, True) = True Then
+                Support.AppSettings.RemoveTaskRun(TaskName, CStr(StartTime), oHistoryTable)
             End If
         Catch ex As Exception
             m_objLogger.WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt2488Len38(), ex.Message)
         Finally
-            If Not oUserInteractionCancelTime Is Nothing Then
-                oUserInteractionCancelTime.Dispose()
-                oUserInteractionCancelTime = Nothing
+            If Not oHistoryTable Is Nothing Then
+                oHistoryTable.Dispose()
+                oHistoryTable = Nothing
             End If
             If Not objTaskHx Is Nothing Then
                 objTaskHx.Connection().Dispose()
