@@ -356,12 +356,12 @@ Module ExportRunner
         ProxyKey = String.Empty
 
         Dim bGotTaskName As Boolean = False
-        Dim bValid As Boolean
+        Dim bIsFirstArgument As Boolean
 
         If Environment.GetCommandLineArgs.Length >= 2 AndAlso Environment.GetCommandLineArgs.Length <= 9 Then
-            ' bValid only marks the first argument for skipping here: it starts True, the
+            ' bIsFirstArgument only marks the first argument for skipping here: it starts True, the
             ' first pass through the loop clears it, and it is not read after the loop.
-            bValid = True
+            bIsFirstArgument = True
             ' Holds the mode set by the two mode switches. Until either is seen, value
             ' switches fill the shared fields (alias, optional value, credential key). After
             ' that they fill the primary or the secondary fields. A mode switch therefore has
@@ -371,9 +371,9 @@ Module ExportRunner
             Dim sArg As String
             For Each sArg In Environment.GetCommandLineArgs
                 sArg = sArg.Trim
-                If bValid Then
+                If bIsFirstArgument Then
                     ' Skip the first argument, which is always the name of the application.
-                    bValid = False
+                    bIsFirstArgument = False
                 ElseIf String.Compare(sArg, StringResources.StringAt964Len18(), True, Globalization.CultureInfo.InvariantCulture) = 0 Then
                     Interactive = False
                 ElseIf String.Compare(sArg, StringResources.StringAt1032Len14(), True, Globalization.CultureInfo.InvariantCulture) = 0 Then
