@@ -14,7 +14,7 @@ Module ExportRunner
     Friend LastError As String
     Friend CredentialKey As String
     Friend UserAlias As String
-    Friend OptionalValue As String
+    Friend AliasPassword As String
     Friend ServiceKey As String
     Friend UserIdentity As String
     Friend Password As String
@@ -349,7 +349,7 @@ Module ExportRunner
         UserAlias = String.Empty
         UserIdentity = String.Concat(Environment.UserDomainName, StringResources.StringAt186Len2(), Environment.UserName)
         SecondaryIdentity = String.Concat(Environment.UserDomainName, StringResources.StringAt186Len2(), Environment.UserName)
-        OptionalValue = String.Empty
+        AliasPassword = String.Empty
         Password = String.Empty
         SecondaryPassword = String.Empty
         ServiceKey = String.Empty
@@ -363,7 +363,7 @@ Module ExportRunner
             ' first pass through the loop clears it, and it is not read after the loop.
             bIsFirstArgument = True
             ' Holds the mode set by the two mode switches. Until either is seen, value
-            ' switches fill the shared fields (alias, optional value, credential key). After
+            ' switches fill the shared fields (alias, alias password, credential key). After
             ' that they fill the primary or the secondary fields. A mode switch therefore has
             ' to come before the values it applies to, and it stays in force until the other
             ' one appears.
@@ -399,7 +399,7 @@ Module ExportRunner
                     Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Trim.Substring(3), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
-                            OptionalValue = sValue
+                            AliasPassword = sValue
                         Case TriState.True
                             Password = sValue
                         Case TriState.False
