@@ -67,17 +67,13 @@ Module ExportRunner
             Return
         End If
 
-        Dim bLoggerInitialized As Boolean
-        bLoggerInitialized = InitializeLogger()
-        If Not bLoggerInitialized Then
+        If Not InitializeLogger() Then
             Return
         End If
 
         ' Parsing writes through LoggerFactory.Current() and runs after the logger is created.
         ' It also sets TaskId through LoadTaskSettings.
-        Dim bCliValid As Boolean = GetCommandLineArguments()
-
-        If Not bCliValid Then
+        If Not GetCommandLineArguments() Then
             m_objLogger.WriteToLog(StringResources.StringAt1856Len14(), StringResources.RunnerLogCategory(), _
                 IIf(Not TaskName Is Nothing, TaskName, StringResources.NotSetText()), _
                 IIf(Not UserIdentity Is Nothing, UserIdentity, StringResources.NotSetText()), _
@@ -518,7 +514,6 @@ Module ExportRunner
     End Sub
 
     Public Sub LoadTaskSettings()
-        Dim objRecord As New Support.AppSettings ' get the information of the task
         ' If the task is missing, TaskId is left as the caller set it (empty), which the
         ' caller treats as not found.
         If TaskName IsNot Nothing AndAlso Not String.IsNullOrEmpty(TaskName) AndAlso Support.AppSettings.TaskExists(TaskName) = True Then
@@ -535,9 +530,8 @@ Module ExportRunner
     ''' </summary>
     Private Sub XPlicaRunner_UIThreadException(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
         Try
-            Dim exc As Exception = e.Exception
             If (Logging.LoggerFactory.Current() IsNot Nothing) Then
-                Logging.LoggerFactory.Current().WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt1822Len34(), exc)
+                Logging.LoggerFactory.Current().WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt1822Len34(), e.Exception)
             End If
         Catch ex As Exception
 
