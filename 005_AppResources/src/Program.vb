@@ -107,7 +107,7 @@ Module ExportRunner
 
         Dim logHeaders As New ArrayList()
         logHeaders.Add(New Logging.LogHeader(StringResources.TaskNameHeader(), TaskName))
-        logHeaders.Add(New Logging.LogHeader(StringResources.TaskRunIdHeader(), TaskId.ToString()))
+        logHeaders.Add(New Logging.LogHeader(StringResources.TaskRunIdHeader(), TaskId))
         m_objLogger.LogHeaders = logHeaders
 
         Try
@@ -380,7 +380,7 @@ Module ExportRunner
                     ' sArg is already trimmed. The value is everything after the first three
                     ' characters, and a switch of three characters or fewer gives an empty
                     ' value rather than an error.
-                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Trim.Substring(3), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Substring(3), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
                             UserAlias = sValue
@@ -392,7 +392,7 @@ Module ExportRunner
                             ExplicitSecondaryMode = True
                     End Select
                 ElseIf sArg.StartsWith(StringResources.StringAt272Len6(), True, Globalization.CultureInfo.InvariantCulture) = True Then
-                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Trim.Substring(3), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Substring(3), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
                             AliasPassword = sValue
@@ -404,7 +404,7 @@ Module ExportRunner
                 ElseIf sArg.StartsWith(StringResources.StringAt224Len18(), True, Globalization.CultureInfo.InvariantCulture) = True Then
                     ' Same rule as the shorter switches, but the value starts after nine
                     ' characters.
-                    Dim sValue As String = CStr(IIf(sArg.Length > 9, sArg.Trim.Substring(9), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 9, sArg.Substring(9), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
                             CredentialKey = sValue
@@ -426,8 +426,8 @@ Module ExportRunner
                 End If
             Next
             ' TaskId stays empty when the task name is empty or the task does not exist. This
-            ' function returns True only when TaskId is non-empty, which Main relies on at
-            ' TaskId.ToString().
+            ' function returns True only when TaskId is non-empty, which ExecuteTask relies on
+            ' for the run id header.
             If bGotTaskName = True AndAlso TaskName <> String.Empty Then
                 TaskId = String.Empty
                 Call LoadTaskSettings()
