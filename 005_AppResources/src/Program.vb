@@ -14,7 +14,7 @@ Module ExportRunner
     Friend LastError As String
     Friend CredentialKey As String
     Friend UserAlias As String
-    Friend OptionalValue As String
+    Friend AliasPassword As String
     Friend ServiceKey As String
     Friend UserIdentity As String
     Friend Password As String
@@ -67,17 +67,13 @@ Module ExportRunner
             Return
         End If
 
-        Dim bLoggerInitialized As Boolean
-        bLoggerInitialized = InitializeLogger()
-        If Not bLoggerInitialized Then
+        If Not InitializeLogger() Then
             Return
         End If
 
         ' Parsing writes through LoggerFactory.Current() and runs after the logger is created.
         ' It also sets TaskId through LoadTaskSettings.
-        Dim bCliValid As Boolean = GetCommandLineArguments()
-
-        If Not bCliValid Then
+        If Not GetCommandLineArguments() Then
             m_objLogger.WriteToLog(StringResources.StringAt1856Len14(), StringResources.RunnerLogCategory(), _
                 IIf(Not TaskName Is Nothing, TaskName, StringResources.NotSetText()), _
                 IIf(Not UserIdentity Is Nothing, UserIdentity, StringResources.NotSetText()), _
@@ -111,7 +107,7 @@ Module ExportRunner
 
         Dim logHeaders As New ArrayList()
         logHeaders.Add(New Logging.LogHeader(StringResources.TaskNameHeader(), TaskName))
-        logHeaders.Add(New Logging.LogHeader(StringResources.TaskRunIdHeader(), TaskId.ToString()))
+        logHeaders.Add(New Logging.LogHeader(StringResources.TaskRunIdHeader(), TaskId))
         m_objLogger.LogHeaders = logHeaders
 
         Try
@@ -349,21 +345,21 @@ Module ExportRunner
         UserAlias = String.Empty
         UserIdentity = String.Concat(Environment.UserDomainName, StringResources.StringAt186Len2(), Environment.UserName)
         SecondaryIdentity = String.Concat(Environment.UserDomainName, StringResources.StringAt186Len2(), Environment.UserName)
-        OptionalValue = String.Empty
+        AliasPassword = String.Empty
         Password = String.Empty
         SecondaryPassword = String.Empty
         ServiceKey = String.Empty
         ProxyKey = String.Empty
 
         Dim bGotTaskName As Boolean = False
-        Dim bValid As Boolean
+        Dim bIsFirstArgument As Boolean
 
         If Environment.GetCommandLineArgs.Length >= 2 AndAlso Environment.GetCommandLineArgs.Length <= 9 Then
-            ' bValid only marks the first argument for skipping here: it starts True, the
+            ' bIsFirstArgument only marks the first argument for skipping here: it starts True, the
             ' first pass through the loop clears it, and it is not read after the loop.
-            bValid = True
+            bIsFirstArgument = True
             ' Holds the mode set by the two mode switches. Until either is seen, value
-            ' switches fill the shared fields (alias, optional value, credential key). After
+            ' switches fill the shared fields (alias, alias password, credential key). After
             ' that they fill the primary or the secondary fields. A mode switch therefore has
             ' to come before the values it applies to, and it stays in force until the other
             ' one appears.
@@ -371,9 +367,9 @@ Module ExportRunner
             Dim sArg As String
             For Each sArg In Environment.GetCommandLineArgs
                 sArg = sArg.Trim
-                If bValid Then
+                If bIsFirstArgument Then
                     ' Skip the first argument, which is always the name of the application.
-                    bValid = False
+                    bIsFirstArgument = False
                 ElseIf String.Compare(sArg, StringResources.StringAt964Len18(), True, Globalization.CultureInfo.InvariantCulture) = 0 Then
                     Interactive = False
                 ElseIf String.Compare(sArg, StringResources.StringAt1032Len14(), True, Globalization.CultureInfo.InvariantCulture) = 0 Then
@@ -384,7 +380,7 @@ Module ExportRunner
                     ' sArg is already trimmed. The value is everything after the first three
                     ' characters, and a switch of three characters or fewer gives an empty
                     ' value rather than an error.
-                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Trim.Substring(3), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Substring(3), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
                             UserAlias = sValue
@@ -396,10 +392,10 @@ Module ExportRunner
                             ExplicitSecondaryMode = True
                     End Select
                 ElseIf sArg.StartsWith(StringResources.StringAt272Len6(), True, Globalization.CultureInfo.InvariantCulture) = True Then
-                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Trim.Substring(3), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 3, sArg.Substring(3), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
-                            OptionalValue = sValue
+                            AliasPassword = sValue
                         Case TriState.True
                             Password = sValue
                         Case TriState.False
@@ -408,7 +404,7 @@ Module ExportRunner
                 ElseIf sArg.StartsWith(StringResources.StringAt224Len18(), True, Globalization.CultureInfo.InvariantCulture) = True Then
                     ' Same rule as the shorter switches, but the value starts after nine
                     ' characters.
-                    Dim sValue As String = CStr(IIf(sArg.Length > 9, sArg.Trim.Substring(9), ""))
+                    Dim sValue As String = CStr(IIf(sArg.Length > 9, sArg.Substring(9), ""))
                     Select Case enumArgType
                         Case TriState.UseDefault
                             CredentialKey = sValue
@@ -430,8 +426,8 @@ Module ExportRunner
                 End If
             Next
             ' TaskId stays empty when the task name is empty or the task does not exist. This
-            ' function returns True only when TaskId is non-empty, which Main relies on at
-            ' TaskId.ToString().
+            ' function returns True only when TaskId is non-empty, which ExecuteTask relies on
+            ' for the run id header.
             If bGotTaskName = True AndAlso TaskName <> String.Empty Then
                 TaskId = String.Empty
                 Call LoadTaskSettings()
@@ -495,20 +491,20 @@ Module ExportRunner
 
     Public Sub SyncTaskData()
         Dim objTaskHx As Support.AppSettings = Nothing
-        Dim oUserInteractionCancelTime As DataTable = Nothing
+        Dim oHistoryTable As DataTable = Nothing
         Try
             objTaskHx = New Support.AppSettings
-            oUserInteractionCancelTime = objTaskHx.GetHistory()
+            oHistoryTable = objTaskHx.GetHistory()
             ' The history entry is removed only when the run folder was cleared successfully.
-            If Not oUserInteractionCancelTime Is Nothing AndAlso Support.AppSettings.ClearFolder(OutputFolder, True) = True Then
-                Support.AppSettings.RemoveTaskRun(TaskName, CStr(StartTime), oUserInteractionCancelTime)
+            If Not oHistoryTable Is Nothing AndAlso Support.AppSettings.ClearFolder(OutputFolder, True) = True Then
+                Support.AppSettings.RemoveTaskRun(TaskName, CStr(StartTime), oHistoryTable)
             End If
         Catch ex As Exception
             m_objLogger.WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt2488Len38(), ex.Message)
         Finally
-            If Not oUserInteractionCancelTime Is Nothing Then
-                oUserInteractionCancelTime.Dispose()
-                oUserInteractionCancelTime = Nothing
+            If Not oHistoryTable Is Nothing Then
+                oHistoryTable.Dispose()
+                oHistoryTable = Nothing
             End If
             If Not objTaskHx Is Nothing Then
                 objTaskHx.Connection().Dispose()
@@ -518,7 +514,6 @@ Module ExportRunner
     End Sub
 
     Public Sub LoadTaskSettings()
-        Dim objRecord As New Support.AppSettings ' get the information of the task
         ' If the task is missing, TaskId is left as the caller set it (empty), which the
         ' caller treats as not found.
         If TaskName IsNot Nothing AndAlso Not String.IsNullOrEmpty(TaskName) AndAlso Support.AppSettings.TaskExists(TaskName) = True Then
@@ -535,9 +530,8 @@ Module ExportRunner
     ''' </summary>
     Private Sub XPlicaRunner_UIThreadException(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
         Try
-            Dim exc As Exception = e.Exception
             If (Logging.LoggerFactory.Current() IsNot Nothing) Then
-                Logging.LoggerFactory.Current().WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt1822Len34(), exc)
+                Logging.LoggerFactory.Current().WriteToLog(StringResources.StringAt1856Len14(), StringResources.StringAt1822Len34(), e.Exception)
             End If
         Catch ex As Exception
 
