@@ -487,11 +487,11 @@ Namespace Proxy
         End Sub
 
         Private Sub AddRecordToCache(ByVal record As RecordRow)
-            historyGrid.GetRows().Add(record)
+            RecordsGrid.GetRows().Add(record)
         End Sub
 
         Private Sub AddRecordInvoked(ByVal record As RecordRow)
-            historyGrid.GetSelectedRecord().GetRows().Add(record)
+            RecordsGrid.GetSelectedRecord().GetRows().Add(record)
         End Sub
 
         ''' <summary>
@@ -521,8 +521,8 @@ Namespace Proxy
                 isLoading = True
                 ' The child rows of the selected record are cleared first, so selecting the same
                 ' record again does not duplicate its history.
-                If historyGrid.GetSelectedRecord().GetRows().Count > 0 Then
-                    historyGrid.GetSelectedRecord().GetRows().Clear()
+                If RecordsGrid.GetSelectedRecord().GetRows().Count > 0 Then
+                    RecordsGrid.GetSelectedRecord().GetRows().Clear()
                 End If
                 Runner.ReportProgress(StringTable.LoadingStatus())
                 database = New TaskDatabase()
@@ -530,11 +530,11 @@ Namespace Proxy
                 ' Records link to a parent by the parent's start time as text. Cell 0 of the
                 ' selected record holds the start time, and DeleteRecordsFor uses
                 ' startTime.ToString(), so both filters depend on the same date format.
-                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(historyGrid.GetSelectedRecord().GetCells()(0).Value.ToString()), StringTable.HistorySortOrder())
+                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(RecordsGrid.GetSelectedRecord().GetCells()(0).Value.ToString()), StringTable.HistorySortOrder())
                 ' After a reload, the selection index is reset and recordCount holds the number of
                 ' top-level rows.
                 selectedRowIndex = 0
-                recordCount = historyGrid.GetRows().Count
+                recordCount = RecordsGrid.GetRows().Count
                 processedCount = 0
                 totalCount = rows.Length
                 If rows.Length > 0 Then
@@ -553,7 +553,7 @@ Namespace Proxy
                         details = CStr(IIf(row(StringTable.DetailsColumn()) IsNot DBNull.Value, row(StringTable.DetailsColumn()), ""))
                         comments = CStr(IIf(row(StringTable.CommentsColumn()) IsNot DBNull.Value, row(StringTable.CommentsColumn()), ""))
                         recordId = row(StringTable.IdColumn()).ToString()
-                        record.CreateCells(historyGrid, startTime, endTime, TaskDatabase.FormatDuration(duration), resultText, row(StringTable.SucceededColumn()), details, comments)
+                        record.CreateCells(RecordsGrid, startTime, endTime, TaskDatabase.FormatDuration(duration), resultText, row(StringTable.SucceededColumn()), details, comments)
                         ' The full record file path is kept in Tag and read back as
                         ' selectedFilePath.
                         record.Tag = Path.Combine(TaskDatabase.GetRecordsDirectory(), row(StringTable.FileColumn()).ToString())
@@ -565,9 +565,9 @@ Namespace Proxy
                         ' On a worker thread the row is added through Invoke. On the UI thread it
                         ' goes to the same row collection directly.
                         If Me.InvokeRequired Then
-                            historyGrid.Invoke(New AddRecordDelegate(AddressOf AddRecordInvoked), record)
+                            RecordsGrid.Invoke(New AddRecordDelegate(AddressOf AddRecordInvoked), record)
                         Else
-                            historyGrid.GetSelectedRecord().GetRows().Add(record)
+                            RecordsGrid.GetSelectedRecord().GetRows().Add(record)
                         End If
                     Next row
                 End If
@@ -584,15 +584,15 @@ Namespace Proxy
                     historyTable.Dispose()
                     historyTable = Nothing
                 End If
-                historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                RecordsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+                GridNativeMethods.EndUpdate(RecordsGrid.Handle)
                 isLoading = False
             End Try
         End Sub
 
         Private Sub ClearGrid()
-            GridNativeMethods.BeginUpdate(historyGrid)
-            historyGrid.GetRows().Clear()
+            GridNativeMethods.BeginUpdate(RecordsGrid)
+            RecordsGrid.GetRows().Clear()
             selectedRowIndex = 0
             recordCount = 0
         End Sub
@@ -626,7 +626,7 @@ Namespace Proxy
             ' The cell indexes must match the argument order of CreateCells: 0 start, 1 end, 2
             ' duration, 3 result, 4 succeeded flag, 5 details, 6 comments. The file path comes
             ' from Tag, not from a cell.
-            If historyGrid.GetRows().Count >= 1 Then
+            If RecordsGrid.GetRows().Count >= 1 Then
                 selectedStartTime = record.GetCells()(0).Value.ToString()
                 selectedEndTime = record.GetCells()(1).Value.ToString()
                 selectedDuration = record.GetCells()(2).Value.ToString()
@@ -683,8 +683,8 @@ Namespace Proxy
                     historyTable.Dispose()
                     historyTable = Nothing
                 End If
-                historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                RecordsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+                GridNativeMethods.EndUpdate(RecordsGrid.Handle)
             End Try
             Return result
         End Function
@@ -693,7 +693,7 @@ Namespace Proxy
             Dim record As RecordRow = Nothing
             Try
                 If Not isLoading Then
-                    record = historyGrid.GetSelectedRecord()
+                    record = RecordsGrid.GetSelectedRecord()
                     If record IsNot Nothing Then
                         LoadSelectedRecord(record)
                         ' Every selection reloads the history records of the selected task.
@@ -714,14 +714,14 @@ Namespace Proxy
         End Sub
 
         Private Sub OnGridResize(ByVal sender As Object, ByVal e As GridResizedEventArgs)
-            historyGrid.AutoResizeColumns()
+            RecordsGrid.AutoResizeColumns()
         End Sub
 
         Private Sub OnRowSelected(ByVal sender As Object, ByVal e As RowSelectedEventArgs)
             Dim record As RecordRow = Nothing
             Try
                 If Not isLoading Then
-                    record = historyGrid.GetSelectedRecord()
+                    record = RecordsGrid.GetSelectedRecord()
                     If record IsNot Nothing Then
                         LoadSelectedRecord(record)
                         LoadRecords(selectedTaskName)

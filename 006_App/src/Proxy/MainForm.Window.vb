@@ -32,13 +32,6 @@ Partial Public Class MainForm
         AddHandler Application.ThreadException, AddressOf OnThreadException
     End Sub
 
-    ''' <summary>The run-history tree grid; the designer names it RecordsGrid.</summary>
-    Private ReadOnly Property historyGrid As HistoryGrid
-        Get
-            Return RecordsGrid
-        End Get
-    End Property
-
     Partial Private Structure ListItemTag
         Public itemName As String
         Public itemValue As String
@@ -74,14 +67,14 @@ Partial Public Class MainForm
         Try
             ClearGrid()
             Dim root As New RecordRow()
-            root.CreateCells(historyGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
+            root.CreateCells(RecordsGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
             root.Tag = Pelvera.XPlica.TaskBase.GetTaskDirectory(selectedTaskName)
             AddRecordToCache(root)
-            historyGrid.CurrentCell = root.Cells(0)
+            RecordsGrid.CurrentCell = root.Cells(0)
         Finally
             isLoading = False
         End Try
-        OnSelectionChanged(historyGrid, EventArgs.Empty)
+        OnSelectionChanged(RecordsGrid, EventArgs.Empty)
         RefreshCommandState()
     End Sub
 #End Region
@@ -97,7 +90,7 @@ Partial Public Class MainForm
             Case StringTable.ConfirmCommand()
                 StartTask(selectedTaskName)
             Case StringTable.LoadString026()
-                If historyGrid.ContainsFocus Then
+                If RecordsGrid.ContainsFocus Then
                     ShowSelectedRecord()
                 Else
                     OpenSelectedTask()
@@ -113,7 +106,7 @@ Partial Public Class MainForm
     ''' <summary>Shows the record file of the selected run in the notes box.</summary>
     Private Sub ShowSelectedRecord()
         NotesTextBox.Clear()
-        If historyGrid.GetSelectedRecord() IsNot Nothing Then LoadSelectedRecord(historyGrid.GetSelectedRecord())
+        If RecordsGrid.GetSelectedRecord() IsNot Nothing Then LoadSelectedRecord(RecordsGrid.GetSelectedRecord())
         If hasSelectedRecord AndAlso File.Exists(selectedFilePath) Then NotesTextBox.Text = File.ReadAllText(selectedFilePath)
     End Sub
 
