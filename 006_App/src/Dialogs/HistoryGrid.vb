@@ -58,10 +58,6 @@ Namespace Global.Dialogs
         Private _children As RecordRows
         Friend Property Level As Integer
 
-        Public Function GetCells() As DataGridViewCellCollection
-            Return Cells
-        End Function
-
         ''' <summary>The child records; adding one shows it below this record.</summary>
         Public Function GetRows() As RecordRows
             If _children Is Nothing Then _children = New RecordRows(TryCast(DataGridView, HistoryGrid), Me)

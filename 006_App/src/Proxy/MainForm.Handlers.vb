@@ -530,7 +530,7 @@ Namespace Proxy
                 ' Records link to a parent by the parent's start time as text. Cell 0 of the
                 ' selected record holds the start time, and DeleteRecordsFor uses
                 ' startTime.ToString(), so both filters depend on the same date format.
-                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(RecordsGrid.GetSelectedRecord().GetCells()(0).Value.ToString()), StringTable.HistorySortOrder())
+                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(RecordsGrid.GetSelectedRecord().Cells(0).Value.ToString()), StringTable.HistorySortOrder())
                 ' After a reload, the selection index is reset and recordCount holds the number of
                 ' top-level rows.
                 selectedRowIndex = 0
@@ -627,14 +627,14 @@ Namespace Proxy
             ' duration, 3 result, 4 succeeded flag, 5 details, 6 comments. The file path comes
             ' from Tag, not from a cell.
             If RecordsGrid.GetRows().Count >= 1 Then
-                selectedStartTime = record.GetCells()(0).Value.ToString()
-                selectedEndTime = record.GetCells()(1).Value.ToString()
-                selectedDuration = record.GetCells()(2).Value.ToString()
-                selectedResult = record.GetCells()(3).Value.ToString()
+                selectedStartTime = record.Cells(0).Value.ToString()
+                selectedEndTime = record.Cells(1).Value.ToString()
+                selectedDuration = record.Cells(2).Value.ToString()
+                selectedResult = record.Cells(3).Value.ToString()
                 selectedFilePath = record.Tag.ToString()
-                selectedDetails = record.GetCells()(5).Value.ToString()
-                selectedComments = record.GetCells()(6).Value.ToString()
-                selectedSucceeded = CBool(record.GetCells()(4).Value)
+                selectedDetails = record.Cells(5).Value.ToString()
+                selectedComments = record.Cells(6).Value.ToString()
+                selectedSucceeded = CBool(record.Cells(4).Value)
             End If
         End Sub
 
