@@ -255,17 +255,17 @@ Namespace Proxy
         ''' <param name="process"></param>
         ''' <remarks></remarks>
         Private Sub TrackProcess(ByVal taskFile As String, ByVal process As Process)
-            If (proecessList.Contains(taskFile) = False) Then
-                proecessList.Add(taskFile)
+            If (processList.Contains(taskFile) = False) Then
+                processList.Add(taskFile)
                 ' A process is mapped only when its taskFile is new. A second process for a task
                 ' file that is already tracked is not added, and its exit later reports an empty
                 ' taskFile.
-                If (proecessDictionary.ContainsKey(process) = False) Then
-                    proecessDictionary.Add(process, taskFile)
+                If (processDictionary.ContainsKey(process) = False) Then
+                    processDictionary.Add(process, taskFile)
                 End If
             End If
             ' TrimToSize shrinks the capacity to the count after each change.
-            proecessList.TrimToSize()
+            processList.TrimToSize()
         End Sub
 
         ''' <summary>
@@ -277,13 +277,13 @@ Namespace Proxy
         Private Sub UntrackProcess(ByVal taskFile As String, ByVal process As Process)
             ' Removal is keyed on taskFile. The process entry is removed only if its task file was
             ' tracked.
-            If (proecessList.Contains(taskFile) = True) Then
-                proecessList.Remove(taskFile)
-                If (proecessDictionary.ContainsKey(process) = True) Then
-                    proecessDictionary.Remove(process)
+            If (processList.Contains(taskFile) = True) Then
+                processList.Remove(taskFile)
+                If (processDictionary.ContainsKey(process) = True) Then
+                    processDictionary.Remove(process)
                 End If
             End If
-            proecessList.TrimToSize()
+            processList.TrimToSize()
         End Sub
 
         ''' <summary>
@@ -296,13 +296,13 @@ Namespace Proxy
             ' An empty task file name always reports not running.
             If (taskFile <> String.Empty) Then
                 ' Once the schedule settings report the task in progress, the answer comes only
-                ' from IsTaskRunning, and proecessList is not consulted. The logged value comes
+                ' from IsTaskRunning, and processList is not consulted. The logged value comes
                 ' from a separate call.
                 If ScheduleTaskSettings.IsTaskInProgress(taskFile, True) = True Then
                     Logging.LogManager.GetInstance().WriteToLog(StringTable.ScheduleLogSource(), StringTable.ScheduleLogMethod(), StringTable.ScheduleLogPrefix() & ScheduleTaskSettings.IsTaskRunning(taskFile))
                     Return ScheduleTaskSettings.IsTaskRunning(taskFile)
                 End If
-                Return proecessList.Contains(taskFile)
+                Return processList.Contains(taskFile)
             Else
                 Return False
             End If
@@ -313,7 +313,7 @@ Namespace Proxy
         ''' </summary>
         Private ReadOnly Property IsEmpty() As Object
             Get
-                Return (proecessList.Count = 0)
+                Return (processList.Count = 0)
             End Get
         End Property
 
@@ -322,9 +322,9 @@ Namespace Proxy
         ''' </summary>
         Private ReadOnly Property ProcessNamesText() As String
             Get
-                If proecessList.Count > 0 Then
+                If processList.Count > 0 Then
                     ' An empty list gives an empty string rather than a joined result.
-                    Return String.Join(StringTable.ListSeparator(), proecessList.ToArray())
+                    Return String.Join(StringTable.ListSeparator(), processList.ToArray())
                 Else
                     Return String.Empty
                 End If
@@ -372,10 +372,10 @@ Namespace Proxy
             Try
                 If TypeOf (sender) Is Process Then
                     timertaskProcess = CType(sender, Process)
-                    ' An exited process that is not in proecessDictionary still reaches
+                    ' An exited process that is not in processDictionary still reaches
                     ' OnReportFinished, with an empty taskFile.
-                    If proecessDictionary.ContainsKey(timertaskProcess) Then
-                        taskFile = proecessDictionary(timertaskProcess)
+                    If processDictionary.ContainsKey(timertaskProcess) Then
+                        taskFile = processDictionary(timertaskProcess)
                     End If
                 End If
                 If Me.InvokeRequired Then

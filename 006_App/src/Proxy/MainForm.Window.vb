@@ -12,8 +12,8 @@ Partial Public Class MainForm
     Private isStopped As Boolean
     Private selectedRowIndex As Integer
     Private recordCount As Integer
-    Private proecessList As New ArrayList()
-    Private proecessDictionary As New Dictionary(Of Process, String)()
+    Private processList As New ArrayList()
+    Private processDictionary As New Dictionary(Of Process, String)()
     Private selectedTaskName As String = String.Empty
     Private selectedStartTime, selectedEndTime, selectedDuration, selectedResult, selectedFilePath, selectedDetails, selectedComments As String
     Private hasSelectedRecord, selectedSucceeded As Boolean
