@@ -292,7 +292,7 @@ Namespace Proxy
         ''' <param name="taskFile"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Function IsScheduledTask(ByVal taskFile As String) As Boolean
+        Private Function IsTaskProcessing(ByVal taskFile As String) As Boolean
             ' An empty task file name always reports not running.
             If (taskFile <> String.Empty) Then
                 ' Once the schedule settings report the task in progress, the answer comes only
@@ -311,7 +311,7 @@ Namespace Proxy
         ''' <summary>
         ''' Gets a value indicating whether no task is tracked.
         ''' </summary>
-        Private ReadOnly Property IsEmpty() As Object
+        Private ReadOnly Property IsProcessListEmpty() As Boolean
             Get
                 Return (processList.Count = 0)
             End Get

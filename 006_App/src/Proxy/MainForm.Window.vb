@@ -115,7 +115,7 @@ Partial Public Class MainForm
     ''' started again.
     ''' </summary>
     Private Sub StartTask(ByVal taskName As String)
-        If String.IsNullOrEmpty(taskName) OrElse IsScheduledTask(taskName) Then Return
+        If String.IsNullOrEmpty(taskName) OrElse IsTaskProcessing(taskName) Then Return
         Try
             Dim runnerPath As String = TaskDatabase.GetRunnerPath()
             If Not File.Exists(runnerPath) Then Throw New FileNotFoundException(runnerPath, runnerPath)
@@ -140,7 +140,7 @@ Partial Public Class MainForm
     ''' Deletes the record files of the task's runs and the task folder, then drops it from the list.
     ''' </summary>
     Private Sub DeleteTask(ByVal taskName As String)
-        If String.IsNullOrEmpty(taskName) OrElse IsScheduledTask(taskName) Then Return
+        If String.IsNullOrEmpty(taskName) OrElse IsTaskProcessing(taskName) Then Return
         DeleteRecordsFor(taskName, String.Empty)
         If DeleteDirectoryRecursive(Pelvera.XPlica.TaskBase.GetTaskDirectory(taskName)) Then
             For Each item As ListViewItem In FileListView.Items
@@ -157,7 +157,7 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub OnReportFinished(ByVal taskFile As String, ByVal process As Process)
         UntrackProcess(taskFile, process)
-        If CBool(IsEmpty) Then ClearWorkDirectory()
+        If IsProcessListEmpty Then ClearWorkDirectory()
         If taskFile = selectedTaskName Then OpenTask(taskFile)
         RefreshCommandState()
         UpdateToolbar()
@@ -166,7 +166,7 @@ Partial Public Class MainForm
     ''' <summary>Works out which commands the selected task allows.</summary>
     Private Sub RefreshCommandState()
         Dim hasTask As Boolean = Not String.IsNullOrEmpty(selectedTaskName)
-        canRunTask = hasTask AndAlso Not IsScheduledTask(selectedTaskName)
+        canRunTask = hasTask AndAlso Not IsTaskProcessing(selectedTaskName)
         canDeleteTask = canRunTask AndAlso Not IsProcessRunning()
     End Sub
 
