@@ -103,21 +103,20 @@ Namespace Proxy
         ''' Loads the task directories that contain a task file.
         ''' </summary>
         Private Sub LoadTaskDirectories()
-            Dim taskDirectoryName, hasServerJob As String
-            Dim tagFiles As String()
+            Dim taskDirectoryName As String
+            Dim taskDirectories As String()
             Dim taskDirectory As String
             Try
                 ' If the tasks directory is missing, nothing is loaded and no error is logged.
                 If (Directory.Exists(TaskDatabase.GetTasksDirectory())) Then
-                    tagFiles = Directory.GetDirectories(TaskDatabase.GetTasksDirectory())
-                    For Each taskDirectory In tagFiles
+                    taskDirectories = Directory.GetDirectories(TaskDatabase.GetTasksDirectory())
+                    For Each taskDirectory In taskDirectories
                         ' If no separator is found, LastIndexOf returns -1, the start index
                         ' becomes 0, and the whole path is kept.
                         taskDirectoryName = taskDirectory.Substring(taskDirectory.LastIndexOf(StringTable.PathSeparator()) + 1)
                         ' Only directories that hold a task file are passed on. Other directories
                         ' are skipped silently.
                         If (File.Exists(Pelvera.XPlica.TaskBase.GetTaskFilePath(taskDirectoryName))) Then
-                            hasServerJob = StringTable.EmptyJobName()
                             UpdateWinServerFiles(taskDirectoryName)
                         End If
                     Next taskDirectory
@@ -131,9 +130,7 @@ Namespace Proxy
             Try
                 ' An exception while showing the message is swallowed, so this handler never
                 ' throws.
-                Dim threadExp As Exception = e.Exception
-
-                MessageBox.Show(threadExp.Message, StringTable.ErrorTitle())
+                MessageBox.Show(e.Exception.Message, StringTable.ErrorTitle())
             Catch ex As Exception
             End Try
         End Sub
@@ -337,11 +334,11 @@ Namespace Proxy
         ''' <returns>Returns True if task is in running, otherwise returns False.</returns>
         Private Function IsProcessRunning() As Boolean
             Dim anyTaskProcessing As Boolean = False
-            Dim DudeProcess As Process() = Nothing
+            Dim runnerProcesses As Process() = Nothing
             Try
-                DudeProcess = Process.GetProcessesByName(StringTable.RunnerProcessName())
+                runnerProcesses = Process.GetProcessesByName(StringTable.RunnerProcessName())
                 ' Any process with this name counts, including ones not started from this form.
-                If DudeProcess IsNot Nothing AndAlso DudeProcess.Length >= 1 Then
+                If runnerProcesses IsNot Nothing AndAlso runnerProcesses.Length >= 1 Then
                     ' This process is existing.
                     anyTaskProcessing = True
                 End If
@@ -354,7 +351,7 @@ Namespace Proxy
             Catch ex As Exception
                 Logging.LogManager.GetInstance().WriteToLog(StringTable.LoadString024(), StringTable.ProcessLogMethod(), ex.Message)
             Finally
-                DudeProcess = Nothing
+                runnerProcesses = Nothing
             End Try
             Return anyTaskProcessing
         End Function
@@ -366,16 +363,16 @@ Namespace Proxy
         ''' <param name="e"></param>
         ''' <remarks></remarks>
         Private Sub OnProcessExited(ByVal sender As Object, ByVal e As System.EventArgs)
-            Dim timertaskProcess As Process
+            Dim exitedProcess As Process
             Dim taskFile As String = String.Empty
-            timertaskProcess = Nothing
+            exitedProcess = Nothing
             Try
                 If TypeOf (sender) Is Process Then
-                    timertaskProcess = CType(sender, Process)
+                    exitedProcess = CType(sender, Process)
                     ' An exited process that is not in processDictionary still reaches
                     ' OnReportFinished, with an empty taskFile.
-                    If processDictionary.ContainsKey(timertaskProcess) Then
-                        taskFile = processDictionary(timertaskProcess)
+                    If processDictionary.ContainsKey(exitedProcess) Then
+                        taskFile = processDictionary(exitedProcess)
                     End If
                 End If
                 If Me.InvokeRequired Then
@@ -383,16 +380,16 @@ Namespace Proxy
                     ' is set. Invoke moves the work to the UI thread and blocks until
                     ' OnReportFinished returns, so the Finally below disposes the process only
                     ' after the handler is done with it.
-                    Me.Invoke(New ProcessExitedHandler(AddressOf OnReportFinished), taskFile, timertaskProcess)
+                    Me.Invoke(New ProcessExitedHandler(AddressOf OnReportFinished), taskFile, exitedProcess)
                 Else
-                    OnReportFinished(taskFile, timertaskProcess)
+                    OnReportFinished(taskFile, exitedProcess)
                 End If
             Catch ex As Exception
                 Logging.LogManager.GetInstance().WriteToLog(StringTable.LoadString024(), StringTable.ProcessExitLogMethod(), ex.Message)
             Finally
-                If (timertaskProcess IsNot Nothing) Then
-                    timertaskProcess.Dispose()
-                    timertaskProcess = Nothing
+                If (exitedProcess IsNot Nothing) Then
+                    exitedProcess.Dispose()
+                    exitedProcess = Nothing
                 End If
             End Try
         End Sub
