@@ -375,8 +375,8 @@ Partial Class MainForm
         AddHandler Me.RecordsGrid.SelectionChanged, AddressOf Me.OnSelectionChanged
         AddHandler Me.RecordsGrid.RowSelected, AddressOf Me.OnRowSelected
         AddHandler Me.RecordsGrid.GridResized, AddressOf Me.OnGridResize
-        AddHandler Me.LeftPanel.Paint, AddressOf Me.PaintPanelBorder
-        AddHandler Me.RightPanel.Paint, AddressOf Me.PaintFooterBorder
+        AddHandler Me.LeftPanel.Paint, AddressOf Me.PaintLeftPanelBorder
+        AddHandler Me.RightPanel.Paint, AddressOf Me.PaintRightPanelBorder
         Me.ResumeLayout(False)
         Me.PerformLayout()
     End Sub

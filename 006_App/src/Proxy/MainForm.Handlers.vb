@@ -400,20 +400,16 @@ Namespace Proxy
         ''' <param name="sender"></param>
         ''' <param name="e"></param>
         ''' <remarks></remarks>
-        Private Sub PaintPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
-            Dim border As Border3DStyle
-            Dim graph As System.Drawing.Graphics = e.Graphics
-            border = Border3DStyle.Flat
-
+        Private Sub PaintLeftPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
             ' The offset of 5 and the shrink by 10 are undone by Inflate(5, 5), so the border
             ' covers the whole panel. For example, a 200x100 panel gives (5,5,190,90), then
             ' (0,0,200,100).
-            Dim rect1 As New Rectangle(New Point(5, 5), LeftPanel.Size)
-            rect1.Width -= 10
-            rect1.Height -= 10
-            rect1.Inflate(5, 5)
+            Dim borderBounds As New Rectangle(New Point(5, 5), LeftPanel.Size)
+            borderBounds.Width -= 10
+            borderBounds.Height -= 10
+            borderBounds.Inflate(5, 5)
 
-            System.Windows.Forms.ControlPaint.DrawBorder3D(graph, rect1, border)
+            System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, borderBounds, Border3DStyle.Flat)
         End Sub
 
         ''' <summary>
@@ -422,19 +418,15 @@ Namespace Proxy
         ''' <param name="sender"></param>
         ''' <param name="e"></param>
         ''' <remarks></remarks>
-        Private Sub PaintFooterBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
-            Dim border As Border3DStyle
-            Dim graph As System.Drawing.Graphics = e.Graphics
-            border = Border3DStyle.Flat
-
-            ' This uses the same arithmetic as PaintPanelBorder: the border ends up at (0,0) with
+        Private Sub PaintRightPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+            ' This uses the same arithmetic as PaintLeftPanelBorder: the border ends up at (0,0) with
             ' the full RightPanel size.
-            Dim rect1 As New Rectangle(New Point(5, 5), RightPanel.Size)
-            rect1.Width -= 10
-            rect1.Height -= 10
-            rect1.Inflate(5, 5)
+            Dim borderBounds As New Rectangle(New Point(5, 5), RightPanel.Size)
+            borderBounds.Width -= 10
+            borderBounds.Height -= 10
+            borderBounds.Inflate(5, 5)
 
-            System.Windows.Forms.ControlPaint.DrawBorder3D(graph, rect1, border)
+            System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, borderBounds, Border3DStyle.Flat)
         End Sub
 
         Private Sub OnStatusChanged(ByVal sender As Object, ByVal e As StatusChangedEventArgs) Handles Runner.StatusChanged
