@@ -349,8 +349,8 @@ Partial Class MainForm
         'Handlers
         '
         AddHandler Me.Load, AddressOf Me.OnRefreshTick
-        AddHandler Me.FileOpenMenuItem.Click, AddressOf Me.OnPrimaryItemClick
-        AddHandler Me.PreviewRefreshButton.Click, AddressOf Me.OnSecondaryItemClick
+        AddHandler Me.FileOpenMenuItem.Click, AddressOf Me.OnFileOpenClick
+        AddHandler Me.PreviewRefreshButton.Click, AddressOf Me.OnPreviewRefreshClick
         AddHandler Me.FileExitMenuItem.Click, Sub() Me.Close()
         AddHandler Me.FileListView.MouseDown, AddressOf Me.OnListMouseDown
         AddHandler Me.FileListView.Click, AddressOf Me.OnOpenItemClick
@@ -361,8 +361,8 @@ Partial Class MainForm
         AddHandler Me.ToolbarSaveButton.MouseDown, AddressOf Me.TrackLeftButtonDown
         AddHandler Me.ToolbarSaveButton.Click, AddressOf Me.OnConfirmClick
         AddHandler Me.MainToolbar.KeyDown, AddressOf Me.OnEnterKeyDown
-        AddHandler Me.ToolbarDeleteButton.Click, AddressOf Me.OnDefaultClick
-        AddHandler Me.ContextDeleteMenuItem.Click, AddressOf Me.OnDefaultClick
+        AddHandler Me.ToolbarDeleteButton.Click, AddressOf Me.OnDeleteClick
+        AddHandler Me.ContextDeleteMenuItem.Click, AddressOf Me.OnDeleteClick
         AddHandler Me.ToolbarExportButton.Click, AddressOf Me.OnExportClick
         AddHandler Me.ToolbarRefreshButton.Click, AddressOf Me.OnRefreshTick
         AddHandler Me.ViewRefreshMenuItem.Click, AddressOf Me.OnRefreshTick

@@ -475,7 +475,7 @@ Namespace Proxy
             End If
         End Sub
 
-        Private Sub AddRecordToCache(ByVal record As RecordRow)
+        Private Sub AddTopLevelRecord(ByVal record As RecordRow)
             RecordsGrid.GetRows().Add(record)
         End Sub
 
@@ -723,7 +723,7 @@ Namespace Proxy
             End Try
         End Sub
 
-        Private Sub OnDefaultClick(ByVal sender As Object, ByVal e As EventArgs)
+        Private Sub OnDeleteClick(ByVal sender As Object, ByVal e As EventArgs)
             ExecuteCommand(StringTable.LoadString023(), "")
         End Sub
 

@@ -50,19 +50,19 @@ Namespace Proxy
         End Sub
 #End Region
 
-        Private Sub OnPrimaryItemClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub OnFileOpenClick(ByVal sender As Object, ByVal e As System.EventArgs)
             Me.BrowseListItems(StringTable.LoadString019(), StringTable.LoadString021())
         End Sub
 
-        Private Sub OnSecondaryItemClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub OnPreviewRefreshClick(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Both handlers browse the same first value and differ only in the second.
             Me.BrowseListItems(StringTable.LoadString019(), StringTable.LoadString020())
         End Sub
 
         Partial Private Structure ListItemTag
-            Public Sub New(ByVal firstValue As String, ByVal secondValue As String)
-                itemName = firstValue
-                itemValue = secondValue
+            Public Sub New(ByVal name As String, ByVal path As String)
+                itemName = name
+                itemValue = path
                 ' The status starts as an empty string rather than Nothing, so readers of the tag
                 ' can use it without a null check.
                 statusText = String.Empty

@@ -69,7 +69,7 @@ Partial Public Class MainForm
             Dim root As New RecordRow()
             root.CreateCells(RecordsGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
             root.Tag = Pelvera.XPlica.TaskBase.GetTaskDirectory(selectedTaskName)
-            AddRecordToCache(root)
+            AddTopLevelRecord(root)
             RecordsGrid.CurrentCell = root.Cells(0)
         Finally
             isLoading = False
