@@ -1,7 +1,6 @@
 Imports System.IO
 Imports Pelvera.XPlica
 Imports Pelvera.XPlica.UIManagement
-Imports Pelvera.SharePoint.Remoting
 Imports Pelvera.Windows.Application
 Imports FormHostContracts
 Imports Gauges
@@ -21,8 +20,7 @@ Namespace Proxy
             ' exists.
             Dim frmHttpProxySettings As New ProxySettingsForm()
             If File.Exists(TaskDatabase.GetSettingsFolder() & StringTable.LoadString022()) Then
-                Dim httpproxy As New HttpProxySettings()
-                httpproxy = SettingsSerializer(Of HttpProxySettings).ReadFromBinary(TaskDatabase.GetSettingsFolder() & StringTable.LoadString022())
+                Dim httpproxy As HttpProxySettings = SettingsSerializer(Of HttpProxySettings).ReadFromBinary(TaskDatabase.GetSettingsFolder() & StringTable.LoadString022())
 
                 ' A Nothing result from the read keeps the default form, so the dialog still opens
                 ' with empty settings.
