@@ -23,7 +23,7 @@ Partial Class TaskTypeDialog
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(TaskTypeDialog))
         Me.BannerLabel = New System.Windows.Forms.Label()
-        Me.CancelButton = New System.Windows.Forms.Button()
+        Me.CancelDialogButton = New System.Windows.Forms.Button()
         Me.BannerPanel = New System.Windows.Forms.Panel()
         Me.OKButton = New System.Windows.Forms.Button()
         Me.ActionPanel = New System.Windows.Forms.Panel()
@@ -64,16 +64,16 @@ Partial Class TaskTypeDialog
         Me.BannerLabel.TabIndex = 0
         Me.BannerLabel.Text = "Choose what you want to do."
         '
-        'CancelButton
+        'CancelDialogButton
         '
-        Me.CancelButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CancelButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.CancelButton.FlatStyle = System.Windows.Forms.FlatStyle.System
-        Me.CancelButton.Location = New System.Drawing.Point(384, 5)
-        Me.CancelButton.Name = "cmdCancel"
-        Me.CancelButton.Size = New System.Drawing.Size(75, 23)
-        Me.CancelButton.TabIndex = 3
-        Me.CancelButton.Text = "Cancel"
+        Me.CancelDialogButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.CancelDialogButton.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.CancelDialogButton.Location = New System.Drawing.Point(384, 5)
+        Me.CancelDialogButton.Name = "cmdCancel"
+        Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
+        Me.CancelDialogButton.TabIndex = 3
+        Me.CancelDialogButton.Text = "Cancel"
         '
         'BannerPanel
         '
@@ -97,7 +97,7 @@ Partial Class TaskTypeDialog
         '
         'ActionPanel
         '
-        Me.ActionPanel.Controls.Add(Me.CancelButton)
+        Me.ActionPanel.Controls.Add(Me.CancelDialogButton)
         Me.ActionPanel.Controls.Add(Me.OKButton)
         Me.ActionPanel.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.ActionPanel.Location = New System.Drawing.Point(5, 365)
@@ -326,7 +326,7 @@ Partial Class TaskTypeDialog
         Me.AcceptButton = Me.OKButton
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        MyBase.CancelButton = Me.CancelButton
+        MyBase.CancelButton = Me.CancelDialogButton
         Me.ClientSize = New System.Drawing.Size(469, 402)
         Me.Controls.Add(Me.ContainerPanel)
         Me.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -350,7 +350,7 @@ Partial Class TaskTypeDialog
 
     End Sub
     Friend WithEvents BannerLabel As System.Windows.Forms.Label
-    Friend WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents CancelDialogButton As System.Windows.Forms.Button
     Friend WithEvents BannerPanel As System.Windows.Forms.Panel
     Friend WithEvents OKButton As System.Windows.Forms.Button
     Friend WithEvents ActionPanel As System.Windows.Forms.Panel
