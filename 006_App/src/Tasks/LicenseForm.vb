@@ -164,9 +164,9 @@ Friend Class LicenseForm
 #Region "Event Handlers"
 
     Private Sub LicenseAgreementButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LicenseAgreementButton.Click
-        Dim frmLicense1 As New AgreementForm()
-        frmLicense1.LoadAgreement()
-        frmLicense1.ShowDialog(Me)
+        Dim agreement As New AgreementForm()
+        agreement.LoadAgreement()
+        agreement.ShowDialog(Me)
     End Sub
 
     Private Sub RegisterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterButton.Click
