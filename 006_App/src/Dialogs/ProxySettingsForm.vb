@@ -50,7 +50,7 @@ Namespace Global.Pelvera.XPlica.UIManagement
         Private Sub InitializeComponent()
             UseProxyCheckBox = New CheckBox With {.Text = "Use a proxy server", .Location = New Point(12, 12), .AutoSize = True}
             AddressTextBox = New TextBox With {.Location = New Point(80, 40), .Width = 260}
-            PortBox = New NumericUpDown With {.Location = New Point(80, 68), .Width = 80, .Minimum = 1, .Maximum = 65535}
+            PortBox = New NumericUpDown With {.Location = New Point(80, 68), .Width = 80, .Minimum = 1, .Maximum = System.Net.IPEndPoint.MaxPort}
             BypassLocalCheckBox = New CheckBox With {.Text = "Bypass the proxy for local addresses", .Location = New Point(12, 98), .AutoSize = True}
             OkButton = New Button With {.Text = "OK"}
             Controls.AddRange(New Control() {UseProxyCheckBox, New Label With {.Text = "Address", .Location = New Point(12, 43), .AutoSize = True},
