@@ -12,8 +12,8 @@ Partial Public Class MainForm
     Private isStopped As Boolean
     Private selectedRowIndex As Integer
     Private recordCount As Integer
-    Private proecessList As New ArrayList()
-    Private proecessDictionary As New Dictionary(Of Process, String)()
+    Private processList As New ArrayList()
+    Private processDictionary As New Dictionary(Of Process, String)()
     Private selectedTaskName As String = String.Empty
     Private selectedStartTime, selectedEndTime, selectedDuration, selectedResult, selectedFilePath, selectedDetails, selectedComments As String
     Private hasSelectedRecord, selectedSucceeded As Boolean
@@ -31,13 +31,6 @@ Partial Public Class MainForm
         Runner = New TaskRunner()
         AddHandler Application.ThreadException, AddressOf OnThreadException
     End Sub
-
-    ''' <summary>The run-history tree grid; the designer names it RecordsGrid.</summary>
-    Private ReadOnly Property historyGrid As HistoryGrid
-        Get
-            Return RecordsGrid
-        End Get
-    End Property
 
     Partial Private Structure ListItemTag
         Public itemName As String
@@ -74,14 +67,14 @@ Partial Public Class MainForm
         Try
             ClearGrid()
             Dim root As New RecordRow()
-            root.CreateCells(historyGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
+            root.CreateCells(RecordsGrid, String.Empty, String.Empty, String.Empty, selectedTaskName, False, String.Empty, String.Empty)
             root.Tag = Pelvera.XPlica.TaskBase.GetTaskDirectory(selectedTaskName)
-            AddRecordToCache(root)
-            historyGrid.CurrentCell = root.Cells(0)
+            AddTopLevelRecord(root)
+            RecordsGrid.CurrentCell = root.Cells(0)
         Finally
             isLoading = False
         End Try
-        OnSelectionChanged(historyGrid, EventArgs.Empty)
+        OnSelectionChanged(RecordsGrid, EventArgs.Empty)
         RefreshCommandState()
     End Sub
 #End Region
@@ -97,7 +90,7 @@ Partial Public Class MainForm
             Case StringTable.ConfirmCommand()
                 StartTask(selectedTaskName)
             Case StringTable.LoadString026()
-                If historyGrid.ContainsFocus Then
+                If RecordsGrid.ContainsFocus Then
                     ShowSelectedRecord()
                 Else
                     OpenSelectedTask()
@@ -113,7 +106,7 @@ Partial Public Class MainForm
     ''' <summary>Shows the record file of the selected run in the notes box.</summary>
     Private Sub ShowSelectedRecord()
         NotesTextBox.Clear()
-        If historyGrid.GetSelectedRecord() IsNot Nothing Then LoadSelectedRecord(historyGrid.GetSelectedRecord())
+        If RecordsGrid.GetSelectedRecord() IsNot Nothing Then LoadSelectedRecord(RecordsGrid.GetSelectedRecord())
         If hasSelectedRecord AndAlso File.Exists(selectedFilePath) Then NotesTextBox.Text = File.ReadAllText(selectedFilePath)
     End Sub
 
@@ -122,7 +115,7 @@ Partial Public Class MainForm
     ''' started again.
     ''' </summary>
     Private Sub StartTask(ByVal taskName As String)
-        If String.IsNullOrEmpty(taskName) OrElse IsScheduledTask(taskName) Then Return
+        If String.IsNullOrEmpty(taskName) OrElse IsTaskProcessing(taskName) Then Return
         Try
             Dim runnerPath As String = TaskDatabase.GetRunnerPath()
             If Not File.Exists(runnerPath) Then Throw New FileNotFoundException(runnerPath, runnerPath)
@@ -147,7 +140,7 @@ Partial Public Class MainForm
     ''' Deletes the record files of the task's runs and the task folder, then drops it from the list.
     ''' </summary>
     Private Sub DeleteTask(ByVal taskName As String)
-        If String.IsNullOrEmpty(taskName) OrElse IsScheduledTask(taskName) Then Return
+        If String.IsNullOrEmpty(taskName) OrElse IsTaskProcessing(taskName) Then Return
         DeleteRecordsFor(taskName, String.Empty)
         If DeleteDirectoryRecursive(Pelvera.XPlica.TaskBase.GetTaskDirectory(taskName)) Then
             For Each item As ListViewItem In FileListView.Items
@@ -164,7 +157,7 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub OnReportFinished(ByVal taskFile As String, ByVal process As Process)
         UntrackProcess(taskFile, process)
-        If CBool(IsEmpty) Then ClearWorkDirectory()
+        If IsProcessListEmpty Then ClearWorkDirectory()
         If taskFile = selectedTaskName Then OpenTask(taskFile)
         RefreshCommandState()
         UpdateToolbar()
@@ -173,7 +166,7 @@ Partial Public Class MainForm
     ''' <summary>Works out which commands the selected task allows.</summary>
     Private Sub RefreshCommandState()
         Dim hasTask As Boolean = Not String.IsNullOrEmpty(selectedTaskName)
-        canRunTask = hasTask AndAlso Not IsScheduledTask(selectedTaskName)
+        canRunTask = hasTask AndAlso Not IsTaskProcessing(selectedTaskName)
         canDeleteTask = canRunTask AndAlso Not IsProcessRunning()
     End Sub
 

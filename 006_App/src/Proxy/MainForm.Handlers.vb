@@ -103,21 +103,20 @@ Namespace Proxy
         ''' Loads the task directories that contain a task file.
         ''' </summary>
         Private Sub LoadTaskDirectories()
-            Dim taskDirectoryName, hasServerJob As String
-            Dim tagFiles As String()
+            Dim taskDirectoryName As String
+            Dim taskDirectories As String()
             Dim taskDirectory As String
             Try
                 ' If the tasks directory is missing, nothing is loaded and no error is logged.
                 If (Directory.Exists(TaskDatabase.GetTasksDirectory())) Then
-                    tagFiles = Directory.GetDirectories(TaskDatabase.GetTasksDirectory())
-                    For Each taskDirectory In tagFiles
+                    taskDirectories = Directory.GetDirectories(TaskDatabase.GetTasksDirectory())
+                    For Each taskDirectory In taskDirectories
                         ' If no separator is found, LastIndexOf returns -1, the start index
                         ' becomes 0, and the whole path is kept.
                         taskDirectoryName = taskDirectory.Substring(taskDirectory.LastIndexOf(StringTable.PathSeparator()) + 1)
                         ' Only directories that hold a task file are passed on. Other directories
                         ' are skipped silently.
                         If (File.Exists(Pelvera.XPlica.TaskBase.GetTaskFilePath(taskDirectoryName))) Then
-                            hasServerJob = StringTable.EmptyJobName()
                             UpdateWinServerFiles(taskDirectoryName)
                         End If
                     Next taskDirectory
@@ -131,9 +130,7 @@ Namespace Proxy
             Try
                 ' An exception while showing the message is swallowed, so this handler never
                 ' throws.
-                Dim threadExp As Exception = e.Exception
-
-                MessageBox.Show(threadExp.Message, StringTable.ErrorTitle())
+                MessageBox.Show(e.Exception.Message, StringTable.ErrorTitle())
             Catch ex As Exception
             End Try
         End Sub
@@ -255,17 +252,17 @@ Namespace Proxy
         ''' <param name="process"></param>
         ''' <remarks></remarks>
         Private Sub TrackProcess(ByVal taskFile As String, ByVal process As Process)
-            If (proecessList.Contains(taskFile) = False) Then
-                proecessList.Add(taskFile)
+            If (processList.Contains(taskFile) = False) Then
+                processList.Add(taskFile)
                 ' A process is mapped only when its taskFile is new. A second process for a task
                 ' file that is already tracked is not added, and its exit later reports an empty
                 ' taskFile.
-                If (proecessDictionary.ContainsKey(process) = False) Then
-                    proecessDictionary.Add(process, taskFile)
+                If (processDictionary.ContainsKey(process) = False) Then
+                    processDictionary.Add(process, taskFile)
                 End If
             End If
             ' TrimToSize shrinks the capacity to the count after each change.
-            proecessList.TrimToSize()
+            processList.TrimToSize()
         End Sub
 
         ''' <summary>
@@ -277,13 +274,13 @@ Namespace Proxy
         Private Sub UntrackProcess(ByVal taskFile As String, ByVal process As Process)
             ' Removal is keyed on taskFile. The process entry is removed only if its task file was
             ' tracked.
-            If (proecessList.Contains(taskFile) = True) Then
-                proecessList.Remove(taskFile)
-                If (proecessDictionary.ContainsKey(process) = True) Then
-                    proecessDictionary.Remove(process)
+            If (processList.Contains(taskFile) = True) Then
+                processList.Remove(taskFile)
+                If (processDictionary.ContainsKey(process) = True) Then
+                    processDictionary.Remove(process)
                 End If
             End If
-            proecessList.TrimToSize()
+            processList.TrimToSize()
         End Sub
 
         ''' <summary>
@@ -292,17 +289,17 @@ Namespace Proxy
         ''' <param name="taskFile"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Function IsScheduledTask(ByVal taskFile As String) As Boolean
+        Private Function IsTaskProcessing(ByVal taskFile As String) As Boolean
             ' An empty task file name always reports not running.
             If (taskFile <> String.Empty) Then
                 ' Once the schedule settings report the task in progress, the answer comes only
-                ' from IsTaskRunning, and proecessList is not consulted. The logged value comes
+                ' from IsTaskRunning, and processList is not consulted. The logged value comes
                 ' from a separate call.
                 If ScheduleTaskSettings.IsTaskInProgress(taskFile, True) = True Then
                     Logging.LogManager.GetInstance().WriteToLog(StringTable.ScheduleLogSource(), StringTable.ScheduleLogMethod(), StringTable.ScheduleLogPrefix() & ScheduleTaskSettings.IsTaskRunning(taskFile))
                     Return ScheduleTaskSettings.IsTaskRunning(taskFile)
                 End If
-                Return proecessList.Contains(taskFile)
+                Return processList.Contains(taskFile)
             Else
                 Return False
             End If
@@ -311,9 +308,9 @@ Namespace Proxy
         ''' <summary>
         ''' Gets a value indicating whether no task is tracked.
         ''' </summary>
-        Private ReadOnly Property IsEmpty() As Object
+        Private ReadOnly Property IsProcessListEmpty() As Boolean
             Get
-                Return (proecessList.Count = 0)
+                Return (processList.Count = 0)
             End Get
         End Property
 
@@ -322,9 +319,9 @@ Namespace Proxy
         ''' </summary>
         Private ReadOnly Property ProcessNamesText() As String
             Get
-                If proecessList.Count > 0 Then
+                If processList.Count > 0 Then
                     ' An empty list gives an empty string rather than a joined result.
-                    Return String.Join(StringTable.ListSeparator(), proecessList.ToArray())
+                    Return String.Join(StringTable.ListSeparator(), processList.ToArray())
                 Else
                     Return String.Empty
                 End If
@@ -337,11 +334,11 @@ Namespace Proxy
         ''' <returns>Returns True if task is in running, otherwise returns False.</returns>
         Private Function IsProcessRunning() As Boolean
             Dim anyTaskProcessing As Boolean = False
-            Dim DudeProcess As Process() = Nothing
+            Dim runnerProcesses As Process() = Nothing
             Try
-                DudeProcess = Process.GetProcessesByName(StringTable.RunnerProcessName())
+                runnerProcesses = Process.GetProcessesByName(StringTable.RunnerProcessName())
                 ' Any process with this name counts, including ones not started from this form.
-                If DudeProcess IsNot Nothing AndAlso DudeProcess.Length >= 1 Then
+                If runnerProcesses IsNot Nothing AndAlso runnerProcesses.Length >= 1 Then
                     ' This process is existing.
                     anyTaskProcessing = True
                 End If
@@ -354,7 +351,7 @@ Namespace Proxy
             Catch ex As Exception
                 Logging.LogManager.GetInstance().WriteToLog(StringTable.LoadString024(), StringTable.ProcessLogMethod(), ex.Message)
             Finally
-                DudeProcess = Nothing
+                runnerProcesses = Nothing
             End Try
             Return anyTaskProcessing
         End Function
@@ -366,16 +363,16 @@ Namespace Proxy
         ''' <param name="e"></param>
         ''' <remarks></remarks>
         Private Sub OnProcessExited(ByVal sender As Object, ByVal e As System.EventArgs)
-            Dim timertaskProcess As Process
+            Dim exitedProcess As Process
             Dim taskFile As String = String.Empty
-            timertaskProcess = Nothing
+            exitedProcess = Nothing
             Try
                 If TypeOf (sender) Is Process Then
-                    timertaskProcess = CType(sender, Process)
-                    ' An exited process that is not in proecessDictionary still reaches
+                    exitedProcess = CType(sender, Process)
+                    ' An exited process that is not in processDictionary still reaches
                     ' OnReportFinished, with an empty taskFile.
-                    If proecessDictionary.ContainsKey(timertaskProcess) Then
-                        taskFile = proecessDictionary(timertaskProcess)
+                    If processDictionary.ContainsKey(exitedProcess) Then
+                        taskFile = processDictionary(exitedProcess)
                     End If
                 End If
                 If Me.InvokeRequired Then
@@ -383,16 +380,16 @@ Namespace Proxy
                     ' is set. Invoke moves the work to the UI thread and blocks until
                     ' OnReportFinished returns, so the Finally below disposes the process only
                     ' after the handler is done with it.
-                    Me.Invoke(New ProcessExitedHandler(AddressOf OnReportFinished), taskFile, timertaskProcess)
+                    Me.Invoke(New ProcessExitedHandler(AddressOf OnReportFinished), taskFile, exitedProcess)
                 Else
-                    OnReportFinished(taskFile, timertaskProcess)
+                    OnReportFinished(taskFile, exitedProcess)
                 End If
             Catch ex As Exception
                 Logging.LogManager.GetInstance().WriteToLog(StringTable.LoadString024(), StringTable.ProcessExitLogMethod(), ex.Message)
             Finally
-                If (timertaskProcess IsNot Nothing) Then
-                    timertaskProcess.Dispose()
-                    timertaskProcess = Nothing
+                If (exitedProcess IsNot Nothing) Then
+                    exitedProcess.Dispose()
+                    exitedProcess = Nothing
                 End If
             End Try
         End Sub
@@ -403,20 +400,16 @@ Namespace Proxy
         ''' <param name="sender"></param>
         ''' <param name="e"></param>
         ''' <remarks></remarks>
-        Private Sub PaintPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
-            Dim border As Border3DStyle
-            Dim graph As System.Drawing.Graphics = e.Graphics
-            border = Border3DStyle.Flat
-
+        Private Sub PaintLeftPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
             ' The offset of 5 and the shrink by 10 are undone by Inflate(5, 5), so the border
             ' covers the whole panel. For example, a 200x100 panel gives (5,5,190,90), then
             ' (0,0,200,100).
-            Dim rect1 As New Rectangle(New Point(5, 5), LeftPanel.Size)
-            rect1.Width -= 10
-            rect1.Height -= 10
-            rect1.Inflate(5, 5)
+            Dim borderBounds As New Rectangle(New Point(5, 5), LeftPanel.Size)
+            borderBounds.Width -= 10
+            borderBounds.Height -= 10
+            borderBounds.Inflate(5, 5)
 
-            System.Windows.Forms.ControlPaint.DrawBorder3D(graph, rect1, border)
+            System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, borderBounds, Border3DStyle.Flat)
         End Sub
 
         ''' <summary>
@@ -425,19 +418,15 @@ Namespace Proxy
         ''' <param name="sender"></param>
         ''' <param name="e"></param>
         ''' <remarks></remarks>
-        Private Sub PaintFooterBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
-            Dim border As Border3DStyle
-            Dim graph As System.Drawing.Graphics = e.Graphics
-            border = Border3DStyle.Flat
-
-            ' This uses the same arithmetic as PaintPanelBorder: the border ends up at (0,0) with
+        Private Sub PaintRightPanelBorder(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+            ' This uses the same arithmetic as PaintLeftPanelBorder: the border ends up at (0,0) with
             ' the full RightPanel size.
-            Dim rect1 As New Rectangle(New Point(5, 5), RightPanel.Size)
-            rect1.Width -= 10
-            rect1.Height -= 10
-            rect1.Inflate(5, 5)
+            Dim borderBounds As New Rectangle(New Point(5, 5), RightPanel.Size)
+            borderBounds.Width -= 10
+            borderBounds.Height -= 10
+            borderBounds.Inflate(5, 5)
 
-            System.Windows.Forms.ControlPaint.DrawBorder3D(graph, rect1, border)
+            System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, borderBounds, Border3DStyle.Flat)
         End Sub
 
         Private Sub OnStatusChanged(ByVal sender As Object, ByVal e As StatusChangedEventArgs) Handles Runner.StatusChanged
@@ -486,12 +475,12 @@ Namespace Proxy
             End If
         End Sub
 
-        Private Sub AddRecordToCache(ByVal record As RecordRow)
-            historyGrid.GetRows().Add(record)
+        Private Sub AddTopLevelRecord(ByVal record As RecordRow)
+            RecordsGrid.GetRows().Add(record)
         End Sub
 
         Private Sub AddRecordInvoked(ByVal record As RecordRow)
-            historyGrid.GetSelectedRecord().GetRows().Add(record)
+            RecordsGrid.GetSelectedRecord().GetRows().Add(record)
         End Sub
 
         ''' <summary>
@@ -521,8 +510,8 @@ Namespace Proxy
                 isLoading = True
                 ' The child rows of the selected record are cleared first, so selecting the same
                 ' record again does not duplicate its history.
-                If historyGrid.GetSelectedRecord().GetRows().Count > 0 Then
-                    historyGrid.GetSelectedRecord().GetRows().Clear()
+                If RecordsGrid.GetSelectedRecord().GetRows().Count > 0 Then
+                    RecordsGrid.GetSelectedRecord().GetRows().Clear()
                 End If
                 Runner.ReportProgress(StringTable.LoadingStatus())
                 database = New TaskDatabase()
@@ -530,11 +519,11 @@ Namespace Proxy
                 ' Records link to a parent by the parent's start time as text. Cell 0 of the
                 ' selected record holds the start time, and DeleteRecordsFor uses
                 ' startTime.ToString(), so both filters depend on the same date format.
-                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(historyGrid.GetSelectedRecord().GetCells()(0).Value.ToString()), StringTable.HistorySortOrder())
+                rows = historyTable.Select(StringTable.TaskFilterPrefix() & Helpers.FilterHelper.EscapeValue(taskName) & StringTable.ParentFilterPrefix() & Helpers.FilterHelper.EscapeValue(RecordsGrid.GetSelectedRecord().Cells(0).Value.ToString()), StringTable.HistorySortOrder())
                 ' After a reload, the selection index is reset and recordCount holds the number of
                 ' top-level rows.
                 selectedRowIndex = 0
-                recordCount = historyGrid.GetRows().Count
+                recordCount = RecordsGrid.GetRows().Count
                 processedCount = 0
                 totalCount = rows.Length
                 If rows.Length > 0 Then
@@ -553,7 +542,7 @@ Namespace Proxy
                         details = CStr(IIf(row(StringTable.DetailsColumn()) IsNot DBNull.Value, row(StringTable.DetailsColumn()), ""))
                         comments = CStr(IIf(row(StringTable.CommentsColumn()) IsNot DBNull.Value, row(StringTable.CommentsColumn()), ""))
                         recordId = row(StringTable.IdColumn()).ToString()
-                        record.CreateCells(historyGrid, startTime, endTime, TaskDatabase.FormatDuration(duration), resultText, row(StringTable.SucceededColumn()), details, comments)
+                        record.CreateCells(RecordsGrid, startTime, endTime, TaskDatabase.FormatDuration(duration), resultText, row(StringTable.SucceededColumn()), details, comments)
                         ' The full record file path is kept in Tag and read back as
                         ' selectedFilePath.
                         record.Tag = Path.Combine(TaskDatabase.GetRecordsDirectory(), row(StringTable.FileColumn()).ToString())
@@ -565,9 +554,9 @@ Namespace Proxy
                         ' On a worker thread the row is added through Invoke. On the UI thread it
                         ' goes to the same row collection directly.
                         If Me.InvokeRequired Then
-                            historyGrid.Invoke(New AddRecordDelegate(AddressOf AddRecordInvoked), record)
+                            RecordsGrid.Invoke(New AddRecordDelegate(AddressOf AddRecordInvoked), record)
                         Else
-                            historyGrid.GetSelectedRecord().GetRows().Add(record)
+                            RecordsGrid.GetSelectedRecord().GetRows().Add(record)
                         End If
                     Next row
                 End If
@@ -584,15 +573,15 @@ Namespace Proxy
                     historyTable.Dispose()
                     historyTable = Nothing
                 End If
-                historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                RecordsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+                GridNativeMethods.EndUpdate(RecordsGrid.Handle)
                 isLoading = False
             End Try
         End Sub
 
         Private Sub ClearGrid()
-            GridNativeMethods.BeginUpdate(historyGrid)
-            historyGrid.GetRows().Clear()
+            GridNativeMethods.BeginUpdate(RecordsGrid)
+            RecordsGrid.GetRows().Clear()
             selectedRowIndex = 0
             recordCount = 0
         End Sub
@@ -626,15 +615,15 @@ Namespace Proxy
             ' The cell indexes must match the argument order of CreateCells: 0 start, 1 end, 2
             ' duration, 3 result, 4 succeeded flag, 5 details, 6 comments. The file path comes
             ' from Tag, not from a cell.
-            If historyGrid.GetRows().Count >= 1 Then
-                selectedStartTime = record.GetCells()(0).Value.ToString()
-                selectedEndTime = record.GetCells()(1).Value.ToString()
-                selectedDuration = record.GetCells()(2).Value.ToString()
-                selectedResult = record.GetCells()(3).Value.ToString()
+            If RecordsGrid.GetRows().Count >= 1 Then
+                selectedStartTime = record.Cells(0).Value.ToString()
+                selectedEndTime = record.Cells(1).Value.ToString()
+                selectedDuration = record.Cells(2).Value.ToString()
+                selectedResult = record.Cells(3).Value.ToString()
                 selectedFilePath = record.Tag.ToString()
-                selectedDetails = record.GetCells()(5).Value.ToString()
-                selectedComments = record.GetCells()(6).Value.ToString()
-                selectedSucceeded = CBool(record.GetCells()(4).Value)
+                selectedDetails = record.Cells(5).Value.ToString()
+                selectedComments = record.Cells(6).Value.ToString()
+                selectedSucceeded = CBool(record.Cells(4).Value)
             End If
         End Sub
 
@@ -683,8 +672,8 @@ Namespace Proxy
                     historyTable.Dispose()
                     historyTable = Nothing
                 End If
-                historyGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
-                GridNativeMethods.EndUpdate(historyGrid.Handle)
+                RecordsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+                GridNativeMethods.EndUpdate(RecordsGrid.Handle)
             End Try
             Return result
         End Function
@@ -693,7 +682,7 @@ Namespace Proxy
             Dim record As RecordRow = Nothing
             Try
                 If Not isLoading Then
-                    record = historyGrid.GetSelectedRecord()
+                    record = RecordsGrid.GetSelectedRecord()
                     If record IsNot Nothing Then
                         LoadSelectedRecord(record)
                         ' Every selection reloads the history records of the selected task.
@@ -714,14 +703,14 @@ Namespace Proxy
         End Sub
 
         Private Sub OnGridResize(ByVal sender As Object, ByVal e As GridResizedEventArgs)
-            historyGrid.AutoResizeColumns()
+            RecordsGrid.AutoResizeColumns()
         End Sub
 
         Private Sub OnRowSelected(ByVal sender As Object, ByVal e As RowSelectedEventArgs)
             Dim record As RecordRow = Nothing
             Try
                 If Not isLoading Then
-                    record = historyGrid.GetSelectedRecord()
+                    record = RecordsGrid.GetSelectedRecord()
                     If record IsNot Nothing Then
                         LoadSelectedRecord(record)
                         LoadRecords(selectedTaskName)
@@ -734,7 +723,7 @@ Namespace Proxy
             End Try
         End Sub
 
-        Private Sub OnDefaultClick(ByVal sender As Object, ByVal e As EventArgs)
+        Private Sub OnDeleteClick(ByVal sender As Object, ByVal e As EventArgs)
             ExecuteCommand(StringTable.LoadString023(), "")
         End Sub
 
